@@ -17,4 +17,30 @@ Public Class ParserTests
     Assert.Equal("Undefined Variable", Assert.ThrowsAny(Of Exception)(Function() p.Evaluate("b+1")).Message)
     Assert.Equal("Divided By Zero", Assert.ThrowsAny(Of Exception)(Function() p.Evaluate("1/0")).Message)
   End Sub
+
+  <Fact>
+  Public Sub AssignsValuesBeyondIntegerRange()
+    Dim p As New clsParser.clsParser
+    Assert.Equal(10000000000.0, CDbl(p.Evaluate("x=1e10")))
+    Assert.Equal(20000000000.0, CDbl(p.Evaluate("x*2")))
+  End Sub
+
+  <Fact>
+  Public Sub ParsesNumbersWhateverTheCulture()
+    Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+    Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+    Try
+      Dim p As New clsParser.clsParser
+      Assert.Equal(3.0, CDbl(p.Evaluate("1.5*2")), 9)
+      Assert.Equal(3.0, CDbl(p.Evaluate("y=" & CStr(1.5) & "*2")), 9)
+    Finally
+      Threading.Thread.CurrentThread.CurrentCulture = saved
+    End Try
+  End Sub
+
+  <Fact>
+  Public Sub ListsEachVariableOfAnExpression()
+    Dim p As New clsParser.clsParser
+    Assert.Equal(New String() {"a", "b", "c"}, p.GetVariableNames("max(a,b)*c+sin(1,5)"))
+  End Sub
 End Class

@@ -225,6 +225,7 @@ Public Class ctrlBitmapButtons
     End Function
 
     Private Function GetLayerID(ByVal LayerName As String) As Integer
+        If mLayer Is Nothing Then Return -1
         For n As Integer = 0 To mLayer.Length - 1
             If LCase(mLayer(n).Name) = LCase(LayerName) And mDeleted(n) = False Then
                 Return n

@@ -179,10 +179,28 @@ Public Class ctrlColorCalculator
     Private mCIEMaxY As Double 'Max Value of CIEY which is reserved
     Private mCIESize As Point  'Region of CIE diagram
     Private mCIEPicWidth, mCIEPicHeight As Integer
-    Public ReadOnly Property CIEType() As CIETypes
+    ''' <summary>
+    ''' Switches between the xy and the u'v' diagram, with its picture and calibration.
+    ''' </summary>
+    Public Property CIEType() As CIETypes
         Get
             Return mCIEType
         End Get
+        Set(ByVal value As CIETypes)
+            mCIEType = value
+            SetDiagram()
+            CreateBG()
+        End Set
+    End Property
+
+    Public Property ShowPlanckianLocus() As Boolean
+        Get
+            Return mShowPlanckianLocus
+        End Get
+        Set(ByVal value As Boolean)
+            mShowPlanckianLocus = value
+            CreateBG()
+        End Set
     End Property
 
     Private mAnimationSpeed As Integer
@@ -352,7 +370,7 @@ Public Class ctrlColorCalculator
         Dim Dir As New PointF((eCIExyPos.X - sCIExyPos.X) / Dist, (eCIExyPos.Y - sCIExyPos.Y) / Dist)
         Dim RGBs(Num - 1) As Color
         Dim R, G, B, i As Integer
-        If Dir.X ^ (Dir.Y ^ 2) < 1.0E-10 Then
+        If Dist < 1.0E-10 Then
             ReDim RGBs(0)
             clsColorInfo.GetRGBbyCIExy(sCIExyPos.X, sCIExyPos.Y, R, G, B)
             RGBs(0) = Color.FromArgb(R, G, B)
@@ -564,7 +582,11 @@ Public Class ctrlColorCalculator
                     LinePen = New Pen(Me.mPolygonArea(id).LineColor, 2)
                     ReDim PntF(UBound(Me.mPolygonArea(id).mColorInfo))
                     For i = 0 To UBound(Me.mPolygonArea(id).mColorInfo)
-                        PntF(i) = GetPICPosFromCIExy(Me.mPolygonArea(id).CIEXY(i))
+                        If Me.mCIEType = CIETypes.CIExy Then
+                            PntF(i) = GetPICPosFromCIExy(Me.mPolygonArea(id).CIEXY(i))
+                        Else
+                            PntF(i) = GetPICPosFromCIExy(clsColorInfo.GetCIEupvpByCIExy(Me.mPolygonArea(id).CIEXY(i)))
+                        End If
                     Next
 
                     ' The first edge and the closing edge use LineColor. The edges between them
@@ -686,6 +708,12 @@ Public Class ctrlColorCalculator
     End Sub
 
     Private Sub ctrlColorCalculator_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+        ' A left drag draws the rainbow line; both ends start at the pointer.
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        mRainbowSPos = GetCIExyFromPICPos(e.Location)
+        mRainbowEPos = mRainbowSPos
+        mDragingLine = True
+        mLineExistence = True
     End Sub
 
     Private Sub ctrlColorCalculator_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
@@ -716,6 +744,9 @@ Public Class ctrlColorCalculator
     End Sub
 
     Private Sub ctrlColorCalculator_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+        If mDragingLine = False Then Exit Sub
+        mDragingLine = False
+        Me.Refresh()
     End Sub
 
     Private Sub ctrlColorCalculator_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
@@ -738,6 +769,7 @@ Public Class ctrlColorCalculator
             Dim cc As Color = Color.FromArgb(c, c, c)
             RainbowLine = New Pen(cc, 2)
             Dim Pnt As Point = GetPICPosFromCIExy(Me.mAnimatedColor(mAnimationCnt).CIExy)
+            If Me.mCIEType = CIETypes.CIEupvp Then Pnt = GetPICPosFromCIExy(clsColorInfo.GetCIEupvpByCIExy(Me.mAnimatedColor(mAnimationCnt).CIExy))
             e.Graphics.DrawEllipse(RainbowLine, Pnt.X - Me.mMarkRadius, Pnt.Y - Me.mMarkRadius, 2 * Me.mMarkRadius, 2 * Me.mMarkRadius)
             PrintTagString(e.Graphics, Format(1 - mAnimationCnt / (Me.mAnimatedColor.Length - 1), "0.0%"), Pnt)
         End If
@@ -758,6 +790,52 @@ Public Class ctrlColorCalculator
     End Sub
 
     Private Sub ctrlColorCalculator_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    End Sub
+
+    Public Sub New()
+        mFont = New Font("Arial", 8.25!, FontStyle.Regular, GraphicsUnit.Point)
+        mMarkRadius = 4
+        mAnimationSpeed = 5
+        SetDiagram()
+        InitializeComponent()
+        CreateBG()
+    End Sub
+
+    ''' <summary>
+    ''' The diagram picture and its pixel calibration for the current CIEType. The picture is a blank
+    ''' placeholder (the diagram art is not in the repository): 500 x 500 pixels with chromaticity
+    ''' (0, 0) at pixel (50, 450) and 400 pixels for 0.9 (xy) or 0.7 (u'v').
+    ''' </summary>
+    Private Sub SetDiagram()
+        mCIEPic = New Bitmap(500, 500)
+        Dim g As Graphics = Graphics.FromImage(mCIEPic)
+        g.Clear(Color.White)
+        g.Dispose()
+        mCIEPicWidth = mCIEPic.Width
+        mCIEPicHeight = mCIEPic.Height
+        mOrigin = New Point(50, 450)
+        mCIESize = New Point(400, 400)
+        If mCIEType = CIETypes.CIExy Then
+            mCIEMaxX = 0.9 : mCIEMaxY = 0.9
+        Else
+            mCIEMaxX = 0.7 : mCIEMaxY = 0.7
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The two ends, in xy, of an isotherm tick of Length (CIE 1960 uv units) through the Planckian
+    ''' point at CCT: the isotherm is normal to the locus in uv. P1 is the end above the locus.
+    ''' </summary>
+    Private Sub GetIsoThermCIExy(ByVal CCT As Double, ByVal Length As Double, ByRef P1 As PointF, ByRef P2 As PointF)
+        Dim c As PointF = clsColorInfo.GetCIEuvByCIExy(GetPlanckianlocus(CCT))
+        Dim a As PointF = clsColorInfo.GetCIEuvByCIExy(GetPlanckianlocus(CCT * 0.99))
+        Dim b As PointF = clsColorInfo.GetCIEuvByCIExy(GetPlanckianlocus(CCT * 1.01))
+        Dim tx As Double = b.X - a.X, ty As Double = b.Y - a.Y
+        Dim l As Double = Math.Sqrt(tx * tx + ty * ty)
+        Dim nx As Double = -ty / l * Length / 2, ny As Double = tx / l * Length / 2
+        If ny < 0 Then nx = -nx : ny = -ny
+        P1 = clsColorInfo.GetCIExyByCIEuv(New PointF(c.X + nx, c.Y + ny))
+        P2 = clsColorInfo.GetCIExyByCIEuv(New PointF(c.X - nx, c.Y - ny))
     End Sub
 
 End Class

@@ -267,10 +267,10 @@ End Class
                     If Not mDotCollectors(i) Is Nothing Then
                         tempID += mDotCollectors(i).DotsNum
                     End If
-                    ' Picks the first ring whose running total exceeds value. With rings of 3 and
+                    ' Picks the first ring whose running total reaches value. With rings of 3 and
                     ' 4 dots, value 5 gives ring 1, dot 5 - 3 = 2. A value past the total leaves
                     ' the cursor where it was.
-                    If tempID > value Then
+                    If tempID >= value Then
                         tempID -= mDotCollectors(i).DotsNum
                         mCurrentMajorID = i
                         mCurrentMinorID = value - tempID
@@ -413,7 +413,7 @@ End Class
             DotNum += mDotCollectors(k).DotsNum
             ' Maps a map-wide ID to a ring and a position inside it. With rings of 3 and 4 dots,
             ' DotID 5 gives ring 1, position 2.
-            If DotNum > DotID Then
+            If DotNum >= DotID Then
                 DotNum -= mDotCollectors(k).DotsNum
                 i = k
                 j = DotID - DotNum

@@ -493,7 +493,7 @@ Public Class clsDensityMap
                 '-----set the value outside the range of density function to the 1,1 element (original index)
                 If (CellIDX + i < 0 Or CellIDX + i > DensityMapDimX) And _
                     (CellIDY + j < 0 Or CellIDY + j > DensityMapDimY) Then
-                    g(i + 1, j + 1) = g(1, 1)
+                    g(i + 1, j + 1) = mDensityMap(CellIDX, CellIDY)
                 ElseIf CellIDX + i >= 0 And CellIDX + i <= DensityMapDimX AndAlso _
                     (CellIDY + j < 0 Or CellIDY + j > DensityMapDimY) Then
                     g(i + 1, j + 1) = mDensityMap(CellIDX + i, CellIDY)

@@ -28,7 +28,8 @@ Imports System.Runtime.Serialization.Formatters.Binary
     Private mDeleted As Boolean
     Private mCurrentX As Integer
     Private mCurrentY As Integer
-    Private mRand As Random
+    ' Mono's Random is not serializable, so Clone skips it and the copy gets a fresh one.
+    <NonSerialized()> Private mRand As Random
     Private mTotalSteps As Integer
     Private mLeftSteps As Integer
     Private workerLocker As Object
@@ -296,6 +297,99 @@ Imports System.Runtime.Serialization.Formatters.Binary
         mDeleted = False
     End Sub
 
+    ''' <summary>
+    ''' Builds every cell for the map's distribution type: Grid and Hexagon keep the map's dot
+    ''' shape, StaggerGrid uses the column layout of HexDist, Random scatters dots, FixedPosition
+    ''' lays its dots over the whole map once every cell map exists, and TextureFile keeps the dots
+    ''' ImportSollaTorTextureFile loaded and resizes them to the cell density (TF_VarID 0 radius,
+    ''' 1 height, 2 both). With MultiThread each cell is a work item on a SmartThreadPool. With
+    ''' DotSorting the cell maps sort their dots in rings GroupingR wide.
+    ''' </summary>
+    Public Sub GeneratePatternByDensity(ByVal denMap As clsDensityMap, ByVal MultiThread As Boolean, ByVal DotSorting As Boolean, ByVal GroupingR As Double)
+        If denMap.DistributionType <> clsDensityMap.DistributionTypes.TextureFile Or mDotPattern Is Nothing Then
+            ReDim mDotPattern(denMap.DensityMapDimX, denMap.DensityMapDimY)
+        End If
+        mDeleted = False
+        mTotalSteps = (denMap.DensityMapDimX + 1) * (denMap.DensityMapDimY + 1)
+        mLeftSteps = mTotalSteps
+        ' A plain Object cannot be serialized, so the lock exists only while cells are built and
+        ' Clone keeps working.
+        workerLocker = New Object
+
+        If MultiThread Then
+            Dim pool As New SmartThreadPool()
+            For i As Integer = 0 To denMap.DensityMapDimX
+                For j As Integer = 0 To denMap.DensityMapDimY
+                    Dim job As New MTData
+                    job.XID = i : job.YID = j : job.DensityMap = denMap
+                    job.DotSorting = DotSorting : job.GroupingR = GroupingR
+                    pool.QueueWorkItem(AddressOf GenerateCellWorkItem, job)
+                Next
+            Next
+            pool.WaitForIdle()
+            pool.Shutdown()
+            pool.Dispose()
+        Else
+            For i As Integer = 0 To denMap.DensityMapDimX
+                For j As Integer = 0 To denMap.DensityMapDimY
+                    GenerateSingleCellByDensity(i, j, denMap, DotSorting, GroupingR)
+                Next
+            Next
+        End If
+        workerLocker = Nothing
+
+        If denMap.DistributionType = clsDensityMap.DistributionTypes.FixedPosition Then GenerateFixedPositionDots(denMap)
+    End Sub
+
+    Private Function GenerateCellWorkItem(ByVal state As Object) As Object
+        Dim job As MTData = CType(state, MTData)
+        GenerateSingleCellByDensity(job.XID, job.YID, job.DensityMap, job.DotSorting, job.GroupingR)
+        Return Nothing
+    End Function
+
+    Private Sub GenerateSingleCellByDensity(ByVal XID As Integer, ByVal YID As Integer, ByVal denMap As clsDensityMap, ByVal DotSorting As Boolean, ByVal GroupingR As Double)
+        Dim xRect As RectangleF = denMap.GetCellRectangle(XID, YID)
+        Dim den As Double = denMap.GetSingleDensity(XID, YID)
+
+        If denMap.DistributionType = clsDensityMap.DistributionTypes.TextureFile Then
+            If XID <= UBound(mDotPattern, 1) And YID <= UBound(mDotPattern, 2) Then
+                Select Case denMap.TF_VarID
+                    Case 0 : ModifyDotPatternRbyDensity(den, mDotPattern(XID, YID), xRect.Width, xRect.Height)
+                    Case 1 : ModifyDotPatternHbyDensity(den, mDotPattern(XID, YID), xRect.Width, xRect.Height)
+                    Case 2 : ModifyDotPatternRHbyDensity(den, mDotPattern(XID, YID), xRect.Width, xRect.Height)
+                End Select
+            End If
+        Else
+            Dim map As clsDotMap
+            If DotSorting Then
+                map = New clsDotMap(xRect.X, xRect.Y, GroupingR)
+            Else
+                map = New clsDotMap(xRect.X, xRect.Y)
+            End If
+            Select Case denMap.DistributionType
+                Case clsDensityMap.DistributionTypes.Grid
+                    GridDistribution(den, xRect.X, xRect.Y, xRect.Width, xRect.Height, denMap.ShapeInfo, map)
+                Case clsDensityMap.DistributionTypes.Hexagon
+                    HexDistribution(den, xRect.X, xRect.Y, xRect.Width, xRect.Height, 0, 0, denMap.ShapeInfo, map)
+                Case clsDensityMap.DistributionTypes.StaggerGrid
+                    HexDist(den, xRect.X, xRect.Y, xRect.Width, xRect.Height, denMap.ShapeInfo, map)
+                Case clsDensityMap.DistributionTypes.Random
+                    ' mRand is not thread-safe, so random cells draw one at a time.
+                    SyncLock workerLocker
+                        RandomDot(den, xRect.X, xRect.Y, xRect.Width, xRect.Height, denMap.ShapeInfo, map)
+                    End SyncLock
+            End Select
+            mDotPattern(XID, YID) = map
+        End If
+
+        Dim doneSteps As Integer
+        SyncLock workerLocker
+            mLeftSteps -= 1
+            doneSteps = mTotalSteps - mLeftSteps
+        End SyncLock
+        RaiseEvent PatternProgressUpdate(doneSteps, mTotalSteps)
+    End Sub
+
     Public Sub GenerateSingleCellPattern(ByVal XID As Integer, ByVal YID As Integer, ByVal DensityValue As Double, ByVal CellWidth As Double, ByVal CellHeight As Double, _
                                          ByVal X0 As Double, ByVal Y0 As Double, ByVal DistributionType As clsDensityMap.DistributionTypes, ByVal ShapeInfo As clsShapeInfo)
         ' Needs an array sized beforehand by a constructor or a full generation. Out-of-range
@@ -315,6 +409,25 @@ Imports System.Runtime.Serialization.Formatters.Binary
                 HexDistribution(DensityValue, X0, Y0, CellWidth, CellHeight, 0, 0, ShapeInfo, mDotPattern(XID, YID))
             Case clsDensityMap.DistributionTypes.Random
                 RandomDot(DensityValue, X0, Y0, CellWidth, CellHeight, ShapeInfo, mDotPattern(XID, YID))
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds one cell from explicit pitches (signed like the cell's width and height), as the
+    ''' smoothers compute them. Grid and Hexagon are laid out; other types leave the cell empty.
+    ''' </summary>
+    Public Sub GenerateSingleCellPatternByBumpArray(ByVal XID As Integer, ByVal YID As Integer, ByVal BumpX() As Double, ByVal BumpY() As Double, ByVal w As Double, ByVal h As Double, _
+                                                    ByVal x0 As Double, ByVal y0 As Double, ByVal DistributionType As clsDensityMap.DistributionTypes, ByVal ShapeInfo As clsShapeInfo)
+        If XID < 0 Or XID > UBound(mDotPattern, 1) Then Return
+        If YID < 0 Or YID > UBound(mDotPattern, 2) Then Return
+        If mDeleted Then Return
+
+        mDotPattern(XID, YID) = New clsDotMap
+        Select Case DistributionType
+            Case clsDensityMap.DistributionTypes.Grid
+                GridDistribution(BumpX, BumpY, x0, y0, w, h, ShapeInfo, mDotPattern(XID, YID))
+            Case clsDensityMap.DistributionTypes.Hexagon
+                HexDistribution(BumpX, BumpY, x0, y0, w, h, ShapeInfo, mDotPattern(XID, YID))
         End Select
     End Sub
 
@@ -1432,6 +1545,10 @@ Imports System.Runtime.Serialization.Formatters.Binary
     ''' a seed and produce the same random dots.
     ''' </summary>
     Public Sub New()
+        mRand = New Random(My.Computer.Clock.TickCount)
+    End Sub
+
+    <System.Runtime.Serialization.OnDeserialized()> Private Sub RenewRandom(ByVal context As System.Runtime.Serialization.StreamingContext)
         mRand = New Random(My.Computer.Clock.TickCount)
     End Sub
 

@@ -37,7 +37,8 @@ Partial Public Class clsTextureMap
     Private mPatterns() As clsDotPattern
     Private mDitherFlag As DitherTypes = DitherTypes.ByDistance
 
-    Private rg As Random
+    ' Dither makes a new one before use; Mono's Random is not serializable, so Clone skips it.
+    <NonSerialized()> Private rg As Random
     Private mMultiThreadEnabled As Boolean = False
 
     Public Property MultiThreadEnabled() As Boolean
@@ -326,8 +327,8 @@ Partial Public Class clsTextureMap
         Dim sh As New clsDotMap
         Dim d As New clsDot
         Dim TotalCellNumber As Integer = 0
-        ' This total counts every slot, including deleted ones.
         For i As Integer = 0 To UBound(mPatterns)
+            If mDensityMaps(i).Deleted Then Continue For
             TotalCellNumber = TotalCellNumber + (mPatterns(i).DimX + 1) * (mPatterns(i).DimY + 1)
         Next
         Dim CurrentCellCounter As Integer = 0
@@ -402,6 +403,7 @@ Partial Public Class clsTextureMap
 
         ReDim mPatterns(0)
         mPatterns(0) = New clsDotPattern()
+        AddHandler mPatterns(0).PatternProgressUpdate, AddressOf RaisePatternUpdateEvent
         mPatterns(0).Deleted = False
 
         mDensityMaps(0).MapHeight = MapSizeY
@@ -495,6 +497,7 @@ Partial Public Class clsTextureMap
         ' identically.
         rg = New Random
         For MapID As Integer = 0 To UBound(mPatterns)
+            If mDensityMaps(MapID).Deleted Then Continue For
             For XCellID As Integer = 0 To mPatterns(MapID).DimX
                 For YCellID As Integer = 0 To mPatterns(MapID).DimY
                     DitherSingleCell(MapID, XCellID, YCellID, DitherRangeX, DitherRangeY)
@@ -561,7 +564,7 @@ Partial Public Class clsTextureMap
 
                 Sh.MoveReaderFlagtoFirst()
                 d = Sh.GetNextDot()
-                While Not Sh.EndOfDot
+                While d IsNot Nothing
                     Dim i As Integer
                     i = Sh.CurrentDotID
                     Dim nx As Double = w * rg.NextDouble + x
@@ -582,7 +585,7 @@ Partial Public Class clsTextureMap
 
         Sh.MoveReaderFlagtoFirst()
         d = Sh.GetNextDot()
-        While Not Sh.EndOfDot
+        While d IsNot Nothing
             Dim i As Integer
             Dim x As Double
             Dim y As Double
@@ -599,6 +602,7 @@ Partial Public Class clsTextureMap
     End Sub
     Public Sub Smooth(Optional ByVal SmoothType As SmoothTypes = SmoothTypes.CH_FixDensity)
         For PatternID As Integer = 0 To UBound(mPatterns)
+            If mDensityMaps(PatternID).Deleted Then Continue For
             For XCellID As Integer = 0 To mPatterns(PatternID).DimX
                 For YCellID As Integer = 0 To mPatterns(PatternID).DimY
 
@@ -702,8 +706,8 @@ Partial Public Class clsTextureMap
 
         ' Dividing by the mean of the end pitches gives the dot count along the cell. Example:
         ' width 1, dd 0.1, temp1 0.3 gives nx = 5. CInt rounds halves to the nearest even number.
-        Dim nx As Integer = CInt(2 * width / (dd + temp1))   'nx is at least an odd number, always 1 smaller than devided first or last cell by 2 (now half cell change to full cell. adding back half cell at each side). => nx >= nomial nx
-        Dim ny As Integer = CInt(2 * height / (dd + temp2))
+        Dim nx As Integer = CInt(2 * Abs(width) / (dd + temp1))   'nx is at least an odd number, always 1 smaller than devided first or last cell by 2 (now half cell change to full cell. adding back half cell at each side). => nx >= nomial nx
+        Dim ny As Integer = CInt(2 * Abs(height) / (dd + temp2))
         ' This is the linear step between neighbouring pitches. With the numbers above it is (0.3
         ' - 0.1) / 4 = 0.05, giving pitches 0.1, 0.15, 0.2, 0.25 and 0.3.
         d01 = (temp1 - dd) / (nx - 1)  'increment to dimenstion 1
@@ -792,8 +796,8 @@ Partial Public Class clsTextureMap
         ' For hexagons nx is rounded to a multiple of 3, and each group of three half-pitches
         ' yields two entries in d1. Example: nx = 6 gives d1 four entries, filled at i = 1 and i =
         ' 4.
-        Dim nx As Integer = CInt(2 * width / (dd / 2 + temp1 / 2) / 3) * 3  'nx is at least an odd number, always 1 smaller than devided first or last cell by 2 (now half cell change to full cell. adding back half cell at each side). => nx >= nomial nx
-        Dim ny As Integer = CInt(2 * height / (dd + temp2))
+        Dim nx As Integer = CInt(2 * Abs(width) / (dd / 2 + temp1 / 2) / 3) * 3  'nx is at least an odd number, always 1 smaller than devided first or last cell by 2 (now half cell change to full cell. adding back half cell at each side). => nx >= nomial nx
+        Dim ny As Integer = CInt(2 * Abs(height) / (dd + temp2))
         d01 = (temp1 / 2 - dd / 2) / (nx - 1)  'increment to dimenstion 1
         d10 = (temp2 - dd) / (ny - 1) 'increment to dimenstion 2
         Dim sh As clsDotMap = mPatterns(PatternID).GetDotMap(XID, YID)
@@ -909,8 +913,8 @@ Partial Public Class clsTextureMap
         d_d = area / ave_b / d
 
         Dim s As RectangleF = mDensityMaps(PatternID).GetCellRectangle(XID, YID)
-        width = s.Width
-        height = s.Height
+        width = Abs(s.Width)
+        height = Abs(s.Height)
 
         Dim nx_u As Integer
         Dim nx_d As Integer
@@ -1031,8 +1035,8 @@ Partial Public Class clsTextureMap
         ' calculating the shape parameter X, Y, phi, area
         ' Here we use ultDensity to generate the bent pattern
         s = mDensityMaps(PatternID).GetCellRectangle(XID, YID)
-        width = s.Width
-        height = s.Height
+        width = Abs(s.Width)
+        height = Abs(s.Height)
         Dim cx As Double = s.X
         Dim cy As Double = s.Y
 

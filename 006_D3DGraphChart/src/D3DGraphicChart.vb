@@ -576,10 +576,13 @@ Public Class D3DGraphicChart
         End Set
     End Property
 
-    Public ReadOnly Property PlotType() As PlotTypes
+    Public Property PlotType() As PlotTypes
         Get
             Return mPlotType
         End Get
+        Set(ByVal value As PlotTypes)
+            mPlotType = value
+        End Set
     End Property
 
 #End Region
@@ -1026,7 +1029,7 @@ Public Class D3DGraphicChart
     ''' Modifiers are rebuilt from scratch on each key event as a sum of ActivateKey flags. Each
     ''' flag is added at most once, so the sum equals Or.
     ''' </summary>
-    Private Sub D3DGraphicChart_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub D3DGraphicChart_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         mCtrlKeys = 0
         If e.Alt Then
             mCtrlKeys += cOperation.ActivateKey.AltKey
@@ -1042,7 +1045,7 @@ Public Class D3DGraphicChart
     ''' <summary>
     ''' On KeyUp the modifier flags of the event show what is still held after the release.
     ''' </summary>
-    Private Sub D3DGraphicChart_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub D3DGraphicChart_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         mCtrlKeys = 0
         If e.Alt Then
             mCtrlKeys += cOperation.ActivateKey.AltKey
@@ -1059,7 +1062,7 @@ Public Class D3DGraphicChart
     ''' UserPaint with Opaque and AllPaintingInWmPaint stops Windows Forms from erasing the
     ''' background, so only the Direct3D frame is drawn.
     ''' </summary>
-    Private Sub D3DGC_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub D3DGC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Me.SetStyle(ControlStyles.UserPaint Or ControlStyles.Opaque Or _
              ControlStyles.AllPaintingInWmPaint, True)
 
@@ -1101,6 +1104,33 @@ Public Class D3DGraphicChart
 #Region "Initialize and setting Functions"
 
     Dim D3DDev As c3DGraphicEngine
+
+    ''' <summary>
+    ''' Defaults for what callers leave unset: a 10-unit scene box with equal aspect, five ticks
+    ''' per axis, and a camera looking at the origin from (30, -30, 30) with Z up.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        mOPClass = New cOperation
+        mXFixLength = 10
+        mYFixLength = 10
+        mZFixLength = 10
+        mAspectRatio = New Vector3(1, 1, 1)
+        mShowXAxisTick = True
+        mShowYAxisTick = True
+        mShowZAxisTick = True
+        mXTickNum = 5
+        mYTickNum = 5
+        mZTickNum = 5
+        mTickColor = Color.White
+        mHalfPlaneColor = Color.DimGray
+        mEyepos = New Vector3(30, -30, 30)
+        mUpvector = New Vector3(0, 0, 1)
+        mFOV = Math.PI / 4
+        mOnInteractiveSphereID = -1
+        mArraySize_X = -1
+        mArraySize_Y = -1
+    End Sub
 
     ''' <summary>
     ''' Engine settings are applied right after mInitialized is set. From then on, property setters
@@ -1196,6 +1226,26 @@ Public Class D3DGraphicChart
             D3DDev.Render()
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' The stage is a grey floor under the scaled data box, at the lowest Z of the scale. It is
+    ''' removed while ShowStage is off.
+    ''' </summary>
+    Private Sub DrawStage()
+        D3DDev.RemoveGeometry("Stage")
+        If Not mShowStage Then
+            Exit Sub
+        End If
+        Dim stage(5) As CustomVertex.PositionNormalColored
+        Dim corner() As Vector3 = {New Vector3(mScaleXmin, mScaleYmin, mScaleZmin), New Vector3(mScaleXmax, mScaleYmin, mScaleZmin), New Vector3(mScaleXmax, mScaleYmax, mScaleZmin), New Vector3(mScaleXmin, mScaleYmax, mScaleZmin)}
+        Dim order() As Integer = {0, 1, 2, 0, 2, 3}
+        For i As Integer = 0 To 5
+            stage(i).Position = Vector3.TransformCoordinate(corner(order(i)), mScalingMatrix)
+            stage(i).Normal = New Vector3(0, 0, 1)
+            stage(i).Color = Color.Gray.ToArgb
+        Next i
+        D3DDev.AddNewGeometry("Stage", PrimitiveType.TriangleList, 2, stage, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse)
     End Sub
 
     ''' <summary>
@@ -1324,6 +1374,7 @@ Public Class D3DGraphicChart
             D3DDev.ClearLine()
             D3DDev.RemoveLine("profile")
             DrawHalfPlane(RadiusMax, 36)
+            Draw3DArrow(mArrowList)
             DrawGlobalLine(mXTickNum, mYTickNum, RadiusMax, Color.White)
             SetView()
             D3DDev.Render()
@@ -1374,7 +1425,7 @@ Public Class D3DGraphicChart
             ' Line arrows remove their old line before adding, so the name is never added twice.
             If mArrowList(i).SolidOrLineStru Then
                 D3DDev.AddNewGeometry("Awl" & i.ToString, PrimitiveType.TriangleList, mArrowList(i).AwlPrimNum, mArrowList(i).AwlVerts, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse)
-                D3DDev.AddNewGeometry("AwlB" & i.ToString, PrimitiveType.TriangleList, mArrowList(i).AwlBPrimNum, mArrowList(i).AwlVerts, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse)
+                D3DDev.AddNewGeometry("AwlB" & i.ToString, PrimitiveType.TriangleList, mArrowList(i).AwlBPrimNum, mArrowList(i).AwlBVerts, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse)
                 D3DDev.AddNewGeometry("Log" & i.ToString, PrimitiveType.TriangleList, mArrowList(i).LogPrimNum, mArrowList(i).LogVerts, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse)
                 D3DDev.AddNewGeometry("LogB" & i.ToString, PrimitiveType.TriangleList, mArrowList(i).LogBPrimNum, mArrowList(i).LogBVerts, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse)
             Else
@@ -1752,12 +1803,12 @@ Public Class D3DGraphicChart
                 Interval = (HighestValue - LowestValue) / (cSteps - 2)
                 Dim Splitnum As Integer
                 ' Assigning to Integer rounds the quotient. Band i gets grey level i * Splitnum,
-                ' which must stay within 255 for the top band.
+                ' capped at 255 for the top bands.
                 Splitnum = 256 / (cSteps - 2)
                 For i As Integer = 1 To cSteps - 2
                     mColorbar(i) = New cColorBar
                     With mColorbar(i)
-                        .Colour = Color.FromArgb(i * Splitnum, i * Splitnum, i * Splitnum)
+                        .Colour = Color.FromArgb(Math.Min(i * Splitnum, 255), Math.Min(i * Splitnum, 255), Math.Min(i * Splitnum, 255))
                         .Lowvalue = LowestValue + (i - 1) * Interval
                         .Highvalue = LowestValue + i * Interval
                     End With
@@ -1909,6 +1960,7 @@ Public Class D3DGraphicChart
         Next i0
         ' Six vertices form three line primitives: X red, Y green, Z blue.
         D3DDev.AddNewGeometry("Axis", PrimitiveType.LineList, 3, axis, VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse, Color.Yellow)
+        DrawAxisTick()
 
         If mShowTitle = False Then
             Exit Sub
@@ -2080,7 +2132,7 @@ Public Class D3DGraphicChart
             matVerText.Diffuse = Color.AliceBlue
             For i = 0 To UBound(mThetaTick)
                 mVector = New Vector3(Radius * Math.Sin(mThetaTick(i) / 180 * Math.PI) * Math.Cos(ang1 / 180 * Math.PI), Radius * Math.Sin(mThetaTick(i) / 180 * Math.PI) * Math.Sin(ang1 / 180 * Math.PI), Radius * Math.Cos(mThetaTick(i) / 180 * Math.PI))
-                mText = Format(mThetaTick(i), "0.0")
+                mText = Strings.Format(mThetaTick(i), "0.0")
                 D3DDev.AddNew3DText("TTICK" & i, mText, 4, System.Drawing.FontStyle.Regular, New Vector3(1.0F, 0.0F, 0.0F), System.Math.PI / 2, mVector, matVerText)
             Next i
         End If
@@ -2119,7 +2171,7 @@ Public Class D3DGraphicChart
             For i = 0 To UBound(mPhiTick)
                 mVector = New Vector3(Radius * Math.Sin(ang1 / 180 * Math.PI) * Math.Cos(mPhiTick(i) / 180 * Math.PI), Radius * Math.Sin(ang1 / 180 * Math.PI) * Math.Sin(mPhiTick(i) / 180 * Math.PI), Radius * Math.Cos(ang1 / 180 * Math.PI))
                 mVector = Vector3.TransformCoordinate(mVector, mMatrix)
-                mText = Format(mPhiTick(i), "0.0")
+                mText = Strings.Format(mPhiTick(i), "0.0")
                 D3DDev.AddNew3DText("PTICK" & i, mText, 4, System.Drawing.FontStyle.Regular, New Vector3(0.0F, 0.0F, 1.0F), mPhiTick(i) * Math.PI / 180, mVector, matHoriText)
             Next i
         End If
@@ -2147,7 +2199,7 @@ Public Class D3DGraphicChart
             For tickn = 0 To UBound(mXtickArray)
                 tickpos = New Vector3(mXtickArray(tickn), mScaleYmin, mScaleZmin)
                 tickpos = Vector3.TransformCoordinate(tickpos, mScalingMatrix)
-                tickstring = Format(mXtickArray(tickn), "0.0000")
+                tickstring = Strings.Format(mXtickArray(tickn), "0.0000")
                 D3DDev.AddNew3DText("XTICK" & tickn, tickstring, 4, System.Drawing.FontStyle.Regular, New Vector3(0.0F, 0.0F, 1.0F), System.Math.PI / 2, tickpos + New Vector3(0.5, -3.0, 0.0), matVerText)
             Next tickn
 
@@ -2163,7 +2215,7 @@ Public Class D3DGraphicChart
             For tickn = 0 To UBound(mYtickArray)
                 tickpos = New Vector3(mScaleXmin, mYtickArray(tickn), mScaleZmin)
                 tickpos = Vector3.TransformCoordinate(tickpos, mScalingMatrix)
-                tickstring = Format(mYtickArray(tickn), "0.0000")
+                tickstring = Strings.Format(mYtickArray(tickn), "0.0000")
                 D3DDev.AddNew3DText("YTICK" & tickn, tickstring, 4, System.Drawing.FontStyle.Regular, New Vector3(0.0F, 0.0F, 1.0F), 0.0, tickpos + New Vector3(-3.0, -0.5, 0.0), matVerText)
             Next tickn
         End If
@@ -2182,7 +2234,7 @@ Public Class D3DGraphicChart
                 matVerText.Specular = DrawColor(mZtickArray(tickn))
                 tickpos = New Vector3(mScaleXmin, mScaleYmin, mZtickArray(tickn))
                 tickpos = Vector3.TransformCoordinate(tickpos, mScalingMatrix)
-                tickstring = Format(mZtickArray(tickn), "0.0000")
+                tickstring = Strings.Format(mZtickArray(tickn), "0.0000")
                 D3DDev.AddNew3DText("ZTICK" & tickn, tickstring, 4, System.Drawing.FontStyle.Regular, New Vector3(1.0F, 0.0F, 0.0F), System.Math.PI / 2, tickpos + New Vector3(-3.0, 0.0, 0.0), matVerText)
             Next tickn
         End If
@@ -2211,7 +2263,7 @@ Public Class D3DGraphicChart
         For i = 0 To System.Math.Abs(ScaleMI)
             initString = initString & "0"
         Next i
-        ScaleMiniWidth = Format((ScaleWidth / 10 ^ (ScaleMI)), initString)
+        ScaleMiniWidth = Strings.Format((ScaleWidth / 10 ^ (ScaleMI)), initString)
         ScaleTickWidth = ScaleMiniWidth * 10 ^ (ScaleMI)
         ' StartP * width lies one step above the multiple found by truncating MinValue / width
         ' toward zero.
@@ -2250,7 +2302,7 @@ Public Class D3DGraphicChart
 
 #Region "Mouse Operation"
     Private Sub D3DGraphicChart_MouseDown( _
-ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
         If Not mInitialized Then
             Exit Sub
@@ -2348,7 +2400,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     End Sub
 
     Private Sub D3DGraphicChart_MouseMove( _
-    ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If Not mInitialized Then
             Exit Sub
         End If
@@ -2497,7 +2549,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     End Sub
 
     Private Sub D3DGraphicChart_MouseUp( _
-    ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
 
         ' Ends any drag mode and raises the event, even when no drag was active.
         mMovingViewPoint = 0
@@ -2507,7 +2559,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         RaiseEvent MouseInteractionDone()
     End Sub
 
-    Private Sub D3DGraphicChart_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub D3DGraphicChart_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
         If Not mInitialized Then
             Exit Sub
         End If
@@ -2524,7 +2576,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         End If
     End Sub
 
-    Private Sub D3DGraphicChart_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub D3DGraphicChart_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
     End Sub
 
 #End Region
@@ -2558,7 +2610,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         ' geometry is rebuilt.
         If mCallbackEnabled Then
             mCallbackProc.Invoke()
-            MakeGeometryByData()
+            MakeIndexedGeometryByData()
         End If
     End Sub
 
@@ -2617,6 +2669,29 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         AnimatedChangeEyePosition(mEyepos, mScenter + CSng(distance) * New Vector3(1, 0, 0), 0)
     End Sub
 
+    ''' <summary>
+    ''' Moves the up vector from FromVec to ToVec over Steps in-between frames and a last one on
+    ''' ToVec, so Steps 0 jumps straight there.
+    ''' </summary>
+    Private Sub AnimatedChangeUpVector(ByVal FromVec As Vector3, ByVal ToVec As Vector3, ByVal Steps As Integer)
+        For i As Integer = 1 To Steps + 1
+            mUpvector = FromVec + CSng(i / (Steps + 1)) * (ToVec - FromVec)
+            SetView()
+            D3DDev.Render()
+        Next i
+    End Sub
+
+    ''' <summary>
+    ''' Same stepping as AnimatedChangeUpVector, for the eye position.
+    ''' </summary>
+    Private Sub AnimatedChangeEyePosition(ByVal FromVec As Vector3, ByVal ToVec As Vector3, ByVal Steps As Integer)
+        For i As Integer = 1 To Steps + 1
+            mEyepos = FromVec + CSng(i / (Steps + 1)) * (ToVec - FromVec)
+            SetView()
+            D3DDev.Render()
+        Next i
+    End Sub
+
 #End Region
 
 #Region "Callback Functions"
@@ -2664,7 +2739,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Return D3DDev.GetInteractiveSphere(Name)
     End Function
 
-    Public Function Intersect(ByVal rayOrigin As Vector3, ByVal rayDirection As Vector3, ByRef GeoName As String, ByRef IntersectionPos As Vector3, ByVal IntersectionNorm As Vector3) As Boolean
+    Public Function Intersect(ByVal rayOrigin As Vector3, ByVal rayDirection As Vector3, ByRef GeoName As String, ByRef IntersectionPos As Vector3, ByRef IntersectionNorm As Vector3) As Boolean
         If Not isInitialized Then
             Return False
         End If
@@ -2683,7 +2758,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     ''' ResetD3DEngine rebuilds the device, so the render states are read here first and written
     ''' back after the reset.
     ''' </summary>
-    Private Sub D3DGraphicChart_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub D3DGraphicChart_SizeChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         If Not mInitialized Then
             Exit Sub
         End If
@@ -2732,7 +2807,7 @@ ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         End If
     End Sub
 
-    Private Sub D3DGraphicChart_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub D3DGraphicChart_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         If Me.Visible = True Then
             ' Setting Size raises SizeChanged, which resets the engine once initialized.
             Me.Size = Me.ClientSize

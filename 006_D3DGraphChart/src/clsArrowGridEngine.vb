@@ -1,7 +1,7 @@
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
 Imports System.Drawing
-Imports D3DGraphicChart
+Imports D3DGraphChart.D3DGraphicChart
 
 ''' <summary>
 ''' Builds the shaft and cone-tip triangles of one arrow from its properties. The geometry changes
@@ -109,6 +109,28 @@ Public Class clsArrowPlotEngine
             mSolidOrLineStru = Value
         End Set
     End Property
+    ''' <summary>
+    ''' Arrow with an Nside-sided shaft (radius LogR, length LogL) and cone tip (radius AwlR,
+    ''' length AwlL), pointing along DirectionThetaDeg/DirectionPhiDeg with its base Distance out
+    ''' from the origin in that direction. The geometry is built at once.
+    ''' </summary>
+    Public Sub New(ByVal Nside As Integer, ByVal LogR As Double, ByVal LogL As Double, ByVal AwlR As Double, ByVal AwlL As Double, ByVal ArrowColor As System.Drawing.Color, ByVal Distance As Double, ByVal DirectionThetaDeg As Double, ByVal DirectionPhiDeg As Double, ByVal SolidOrLineStru As Boolean, ByVal ZeroAxis As PolarZeroAxis)
+        mNside = Nside
+        mLogR = LogR
+        mLogL = LogL
+        mAwlR = AwlR
+        mAwlL = AwlL
+        mArrowColor = ArrowColor
+        mDirectionThetaDeg = DirectionThetaDeg
+        mDirectionPhiDeg = DirectionPhiDeg
+        mSolidOrLineStru = SolidOrLineStru
+        mPolarZeroAxis = ZeroAxis
+        Dim t As Double = DirectionThetaDeg / 180 * Math.PI
+        Dim p As Double = DirectionPhiDeg / 180 * Math.PI
+        mOriginalPntShiftVector = New Vector3(Distance * Math.Sin(t) * Math.Cos(p), Distance * Math.Sin(t) * Math.Sin(p), Distance * Math.Cos(t))
+        ReCreateVerts()
+    End Sub
+
     ''' <summary>
     ''' The shaft is built first. Its pass reduces the direction angles that the cone pass then
     ''' uses, so both parts get the same rotation.

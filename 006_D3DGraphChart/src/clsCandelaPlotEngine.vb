@@ -130,7 +130,7 @@ Partial Public Class clsCandelaPlotEngine
         ' Every profile must have the same mSamplingPntCount as profile 0, or the fill loops run
         ' past the array.
         VertNum = 2 * mProfile(0).mSamplingPntCount
-        ReDim GetProfileLinestrip(0 To VertNum - 1)
+        Dim aStrip(0 To VertNum - 1) As Microsoft.DirectX.Direct3D.CustomVertex.PositionNormalColored
         iii = 0
         n = System.Drawing.Color.DarkCyan.ToArgb
         m = 0
@@ -172,17 +172,17 @@ Partial Public Class clsCandelaPlotEngine
         Next
 
         For j As Integer = 0 To mProfile(m).mSamplingPntCount - 1
-            GetProfileLinestrip(iii).Position = mProfile(m).mDataPntOnXYZ(j)
-            GetProfileLinestrip(iii).Normal = New Vector3(0, 0, 1)
-            GetProfileLinestrip(iii).Color = n
+            aStrip(iii).Position = mProfile(m).mDataPntOnXYZ(j)
+            aStrip(iii).Normal = New Vector3(0, 0, 1)
+            aStrip(iii).Color = n
             iii = iii + 1
         Next
         ' The opposite profile is added in reverse so the strip runs out along Phi and back along
         ' Phi + 180 as one continuous outline.
         For j As Integer = mProfile(m1).mSamplingPntCount - 1 To 0 Step -1
-            GetProfileLinestrip(iii).Position = mProfile(m1).mDataPntOnXYZ(j)
-            GetProfileLinestrip(iii).Normal = New Vector3(0, 0, 1)
-            GetProfileLinestrip(iii).Color = n
+            aStrip(iii).Position = mProfile(m1).mDataPntOnXYZ(j)
+            aStrip(iii).Normal = New Vector3(0, 0, 1)
+            aStrip(iii).Color = n
             iii = iii + 1
         Next
         ' Rotating about Z by 90, 180 or 270 degrees moves the zero angle from +X onto the chosen
@@ -197,11 +197,11 @@ Partial Public Class clsCandelaPlotEngine
                 Case D3DGraphicChart.PolarZeroAxis.NegativeYAxis
                     aRotate = Matrix.RotationZ(3 * Math.PI / 2)
             End Select
-            For i As Integer = 0 To UBound(GetProfileLinestrip)
-                GetProfileLinestrip(i).Position = Vector3.TransformCoordinate(GetProfileLinestrip(i).Position, aRotate)
+            For i As Integer = 0 To UBound(aStrip)
+                aStrip(i).Position = Vector3.TransformCoordinate(aStrip(i).Position, aRotate)
             Next
         End If
-
+        Return aStrip
     End Function
     ''' <summary>
     ''' This uses the same selection and rotation as GetProfileLinestrip but returns positions only.
@@ -217,7 +217,7 @@ Partial Public Class clsCandelaPlotEngine
         Dim iii As Integer
 
         VertNum = 2 * mProfile(0).mSamplingPntCount
-        ReDim GetProfileLinestripVector(0 To VertNum - 1)
+        Dim aStrip(0 To VertNum - 1) As Vector3
         iii = 0
         n = System.Drawing.Color.DarkCyan.ToArgb
         m = 0
@@ -252,11 +252,11 @@ Partial Public Class clsCandelaPlotEngine
         Next
 
         For j As Integer = 0 To mProfile(m).mSamplingPntCount - 1
-            GetProfileLinestripVector(iii) = mProfile(m).mDataPntOnXYZ(j)
+            aStrip(iii) = mProfile(m).mDataPntOnXYZ(j)
             iii = iii + 1
         Next
         For j As Integer = mProfile(m1).mSamplingPntCount - 1 To 0 Step -1
-            GetProfileLinestripVector(iii) = mProfile(m1).mDataPntOnXYZ(j)
+            aStrip(iii) = mProfile(m1).mDataPntOnXYZ(j)
             iii = iii + 1
         Next
         If mPolarZeroAxis <> D3DGraphicChart.PolarZeroAxis.PositiveXAxis Then
@@ -269,10 +269,10 @@ Partial Public Class clsCandelaPlotEngine
                 Case D3DGraphicChart.PolarZeroAxis.NegativeYAxis
                     aRotate = Matrix.RotationZ(3 * Math.PI / 2)
             End Select
-            For i As Integer = 0 To UBound(GetProfileLinestripVector)
-                GetProfileLinestripVector(i) = Vector3.TransformCoordinate(GetProfileLinestripVector(i), aRotate)
+            For i As Integer = 0 To UBound(aStrip)
+                aStrip(i) = Vector3.TransformCoordinate(aStrip(i), aRotate)
             Next
         End If
-
+        Return aStrip
     End Function
 End Class

@@ -63,6 +63,7 @@ Public Class cls_Curve
         Square_Solid
         Diamond_Solid
         Triangle_Solid
+        DownTriangle
     End Enum
     Public Property LineStyle() As DashStyle
         Get
@@ -200,7 +201,7 @@ Public Class cls_Curve
             mData_X(intCnt0) = Data_X(intCnt0)
             mData_Y(intCnt0) = Data_Y(intCnt0)
         Next
-        mDataNum = UBound(Data_X)
+        mDataNum = UBound(Data_X) + 1
     End Sub
 
     ''' <summary>
@@ -250,6 +251,8 @@ Public Class cls_Curve
         newCls_Curve.MarkColor = MarkColor
         newCls_Curve.MarkSize = MarkSize
         newCls_Curve.MarkType = MarkType
+        newCls_Curve.MarkWidth = MarkWidth
+        newCls_Curve.Spline_Check = Spline_Check
         Return newCls_Curve
     End Function
 

@@ -19,7 +19,7 @@ Public Class ctrl2DCS
     'PB Coordinate
     Private mPBO As Point
     Private mPBU As Point
-    Private mCirSize As Integer
+    Private mCirSize As Integer = 5
     Private mMapW As Integer
     Private mMapH As Integer
     Private mOffset As Point
@@ -205,13 +205,13 @@ Public Class ctrl2DCS
 
 #Region "Show and Resize Control"
 
-    Private Sub ctrl2DCS_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ctrl2DCS_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         pbMap.Location = New Point(0, 0)
         pbMap.Width = Me.ClientSize.Width
         pbMap.Height = Me.ClientSize.Height
 
     End Sub
-    Private Sub ctrl2DCS_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ctrl2DCS_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Resize
         pbMap.Width = Me.Width
         pbMap.Height = Me.Height
 
@@ -363,9 +363,11 @@ Public Class ctrl2DCS
     End Sub
 
     Private Sub pbMap_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pbMap.Paint
-        UpdateDrawingParameters()
         Dim g As Graphics = e.Graphics
         g.Clear(Color.Black)
+        ' Nothing to map while a range is empty (the defaults, or between two range setters).
+        If mWidth = 0 OrElse mHeight = 0 Then Exit Sub
+        UpdateDrawingParameters()
         Dim p As New Pen(Color.Gray)
 
         ' DrawRectangle covers one pixel more than the size, hence the -1.

@@ -106,7 +106,7 @@ Public Class InteractiveAngularSelector
                     Else
                         ReDim Preserve mAngle(mAngle.Length - 2)
                     End If
-                    mSelectedID -= 1
+                    If i <= mSelectedID Then mSelectedID -= 1
                     DrawCompass()
                     Me.Refresh()
 
@@ -197,5 +197,35 @@ Public Class InteractiveAngularSelector
         Next i
         Return -1
     End Function
+
+    ''' <summary>
+    ''' Renders the compass into mBG: one line per angle from the centre, 0 degrees up and angles
+    ''' counter-clockwise (the convention IsMouseOnLine tests), the selected line highlighted.
+    ''' </summary>
+    Private Sub DrawCompass()
+        If Me.Width <= 0 OrElse Me.Height <= 0 Then Exit Sub
+        mOrigin = New Point(Me.Width \ 2, Me.Height \ 2)
+        mCompassRadius = Math.Max(Math.Min(Me.Width, Me.Height) \ 2 - 10, 1)
+        mBG = New Bitmap(Me.Width, Me.Height)
+        Dim g As Graphics = Graphics.FromImage(mBG)
+        g.Clear(mBackColor)
+        g.DrawEllipse(Pens.DimGray, mOrigin.X - mCompassRadius, mOrigin.Y - mCompassRadius, 2 * mCompassRadius, 2 * mCompassRadius)
+        For i As Integer = 0 To mAngle.Length - 1
+            If i <> mSelectedID Then DrawAngleLine(g, i, Pens.Green)
+        Next
+        If mSelectedID >= 0 AndAlso mSelectedID < mAngle.Length Then DrawAngleLine(g, mSelectedID, New Pen(Color.Red, 2))
+        g.Dispose()
+    End Sub
+
+    Private Sub DrawAngleLine(ByVal g As Graphics, ByVal ID As Integer, ByVal p As Pen)
+        Dim ang As Double = mAngle(ID) * Math.PI / 180
+        g.DrawLine(p, mOrigin.X, mOrigin.Y, CSng(mOrigin.X - mCompassRadius * Math.Sin(ang)), CSng(mOrigin.Y - mCompassRadius * Math.Cos(ang)))
+    End Sub
+
+    Private Sub ctrlAngSelector_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        If mBG Is Nothing Then Exit Sub
+        e.Graphics.DrawImage(mBG, 0, 0)
+        If mMouseOnID >= 0 AndAlso mMouseOnID < mAngle.Length Then DrawAngleLine(e.Graphics, mMouseOnID, Pens.Yellow)
+    End Sub
 
 End Class

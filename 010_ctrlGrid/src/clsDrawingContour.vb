@@ -79,10 +79,11 @@ Public Class clsDrawingContour
         If mLocked Then Exit Sub
         mAborted = False
         mLocked = True
+        Dim bmd As BitmapData = Nothing
         Try
             Dim bmp_rect As New Rectangle(0, 0, mBitMap.Width, mBitMap.Height)
 
-            Dim bmd As BitmapData = mBitMap.LockBits(bmp_rect, _
+            bmd = mBitMap.LockBits(bmp_rect, _
             ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb)
 
             ' Get the address of the first line.
@@ -108,9 +109,9 @@ Public Class clsDrawingContour
                     ' Four bytes per pixel, stored in memory as B, G, R, A. With w = 3, h = 2 and
                     ' a stride of 400, p = 812.
                     p = w * 4 + h * bmd.Stride
-                    ' Maps the pixel onto the grid's index range. With 50 columns and a
-                    ' 200-pixel-wide bitmap, w = 100 gives 25.
-                    kernel = PixelValue(w * (UBound(mZvalue, 1) + 1) / mBitMap.Width, h * (UBound(mZvalue, 2) + 1) / mBitMap.Height, mXAxis, mYAxis)
+                    ' Maps the pixel onto the axis range. With an axis from 0 to 50 and a
+                    ' 200-pixel-wide bitmap, w = 100 gives 25.125 (the pixel's centre).
+                    kernel = PixelValue(AxisPos(mXAxis, w, mBitMap.Width), AxisPos(mYAxis, h, mBitMap.Height), mXAxis, mYAxis)
                     Col = PixelColor(kernel)
                     byteArray(p) = Col.B
                     byteArray(p + 1) = Col.G
@@ -125,10 +126,13 @@ Public Class clsDrawingContour
 
             ' Unlock the bits.
             mBitMap.UnlockBits(bmd)
+            bmd = Nothing
             mLocked = False
         Catch ex As Exception
-            ' Any exception is reported through JobAborted.
+            ' Any exception is reported through JobAborted, and the bitmap is released.
             mAborted = True
+            If bmd IsNot Nothing Then mBitMap.UnlockBits(bmd)
+            mLocked = False
         End Try
         If mAborted Then
             RaiseEvent JobAborted()
@@ -145,7 +149,7 @@ Public Class clsDrawingContour
         Dim ZV(mBitMap.Width - 1, mBitMap.Height - 1) As Double
         For j = 0 To UBound(ZV, 1)
             For i = 0 To UBound(ZV, 2)
-                ZV(j, i) = PixelValue(j * (UBound(mZvalue, 1) + 1) / mBitMap.Width, i * (UBound(mZvalue, 2) + 1) / mBitMap.Height, mXAxis, mYAxis)
+                ZV(j, i) = PixelValue(AxisPos(mXAxis, j, mBitMap.Width), AxisPos(mYAxis, i, mBitMap.Height), mXAxis, mYAxis)
             Next
         Next
 
@@ -175,9 +179,9 @@ Public Class clsDrawingContour
                     Exit For
                 End If
                 a = LevelID(ZV(w, h))
-                ' A pixel is skipped only when its level passes both tests in this line; other
+                ' Pixels below the first level or at and above the top level are skipped; other
                 ' pixels go on to the neighbour checks.
-                If a < 0 AndAlso a >= UBound(mContourInterval) Then
+                If a < 0 OrElse a >= UBound(mContourInterval) Then
                     Continue For
                 End If
                 b = LevelID(ZV(w + 1, h))
@@ -329,16 +333,25 @@ Public Class clsDrawingContour
             End If
         End If
         ' Colour step per band. With 6 levels (5 bands), 512/5 rounds to 102. Band 0 is pure blue,
-        ' and band 4 gives red 153 and green 102.
+        ' and band 4 gives red 153 and green 102. Components are kept within 0..255, since the
+        ' rounded step can overshoot (3 levels give a step of 256).
         Dim delta As Integer = 512 / (UBound(mContourInterval))
         Dim c As Color
         If nId <= UBound(mContourInterval) / 2 Then
             ' The alpha set here is unused, because the draw loops always write 255.
-            c = Color.FromArgb(0, 0, nId * delta, 255 - nId * delta)
+            c = Color.FromArgb(0, 0, Math.Min(255, nId * delta), Math.Max(0, 255 - nId * delta))
         Else
-            c = Color.FromArgb(0, (nId - UBound(mContourInterval) / 2) * delta, 255 - (nId - UBound(mContourInterval) / 2) * delta, 0)
+            c = Color.FromArgb(0, Math.Min(255, CInt((nId - UBound(mContourInterval) / 2) * delta)), Math.Max(0, CInt(255 - (nId - UBound(mContourInterval) / 2) * delta)), 0)
         End If
         Return c
+    End Function
+
+    ''' <summary>
+    ''' The axis value at the centre of pixel i of n, the bitmap spanning the axis from its first
+    ''' to its last value.
+    ''' </summary>
+    Private Function AxisPos(ByVal axis() As Double, ByVal i As Integer, ByVal n As Integer) As Double
+        Return axis(0) + (i + 0.5) * (axis(UBound(axis)) - axis(0)) / n
     End Function
 
     ''' <summary>

@@ -75,7 +75,7 @@ Public Class clsParser
     Dim s() As String = Nothing
     Dim varidx As Integer = 0
 
-    mexp = exp : mexpidx = 0
+    mexp = Replace(exp, ",", " ") : mexpidx = 0
     GetToken()
     Do While mtoken <> EOE
       If mtokentype = TokenTypes.Variable Then
@@ -348,7 +348,7 @@ Public Class clsParser
         Try
           ' A number written with a decimal comma arrives as one token, since commas are not
           ' delimiters. Trailing letters, as in "12a", fail here as a syntax error.
-          result = Double.Parse(Replace(mtoken, ",", "."))
+          result = Double.Parse(Replace(mtoken, ",", "."), Globalization.CultureInfo.InvariantCulture)
         Catch ex As Exception
           Throw New Exception("Syntax Error")
         End Try
@@ -413,10 +413,9 @@ Public Class clsParser
     If TypeOf varvalue Is String Then
       v.ValueType = VariableTypes.vString
     Else
-      Dim ivalue As Integer
-      ' Values outside Integer range make CInt throw OverflowException. CInt rounds, so 2.5
-      ' becomes 2 and is tagged vDouble; 4.0 is tagged vInteger but Value keeps the Double.
-      ivalue = CInt(varvalue)
+      Dim ivalue As Double
+      ' Whole values such as 4.0 are tagged vInteger, but Value keeps the Double.
+      ivalue = Math.Round(varvalue)
       If (ivalue - varvalue = 0) Then
         v.ValueType = VariableTypes.vInteger
       Else

@@ -53,6 +53,15 @@ Public Class clsBSDFDistribute
     Private mAziNum As Integer
 
     ''' <summary>
+    ''' IncAngle and AziAngle (degrees) give the incident direction; its mirror direction projected
+    ''' onto the surface plane is the reference of every beta/azimuth conversion.
+    ''' </summary>
+    Public Sub New(ByVal Name As String, ByVal IncAngle As Double, ByVal AziAngle As Double)
+        mName = Name
+        mSpecularDirection = New struVector(Math.Sin(DegToRad(IncAngle)) * Math.Cos(DegToRad(AziAngle)), Math.Sin(DegToRad(IncAngle)) * Math.Sin(DegToRad(AziAngle)), 0)
+    End Sub
+
+    ''' <summary>
     ''' Inserts the same number of evenly spaced points between each neighbouring pair of samples
     ''' until the count reaches the larger of ThetaNum and 91 (or the axis length if that is
     ''' longer). Phi works the same way with 181. For example, 10 theta samples need 9 inserts each,

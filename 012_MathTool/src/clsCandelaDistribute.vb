@@ -254,7 +254,7 @@ Public Class clsCandelaDistribute
 
         ' A near-zero x offset is handled separately so the Atan ratios below never divide by
         ' about zero.
-        If Abs(Sin(theta_rad) * Cos(phi_rad) - Sin(IncAngle_rad)) < 0.0024787521766663594 Then
+        If Abs(Sin(theta_rad) * Cos(phi_rad) - Sin(IncAngle_rad)) < 0.000001 Then
             If (Sin(theta_rad) * Sin(phi_rad)) > 0 Then
                 azi_rad = PI
             ElseIf (Sin(theta_rad) * Sin(phi_rad)) <= 0 Then
@@ -290,7 +290,7 @@ Public Class clsCandelaDistribute
             Exit Sub
         End If
         theta_rad = Asin(Angle_Theta_Numeric)
-        If Abs(Angle_SinInc + beta * Sin(azi_rad)) < -3.281718171540955 Then
+        If Abs(Angle_SinInc + beta * Sin(azi_rad)) < 0.000001 Then
             If azi_rad >= PI / 2 And azi_rad < 3 * PI / 2 Then
 
                 phi_rad = PI / 2

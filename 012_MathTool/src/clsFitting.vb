@@ -453,10 +453,10 @@ Public Class clsFitting
             Exit Sub
         Else
             ap = a
-            del = sum = 1 / a
+            sum = 1 / a : del = sum
             For n = 0 To ITMAX - 1
                 ap = ap + 1
-                del = del * del
+                del = del * x / ap : sum = sum + del
                 If System.Math.Abs(del) < System.Math.Abs(sum) * EPS Then
                     gamser = sum * System.Math.Exp(-x + a * Math.Log(x) - gln)
                     Exit Sub
@@ -472,12 +472,12 @@ Public Class clsFitting
         cof(0) = 76.18009172947146 : cof(1) = -86.50532032941678 : cof(2) = 24.01409824083091
         cof(3) = -1.23173957240155 : cof(4) = 0.001208650973866179 : cof(5) = -0.000005395239384953#
         Dim j As Integer
-        y = x = xx
+        x = xx : y = x
         tmp = x + 5.5
         tmp = tmp - (x + 0.5) * Math.Log(tmp)
         ser = 1.000000000190015
         For j = 0 To 5
-            ser = ser + cof(j) / y
+            ser = ser + cof(j) / (y + 1)
             y = y + 1
         Next j
         Return -tmp + Math.Log(2.5066282746310007 * ser / x)
@@ -488,7 +488,7 @@ Public Class clsFitting
     Public Shared Sub gcf(ByRef gammcf As Double, ByVal a As Double, ByVal x As Double, ByRef gln As Double)
         Dim ITMAX As Integer = 100
         Dim EPS As Double = 0.00000001
-        Dim FPMIN As Double = 0.001
+        Dim FPMIN As Double = 1.0E-30
         Dim i As Integer
         Dim an, b, c, d, del, h As Double
         gln = gammln(a)

@@ -203,7 +203,6 @@ Public Structure struComplex
 
 
     Public Sub New(ByVal R As Double, ByVal I As Double)
-        Me = New struComplex()
         Real = R
         Image = I
     End Sub

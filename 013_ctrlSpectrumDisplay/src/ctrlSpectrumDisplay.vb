@@ -1,4 +1,11 @@
 Public Class ctrlSpectrumDisplay
+    Public Enum SpectrumType
+        Table
+        Rect
+        Gaussian
+        Solar
+    End Enum
+
     Dim mData As PointF() 'The input spectral data: how much energy corresponds to each wavelength (in um)
     Dim mMinWV, mMaxWV As Double 'the wavelength range we are working with
     Dim mMinInt, mMaxInt As Double 'the intensity range we are working with
@@ -324,12 +331,33 @@ Public Class ctrlSpectrumDisplay
         Return New Point(XPos, YPos)
     End Function
 
-    Private Sub ctrlSpectrumDisplay_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub ctrlSpectrumDisplay_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         If mBG Is Nothing Then Exit Sub
         e.Graphics.DrawImage(mBG, New Point(0, 0))
     End Sub
 
-    Private Sub ctrlSpectrumDisplay_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ctrlSpectrumDisplay_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         DrawSpectrum()
     End Sub
+
+    ''' <summary>
+    ''' The plot area leaves room on the left and at the bottom for the labels; the ranges start at
+    ''' the 0.3-0.85 um of AdjustPlotRange and at the 0-1 intensity of the fixed labels.
+    ''' </summary>
+    Public Sub New()
+        mDrawPort = New RectangleF(0.15, 0.05, 0.78, 0.8)
+        mMinWV = 0.3 : mMaxWV = 0.85
+        mMinInt = 0 : mMaxInt = 1
+        mBackColor = Color.Black
+        InitializeComponent()
+    End Sub
+
+    Private Function SortData(ByVal data() As PointF) As PointF()
+        Dim keys(UBound(data)) As Single
+        For i = 0 To UBound(data)
+            keys(i) = data(i).X
+        Next
+        Array.Sort(keys, data)
+        Return data
+    End Function
 End Class

@@ -1,6 +1,6 @@
 Imports System.Math
 
-Public Structure Profile
+<Serializable()> Public Structure Profile
     Public X As Double
     Public Y As Double
     Public View As ViewModes

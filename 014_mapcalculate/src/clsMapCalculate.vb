@@ -453,7 +453,7 @@ Imports System.Windows.Forms
                 rect.Location = point
                 rect.Width = pts(1).X - pts(0).X
                 rect.Height = pts(3).Y - pts(1).Y
-                CalculateIrradianceMapData(rect)
+                CalculateIrradianceMapData(pts)
             Case MapTypes.TrueColor
                 CalculateTrueColorMapData(pts)
             Case MapTypes.CIExy
@@ -950,7 +950,7 @@ Imports System.Windows.Forms
                 varPosY = Split(s, ":")
                 mTotalRays = CInt(varPosY(1))
             ElseIf InStr(LCase(s), "min") > 0 And InStr(LCase(s), "max") > 0 Then
-                Replace(s, "?", " ")
+                s = Replace(s, "?", " ")
                 varPosY = Split(s, " ")
                 ' Releases numbered 700 and above put minimum, maximum and average in words 2, 4
                 ' and 6. Older ones put minimum and maximum in words 3 and 6. Only the newer
@@ -1261,16 +1261,16 @@ Imports System.Windows.Forms
                 Next i
             Case ViewModes.Vertical
                 Dim StartPntIndex As Int32 = 0
-                ' Ratio 0 maps to the bottom row. For example, ratio 0.2 with GridSize 10 gives
-                ' row 8.
-                Dim tmpStart As Int32 = Fix((1 - OneProfile.ratioXY(0)) * GridSize)
+                ' Ratio 0 maps to the bottom row: position i along the profile is row GridSize - 1
+                ' - i. For example, ratio 0.2 with GridSize 10 gives row 7.
+                Dim tmpStart As Int32 = Fix(OneProfile.ratioXY(0) * GridSize)
                 Dim i, j As Int32
-                For i = tmpStart To Fix((1 - OneProfile.ratioXY(UBound(OneProfile.ratioXY))) * GridSize)
+                For i = tmpStart To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
                     For j = StartPntIndex To UBound(OneProfile.ratioXY) - 1
-                        If ((OneProfile.ratioXY(j) <= i) AndAlso (i < OneProfile.ratioXY(j + 1))) Then
+                        If ((OneProfile.ratioXY(j) * GridSize <= i) AndAlso (i < OneProfile.ratioXY(j + 1) * GridSize)) Then
                             StartPntIndex = j
                             val1 = LinePoint(OneProfile.ratioXY(j) * GridSize, OneProfile.ratioXY(j + 1) * GridSize, OneProfile.mZ(j), OneProfile.mZ(j + 1), i)
-                            errValue += (val1 * ratio - dataMatrix(ix, i)) ^ 2
+                            errValue += (val1 * ratio - dataMatrix(ix, GridSize - 1 - i)) ^ 2
                             Exit For
                         End If
                     Next j
@@ -1311,16 +1311,16 @@ Imports System.Windows.Forms
                 Dim tmpZval As Double
                 Select Case OneProfile.View
                     Case ViewModes.Horizontal
-                        For i = Fix(OneProfile.ratioXY(0) * GridSize) To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
-                            tmpZval = dataMatrix(Fix(OneProfile.ratioXY(i) * GridSize), jy)
+                        For i = Fix(OneProfile.ratioXY(0) * GridSize) To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            tmpZval = dataMatrix(i, jy)
                             tmpMax = Math.Max(tmpMax, tmpZval)
                         Next i
                         For j = 0 To UBound(OneProfile.ratioXY)
                             tmpProfileMax = Math.Max(tmpProfileMax, OneProfile.mZ(j))
                         Next j
                     Case ViewModes.Vertical
-                        For k = Fix(OneProfile.ratioXY(0) * GridSize) To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
-                            tmpZval = dataMatrix(ix, Fix((1 - OneProfile.ratioXY(k)) * GridSize))
+                        For k = Fix(OneProfile.ratioXY(0) * GridSize) To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            tmpZval = dataMatrix(ix, GridSize - 1 - k)
                             tmpMax = Math.Max(tmpMax, tmpZval)
                         Next k
                         For l = 0 To UBound(OneProfile.ratioXY)
@@ -1337,16 +1337,16 @@ Imports System.Windows.Forms
                 Dim tmpZval As Double
                 Select Case OneProfile.View
                     Case ViewModes.Horizontal
-                        For i = Fix(OneProfile.ratioXY(0) * GridSize) To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
-                            tmpZval = dataMatrix(Fix(OneProfile.ratioXY(i) * GridSize), jy)
+                        For i = Fix(OneProfile.ratioXY(0) * GridSize) To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            tmpZval = dataMatrix(i, jy)
                             tmpMin = Math.Min(tmpMin, tmpZval)
                         Next i
                         For j = 0 To UBound(OneProfile.ratioXY)
                             tmpProfileMin = Math.Min(tmpProfileMin, OneProfile.mZ(j))
                         Next j
                     Case ViewModes.Vertical
-                        For k = Fix(OneProfile.ratioXY(0) * GridSize) To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
-                            tmpZval = dataMatrix(ix, Fix((1 - OneProfile.ratioXY(k)) * GridSize))
+                        For k = Fix(OneProfile.ratioXY(0) * GridSize) To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            tmpZval = dataMatrix(ix, GridSize - 1 - k)
                             tmpMin = Math.Min(tmpMin, tmpZval)
                         Next k
                         For l = 0 To UBound(OneProfile.ratioXY)
@@ -1362,22 +1362,22 @@ Imports System.Windows.Forms
                 Dim i, j, k, l As Int32
                 Select Case OneProfile.View
                     Case ViewModes.Horizontal
-                        For i = Fix(OneProfile.ratioXY(0) * GridSize) To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
-                            tmpCentral += dataMatrix(Fix(OneProfile.ratioXY(i) * GridSize), jy)
+                        For i = Fix(OneProfile.ratioXY(0) * GridSize) To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            tmpCentral += dataMatrix(i, jy)
                         Next i
                         For j = 0 To UBound(OneProfile.ratioXY)
                             tmpProfileCentral += OneProfile.mZ(j)
                         Next j
                     Case ViewModes.Vertical
-                        For k = Fix(OneProfile.ratioXY(0) * GridSize) To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
-                            tmpCentral += dataMatrix(ix, Fix((1 - OneProfile.ratioXY(k)) * GridSize))
+                        For k = Fix(OneProfile.ratioXY(0) * GridSize) To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            tmpCentral += dataMatrix(ix, GridSize - 1 - k)
                         Next k
                         For l = 0 To UBound(OneProfile.ratioXY)
                             tmpProfileCentral += OneProfile.mZ(l)
                         Next l
                 End Select
-                tmpProfileCentral /= Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize) - Fix(OneProfile.ratioXY(0) * GridSize) + 1
-                tmpCentral /= OneProfile.ratioXY.Length
+                tmpCentral /= Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1) - Fix(OneProfile.ratioXY(0) * GridSize) + 1
+                tmpProfileCentral /= OneProfile.ratioXY.Length
                 ' Scales the profile by the ratio of the two averages.
                 ErrValue = ErrValueOne(OneProfile, tmpCentral / tmpProfileCentral)
 
@@ -1395,7 +1395,7 @@ Imports System.Windows.Forms
                     Case ViewModes.Horizontal
                         FirstZval = OneProfile.mZ(0)
                         FirstIrrData = dataMatrix(Fix(OneProfile.ratioXY(0) * GridSize), jy)
-                        For i = Fix((OneProfile.ratioXY(0) - 0.000000001) * GridSize) + 1 To Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize)
+                        For i = Fix((OneProfile.ratioXY(0) - 0.000000001) * GridSize) + 1 To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
                             SecondIrrData = dataMatrix(i, jy)
                             ' Trapezoid rule over neighbouring cells, one cell width per step.
                             tmpArea += (FirstIrrData + SecondIrrData) * dx / 2.0#
@@ -1409,9 +1409,9 @@ Imports System.Windows.Forms
                         ErrValue = ErrValueOne(OneProfile, tmpArea / tmpProfileArea)
                     Case ViewModes.Vertical
                         FirstZval = OneProfile.mZ(0)
-                        FirstIrrData = dataMatrix(ix, Fix((1 - OneProfile.ratioXY(0)) * GridSize))
-                        For k = Fix((1 - OneProfile.ratioXY(0)) * GridSize) + 1 To Fix((1 - OneProfile.ratioXY(UBound(OneProfile.ratioXY))) * GridSize)
-                            SecondIrrData = dataMatrix(ix, k)
+                        FirstIrrData = dataMatrix(ix, GridSize - 1 - Fix(OneProfile.ratioXY(0) * GridSize))
+                        For k = Fix((OneProfile.ratioXY(0) - 0.000000001) * GridSize) + 1 To Math.Min(Fix(OneProfile.ratioXY(UBound(OneProfile.ratioXY)) * GridSize), GridSize - 1)
+                            SecondIrrData = dataMatrix(ix, GridSize - 1 - k)
                             ' Trapezoid rule over neighbouring cells, one cell height per step.
                             tmpArea += (FirstIrrData + SecondIrrData) * dy / 2.0#
                             FirstIrrData = SecondIrrData

@@ -142,7 +142,6 @@ Module Module1
                                 Return DataFormats.Rectangular_IsoCandela
                             End If
                         End If
-                        fReader.Close()
                     End If
                 Catch ex As Exception
                 End Try

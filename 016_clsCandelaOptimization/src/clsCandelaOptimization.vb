@@ -319,6 +319,7 @@ Public Class clsCandelaOptimization
                               value, theta, phi, Num_Theta, Num_Phi)
         ' The grid used here is local. The stored mGenData tables and their sample counts are not
         ' touched.
+        CloseThePhiTurn(phi, value)
         mGenData_IntVal_Origin = IgrtRadIntensity(theta, phi, value)
     End Sub
 
@@ -328,7 +329,19 @@ Public Class clsCandelaOptimization
         Dim value(,) As Double = Nothing
         GenerateThetaPhiTable(DataFormats.Polar_CandelaDistribution, mTargetDataZ, mTargetDataX, mTargetDataY, _
                               value, theta, phi, Num_Theta, Num_Phi)
+        CloseThePhiTurn(phi, value)
         mGenData_IntVal_Target = IgrtRadIntensity(theta, phi, value)
+    End Sub
+
+    ''' <summary>
+    ''' A full table's phi grid stops one step short of 360. Its phi 0 column is repeated at 360 so
+    ''' the integral covers the whole turn; two-slice tables are left as they are.
+    ''' </summary>
+    Private Sub CloseThePhiTurn(ByRef phi() As Double, ByRef value(,) As Double)
+        If UBound(phi) <= 1 Then Exit Sub
+        value = ArrayExtend(value)
+        ReDim Preserve phi(UBound(phi) + 1)
+        phi(UBound(phi)) = 360
     End Sub
 
     ' Sub 3. compute integral value of two slices

@@ -289,8 +289,8 @@ Public MustInherit Class clsBaseCoordinateInfo
         Dim minPb As Point
         Dim maxpb As Point
         ' Forbids the region on one side of the screen column where data X is 0, over the full
-        ' height. -1 forbids the right side and 1 the left; 0 or any other value gives an empty
-        ' rectangle.
+        ' height. -1 forbids the right side and 1 the left; 2 forbids the rows below data Y = 0
+        ' (the lower half of a polar chart); 0 or any other value gives an empty rectangle.
         Select Case AllowedArea
             Case 0
                 Return New Rectangle(0, 0, 0, 0)
@@ -300,6 +300,9 @@ Public MustInherit Class clsBaseCoordinateInfo
             Case 1
                 maxpb = Me.ConvertXYToPBPos(pic, New PointF(0, 0))
                 Return New Rectangle(0, 0, maxpb.X, pic.ClientSize.Height)
+            Case 2
+                minPb = Me.ConvertXYToPBPos(pic, New PointF(0, 0))
+                Return New Rectangle(0, minPb.Y, pic.ClientSize.Width, pic.ClientSize.Height - minPb.Y)
         End Select
     End Function
 

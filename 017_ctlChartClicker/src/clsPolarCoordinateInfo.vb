@@ -217,7 +217,7 @@ Public Class clsPolarCoordinateInfo
         End If
         TmpImgAR = (TargetPic.Width / TargetPic.Height)
 
-        If Double.IsNegativeInfinity(imgPnt.X) = True Or Double.IsNegativeInfinity(imgPnt.X) = True Then
+        If Double.IsNegativeInfinity(imgPnt.X) = True Or Double.IsNegativeInfinity(imgPnt.Y) = True Then
             Return New Point(0, 0)
         End If
 
@@ -594,24 +594,24 @@ Public Class clsPolarCoordinateInfo
 
         Dim gp As PointF
         gp = mRefPnt0
-        ' Comparisons are strict, so if two axes tie for closest no branch runs and the origin is
-        ' returned.
-        If TmpDiffX1 < TmpDiffY1 And TmpDiffX1 < TmpDiffX2 And TmpDiffX1 < TmpDiffY2 Then
+        ' When two axes tie for closest (an angle midway between them), the first branch that
+        ' matches takes it; each branch turns from its own axis, so either gives the same point.
+        If TmpDiffX1 <= TmpDiffY1 And TmpDiffX1 <= TmpDiffX2 And TmpDiffX1 <= TmpDiffY2 Then
             TmpRad = TmpSign * (TmpDeg1x - DataPnt.X) / TmpInterpolationPercentage * Math.PI / 180
             'add x value. up right
             gp.X = mRefPnt0.X + L * Math.Cos(TmpRad)
             gp.Y = mRefPnt0.Y - L * Math.Sin(TmpRad)
-        ElseIf TmpDiffX2 < TmpDiffY1 And TmpDiffX2 < TmpDiffX1 And TmpDiffX2 < TmpDiffY2 Then
+        ElseIf TmpDiffX2 <= TmpDiffY1 And TmpDiffX2 <= TmpDiffX1 And TmpDiffX2 <= TmpDiffY2 Then
             TmpRad = TmpSign * (TmpDeg2x - DataPnt.X) / TmpInterpolationPercentage * Math.PI / 180
             'minus x value. down left
             gp.X = mRefPnt0.X - L * Math.Cos(TmpRad)
             gp.Y = mRefPnt0.Y + L * Math.Sin(TmpRad)
-        ElseIf TmpDiffY1 < TmpDiffX1 And TmpDiffY1 < TmpDiffX2 And TmpDiffY1 < TmpDiffY2 Then
+        ElseIf TmpDiffY1 <= TmpDiffX1 And TmpDiffY1 <= TmpDiffX2 And TmpDiffY1 <= TmpDiffY2 Then
             TmpRad = TmpSign * (TmpDeg1y - DataPnt.X) / TmpInterpolationPercentage * Math.PI / 180
             'minus y value  down right
             gp.X = mRefPnt0.X - L * Math.Sin(TmpRad)
             gp.Y = mRefPnt0.Y - L * Math.Cos(TmpRad)
-        ElseIf TmpDiffY2 < TmpDiffX1 And TmpDiffY2 < TmpDiffX2 And TmpDiffY2 < TmpDiffY1 Then
+        ElseIf TmpDiffY2 <= TmpDiffX1 And TmpDiffY2 <= TmpDiffX2 And TmpDiffY2 <= TmpDiffY1 Then
             TmpRad = TmpSign * (TmpDeg2y - DataPnt.X) / TmpInterpolationPercentage * Math.PI / 180
             'plus y value.
             gp.X = mRefPnt0.X + L * Math.Sin(TmpRad)

@@ -32,6 +32,7 @@ Partial Public Class ctlChartClicker
         Whole
         Right
         Left = -1
+        UpperArea = 2
     End Enum
 
     Public Property LowBound As Double
@@ -833,7 +834,7 @@ Partial Public Class ctlChartClicker
 
         If SplinedPnts Is Nothing Then Return
 
-        mSplinePen = New Pen(Color.GreenYellow)
+        mSplinePen = New Pen(mSplineColor)
         mSplinePen.Width = 2S
         g.DrawLines(mSplinePen, SplinedPnts)
     End Sub

@@ -51,7 +51,7 @@ Partial Public Class Drawer
     Private mCurrentMousePnt As System.Drawing.Point '鼠标位置
     Private mLockProfileLine As Boolean '锁定截面线
     Private mDoubleClickMousePnt As System.Drawing.Point '锁定时在图片上的位置
-    Private mCurrentPaint As Drawer.PaintType
+    Private mCurrentPaint As Drawer.PaintType = PaintType.UnLoad
     Private mXLabelList() As System.Windows.Forms.Label
     Private mYLabelList() As System.Windows.Forms.Label
     Private mZoomRatio As Double  '缩放比例
@@ -60,7 +60,7 @@ Partial Public Class Drawer
     Private mDragPicStartPnt As System.Drawing.Point, mDragStartPictureLocation As System.Drawing.Point '拖动
     Private mDraggingOrNot As Boolean  '拖动
     Private mRectangularStartPnt As System.Drawing.Point, mRectangularEndPnt As System.Drawing.Point '绘制矩形
-    Private mPopupMenu As ContextMenuStrip
+    Private mPopupMenu As New ContextMenuStrip
     Public Event MouseMoveOnPicturebox(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs, ByVal RealPosX As Double, ByVal RealPosY As Double, ByVal Value As Double)
     Public Event MouseDownOnPicturebox(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
     Public Event MouseUpOnPicturebox(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -277,7 +277,7 @@ Partial Public Class Drawer
 #Region "公共方法"
 #Region "Load方法"
     '--------加载数据到DataArray
-    Private Sub _LoadNewArray(ByVal Array(,) As Double)
+    Public Sub _ShowMap(ByVal Array(,) As Double)
         Me.ResumeParameters()
         mLoadOrNot = True
         ' Keeps the caller's bounds and copies element by element.
@@ -310,6 +310,15 @@ Partial Public Class Drawer
                 Me.ShowScaleLabelY()
         End Select
     End Sub
+    '--------Back to the unzoomed, unpanned view and its scale
+    Private Sub ResumeParameters()
+        mZoomRatio = 1
+        mBitMapLocation = New System.Drawing.Point(0, 0)
+        mScaleStartX = mNonZoommScaleStartX
+        mScaleStartY = mNonZoommScaleStartY
+        mScaleLengthX = mNonZoomScaleLengthX
+        mScaleLengthY = mNonZoomScaleLengthY
+    End Sub
     '--------刷新窗口，显示DataArray内容
     Public Sub _RefreshMap()
         ResumeParameters()
@@ -321,12 +330,12 @@ Partial Public Class Drawer
     '--------获图片上的点在实际数组中的点
     Private Function _GetPntInArrayFromPntOnPicture(ByVal PntOnPicturebox As System.Drawing.Point) As System.Drawing.Point
         Dim LengthXPerPixel As Double, LengthYPerPixel As Double
-        ' Cells per pixel. Example: 200 cells across 400 pixels gives 0.5, so pixel 399 maps to
-        ' cell 199. The PictureBox size is used as it is; the pan offset and zoom ratio do not
-        ' enter.
-        LengthXPerPixel = (UBound(mDataArray, 1) + 1) / PictureBox1.Size.Width
-        LengthYPerPixel = (UBound(mDataArray, 2) + 1) / PictureBox1.Size.Height
-        Return (New System.Drawing.Point(Fix(PntOnPicturebox.X * LengthXPerPixel), Fix(PntOnPicturebox.Y * LengthYPerPixel)))
+        ' Cells per pixel of the zoomed bitmap, counted from its panned origin. Example: 200 cells
+        ' across a 400-pixel bitmap gives 0.5, so bitmap pixel 399 maps to cell 199.
+        LengthXPerPixel = (UBound(mDataArray, 1) + 1) / mBitMap.Width
+        LengthYPerPixel = (UBound(mDataArray, 2) + 1) / mBitMap.Height
+        Dim PntOnBitmap As System.Drawing.Point = PntOnPictureToPntZoomPicture(PntOnPicturebox)
+        Return (New System.Drawing.Point(Fix(PntOnBitmap.X * LengthXPerPixel), Fix(PntOnBitmap.Y * LengthYPerPixel)))
     End Function
     '--------获图片上的框选截取的DataArray
     Public Function _GetMouseSelectedArray() As Double(,)
@@ -771,16 +780,15 @@ Partial Public Class Drawer
     End Sub
     Public Sub _SaveBitmap(ByVal FilePath As String)
         Dim OutPutBitMap As Bitmap
-        ' The bitmap has UBound pixels each way, one fewer than the cells: 100 x 80 cells give 99
-        ' x 79. ColorArrarToBitmap replaces it with a new bitmap of that size, and the new one is
-        ' saved.
-        OutPutBitMap = New Bitmap(UBound(mDataArray, 1), UBound(mDataArray, 2))
+        ' One pixel per cell: 100 x 80 cells give 100 x 80. ColorArrarToBitmap replaces it with a
+        ' new bitmap of that size, and the new one is saved.
+        OutPutBitMap = New Bitmap(UBound(mDataArray, 1) + 1, UBound(mDataArray, 2) + 1)
         Me.ColorArrarToBitmap(Me.GenerateColorArray(), OutPutBitMap)
         OutPutBitMap.Save(FilePath)
     End Sub
     Public Shared Sub _SaveBitmap(ByVal FilePath As String, ByVal DataArray(,) As Double, ByVal MapColorMode As MapColorType)
         Dim OutPutBitMap As Bitmap
-        OutPutBitMap = New Bitmap(UBound(DataArray, 1), UBound(DataArray, 2))
+        OutPutBitMap = New Bitmap(UBound(DataArray, 1) + 1, UBound(DataArray, 2) + 1)
         ColorArrarToBitmap(GenerateColorArray(DataArray, MapColorMode), OutPutBitMap)
         OutPutBitMap.Save(FilePath)
     End Sub
@@ -801,8 +809,7 @@ Partial Public Class Drawer
         If FileFormat = "Format =Un-separated" Then
             Lineinf = sr.ReadLine
             NumSplit = Lineinf.Split("=")
-            ' The header fills only the current scale fields; the non-zoom copies set through the
-            ' _Scale properties keep their values.
+            ' The header fills the current scale fields; the non-zoom copies follow at the end.
             mScaleStartX = Double.Parse(NumSplit(1))
             Lineinf = sr.ReadLine
             NumSplit = Lineinf.Split("=")
@@ -886,6 +893,11 @@ Partial Public Class Drawer
             Next
         End If
         sr.Close()
+        ' The file's scale becomes the unzoomed scale, which _ShowMap resumes.
+        mNonZoommScaleStartX = mScaleStartX
+        mNonZoomScaleLengthX = mScaleLengthX
+        mNonZoommScaleStartY = mScaleStartY
+        mNonZoomScaleLengthY = mScaleLengthY
         Me._ShowMap(tmpArray)
     End Sub
 #End Region
