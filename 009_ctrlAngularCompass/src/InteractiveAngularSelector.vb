@@ -20,14 +20,8 @@ Public Class InteractiveAngularSelector
 
 
     Private Sub ctrlAngSelector_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim ang As Integer
-
-        ' With the initial 0 this gives 360 whole-degree lines, and each call redraws.
-        For ang = 1 To 359
-            Call AddAngle(ang)
-
-        Next ang
-
+        ' Only the compass is drawn; the callers add their own angles.
+        DrawCompass()
     End Sub
 
 

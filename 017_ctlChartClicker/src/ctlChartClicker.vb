@@ -1405,6 +1405,8 @@ Partial Public Class ctlChartClicker
     ''' 1).
     ''' </summary>
     Public Sub StartWithDefault()
+        ' A restart drops the old control points; 023 adds its presets right after.
+        mData.Clear()
         Dim pic As Bitmap = CreateDefaultBG()
         SetOriginPicture(pic)
         Select Case mChartMode

@@ -121,23 +121,23 @@ Public Class frmAngularEditor
                 .ClearPopupMenu()
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", .Light)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.AlphaBlend, "AlphaBlend", .AlphaBlend)
-                .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Wireframe, "Wired/Solid", .Wireframe)
+                .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Wired, "Wired/Solid", .Wireframe)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.N_A)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Help)
                 .UserOperation.AllowUserScale = True
 
                 .RemoveCallbackProc()
-                .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.Rainbow, 16, 0.0, 8.0)
+                .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.ColorBar_Abs, 16, 0.0, 8.0)
                 .AspectRatio = New Microsoft.DirectX.Vector3(1, 1, 1)
-                .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.PolarPlot
+                .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.Polar
 
-                .ZeroAxis = D3DGraphChart.D3DGraphicChart.PolarZeroAxis.Vector
+                .ZeroAxis = D3DGraphChart.D3DGraphicChart.PolarZeroAxis.PositiveYAxis
                 .XTickNum = 4
                 .YTickNum = 4
             End If
 
             If Candela Is Nothing Then
-                .SetData(Nothing)
+                .SetData(CType(Nothing, Double(,)))
                 .Draw3DMap()
                 Exit Sub
             End If
@@ -388,7 +388,7 @@ Public Class frmAngularEditor
                 chkSetRef0.Enabled = True
                 R_Ref2.Enabled = False
             Else
-                AngEditor.ChartType = ctlChartClicker.ctlChartClicker.ChartMode.Rectangular
+                AngEditor.ChartType = ctlChartClicker.ctlChartClicker.ChartMode.Rect
                 chkChartType.Checked = True
                 chkChartType.Text = "Rectangular"
                 chkSetRef0.Enabled = False
@@ -460,7 +460,7 @@ Public Class frmAngularEditor
                 R_Ref2.Enabled = False
             Case ChkModeRect
                 chkChartType.Text = "Rectangular"
-                AngEditor.ChartType = ctlChartClicker.ctlChartClicker.ChartMode.Rectangular
+                AngEditor.ChartType = ctlChartClicker.ctlChartClicker.ChartMode.Rect
                 chkSetRef0.Enabled = False
 
                 R_Ref2.Enabled = True

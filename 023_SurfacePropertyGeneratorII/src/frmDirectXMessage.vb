@@ -1,7 +1,9 @@
 Public Class frmDirectXMessage
     Private Sub frmDirectXMessage_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        lblDXVersion.Text = frm3DViewer.D3DCandelaPreview.GetDirectXVersion.ToString
+        ' No DirectX version can be read where the registry has none (off Windows).
+        Dim v As Version = frm3DViewer.D3DCandelaPreview.GetDirectXVersion
+        lblDXVersion.Text = If(v Is Nothing, "not found", v.ToString)
         ' Replaces the designer's fixed minimum so the shown version always follows
         ' gRequiredDXVersion.
         Label2.Text = "The requirement of DirectX in this utility is " & gRequiredDXVersion.ToString & ", to ensure the correct graphic performance, " & Chr(10) & Chr(13)

@@ -450,6 +450,26 @@ Partial Public Class frmWavelengthList
     End Sub
 
 
+    ''' <summary>
+    ''' Samples txtSampleNum points, evenly spaced over the helper curve's x range, into the
+    ''' spectrum.
+    ''' </summary>
+    Private Sub btnSample_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim pnts() As PointF = ctrlSpectrumHelper.GetCtrlPnt()
+        Dim n As Integer
+        If pnts Is Nothing OrElse pnts.Length < 2 OrElse Not Integer.TryParse(txtSampleNum.Text, n) OrElse n < 2 Then Exit Sub
+        Dim xMin As Double = pnts.Min(Function(p) p.X)
+        Dim xMax As Double = pnts.Max(Function(p) p.X)
+        For i As Integer = 0 To n - 1
+            Dim x As Double = xMin + (xMax - xMin) * i / (n - 1)
+            ctrlSpectrum.AddData(New PointF(x, ctrlSpectrumHelper.GetSplinedY(x)))
+        Next
+        mdgvEventEnabled = False
+        UpdatedgvWVs()
+        mdgvEventEnabled = True
+        UpdatePBcolor()
+    End Sub
+
     Private Sub SetGaussianSpectrum()
         Me.ctrlSpectrum.ClearData()
         UpdatedgvWVs()

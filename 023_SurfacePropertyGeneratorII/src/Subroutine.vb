@@ -1,0 +1,55 @@
+Imports System.IO
+Imports System.Runtime.Serialization.Formatters.Binary
+
+Partial Module Subroutine
+    ''' <summary>
+    ''' Writes the design as a .spg file: gData (all slices), the spectrum points, the spectral type
+    ''' and the angular type, in that order, through one BinaryFormatter stream.
+    ''' </summary>
+    Public Sub SaveFile(ByVal fName As String)
+        Using fs As New FileStream(fName, FileMode.Create)
+            Dim bf As New BinaryFormatter
+            bf.Serialize(fs, gData)
+            bf.Serialize(fs, frmWavelengthList.ctrlSpectrum.GetAllData())
+            bf.Serialize(fs, frmWavelengthList.mSpectralType)
+            bf.Serialize(fs, frmAngularEditor.mAngularType)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Reads a .spg file written by SaveFile and shows it: azimuth 0 in the editor, the slices on the
+    ''' compass, the spectrum in the list, and the candela preview.
+    ''' </summary>
+    Public Sub LoadFile(ByVal fName As String)
+        Dim spectrum() As PointF
+        Using fs As New FileStream(fName, FileMode.Open, FileAccess.Read)
+            Dim bf As New BinaryFormatter
+            gData = CType(bf.Deserialize(fs), clsSphereData)
+            spectrum = CType(bf.Deserialize(fs), PointF())
+            frmWavelengthList.mSpectralType = CType(bf.Deserialize(fs), ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType)
+            frmAngularEditor.mAngularType = CType(bf.Deserialize(fs), frmAngularEditor.AngularType)
+        End Using
+        gCurrentAzimuth = 0
+        With frmAngSelector
+            .ctrlAngSelector.ClearAngles()
+            For Each a As Double In gData.GetAzimuth()
+                .ctrlAngSelector.AddAngle(CSng(a))
+            Next
+            .UpdateCBoxSelector()
+        End With
+        frmAngularEditor.UpdateAngEditor()
+        With frmWavelengthList
+            .ctrlSpectrum.ClearData()
+            If spectrum IsNot Nothing Then
+                For Each p As PointF In spectrum
+                    .ctrlSpectrum.AddData(p)
+                Next
+            End If
+            .mdgvEventEnabled = False
+            .UpdatedgvWVs()
+            .mdgvEventEnabled = True
+            .UpdatePBcolor()
+        End With
+        frmAngularEditor.UpdateFrm3DViewer()
+    End Sub
+End Module

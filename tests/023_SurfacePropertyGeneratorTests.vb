@@ -1,0 +1,112 @@
+Imports Xunit
+Imports SurfacePropertyGeneratorII
+Imports SSPG = SurfacePropertyGeneratorII.My.MyProject
+
+''' <summary>
+''' 023's jobs behind its launch check: the forms frmMain_Load would open, driven as a user does.
+''' </summary>
+Public Class SurfacePropertyGeneratorTests
+    Private Shared Sub NewDesign()
+        GlobalVariables.gData = New clsSphereData
+        GlobalVariables.gData.AddSlice(New clsSliceData(0))
+        GlobalVariables.gCurrentAzimuth = 0
+        SSPG.Forms.frmAngularEditor.Show()
+        SSPG.Forms.frmAngSelector.Show()
+        SSPG.Forms.frmWavelengthList.Show()
+        SSPG.Forms.frmAngularEditor.AngEditor.Enabled = True
+        SSPG.Forms.frmAngularEditor.AngEditor.StartWithDefault()
+    End Sub
+
+    Private Shared Sub AddProfile()
+        For Each p As PointF In {New PointF(-90, 0), New PointF(-45, 0.5), New PointF(0, 1), New PointF(45, 0.5), New PointF(90, 0)}
+            SSPG.Forms.frmAngularEditor.AngEditor.AddCtrlPnt(p, True)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EditedProfileFeedsTheCandelaAndThePresetsReplaceIt()
+        NewDesign()
+        AddProfile()
+        Dim c As MathTool.clsCandelaDistribute = GlobalVariables.gData.Candela
+        Assert.NotNull(c)
+        Assert.Equal(1.0, GlobalVariables.gData.NormalIntensity, 3)
+        Assert.Equal(1.0, c.AngularTable(0, 0), 3)
+        Assert.Equal(0.0, c.AngularTable(c.AxisTheta.Length - 1, 0), 2)
+
+        NewDesign()
+        SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Lambertian"
+        c = GlobalVariables.gData.Candela
+        ' 60 degrees is theta index 12 of the 5-degree table: cos 60 = 0.5.
+        Assert.Equal(0.5, c.AngularTable(12, 0), 2)
+        Assert.False(SSPG.Forms.frmAngularEditor.AngEditor.Enabled)
+        SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Table"
+        Assert.True(SSPG.Forms.frmAngularEditor.AngEditor.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub AzimuthSlicesAreAddedSelectedAndRemoved()
+        NewDesign()
+        AddProfile()
+        With SSPG.Forms.frmAngSelector
+            .txtNewAngle.Text = "60"
+            .btnAdd.PerformClick()
+            Assert.Equal({0.0, 60.0}, GlobalVariables.gData.GetAzimuth())
+            Assert.Equal(60.0, GlobalVariables.gCurrentAzimuth)
+            Assert.Equal(5, GlobalVariables.gData.Slice(60.0).CtrlPntCollection.Count)
+            .txtNewAngle.Text = "200"
+            .btnAdd.PerformClick()
+            Assert.Equal(2, GlobalVariables.gData.GetAzimuth().Length)
+            .btnDelete.PerformClick()
+            Assert.Equal({0.0}, GlobalVariables.gData.GetAzimuth())
+            Assert.Equal(0.0, GlobalVariables.gCurrentAzimuth)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub SpectrumGivesColourAndCri()
+        NewDesign()
+        With SSPG.Forms.frmWavelengthList
+            .btnClear.PerformClick()
+            Assert.Equal(Color.Black, .pbColorBlock.BackColor)
+            For Each p As PointF In {New PointF(0.45, 1), New PointF(0.55, 1), New PointF(0.65, 1)}
+                .txtWV.Text = CStr(p.X) : .txtWeight.Text = CStr(p.Y)
+                .btnAdd.PerformClick()
+            Next
+            Assert.Equal(3, .dgvWVs.RowCount)
+            Assert.Contains("CRI=", .lblCRI.Text)
+            ' A flat visible spectrum is near white and renders colours well.
+            Assert.InRange(CDbl(.lblCRI.Text.Split("="c).Last()), 80.0, 100.0)
+            Assert.InRange(CInt(.pbColorBlock.BackColor.G), 200, 255)
+            ' Leaving Table asks before it drops the points; from Rect it switches at once.
+            .mSpectralType = ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType.Rect
+            .cboSpectrumType.SelectedIndex = 2
+            Assert.Equal(21, .ctrlSpectrum.GetAllData().Length)
+            .cboSpectrumType.SelectedIndex = 1
+            Assert.Equal(4, .ctrlSpectrum.GetAllData().Length)
+            .cboSpectrumType.SelectedIndex = 0
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub SavedDesignReopensEqualAndExportsTheSourceFile()
+        NewDesign()
+        AddProfile()
+        SSPG.Forms.frmWavelengthList.cboSpectrumType.SelectedIndex = 0
+        SSPG.Forms.frmWavelengthList.btnClear.PerformClick()
+        SSPG.Forms.frmWavelengthList.ctrlSpectrum.AddData(New PointF(0.5, 0.25))
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "sspg023.spg")
+        Subroutine.SaveFile(f)
+        Dim before As Double(,) = GlobalVariables.gData.Candela.AngularTable
+
+        NewDesign()
+        Subroutine.LoadFile(f)
+        Assert.Equal(before, GlobalVariables.gData.Candela.AngularTable)
+        Assert.Equal({New PointF(0.5, 0.25)}, SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData())
+
+        Dim txt As String = IO.Path.Combine(IO.Path.GetTempPath(), "sspg023.txt")
+        SSPG.Forms.Dialog_SaveFile.WriteSourceFile(txt, "Cat", "Src", "", SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData())
+        Dim rows = IO.File.ReadAllLines(txt).SkipWhile(Function(l) Not l.StartsWith("Temperature")).Skip(1).ToArray()
+        Assert.Equal(19 * 73, rows.Length)
+        Assert.Equal("300" & vbTab & "0.5" & vbTab & "0" & vbTab & "0" & vbTab & "0.25", rows(0))
+    End Sub
+End Class
