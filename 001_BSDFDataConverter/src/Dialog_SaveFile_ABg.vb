@@ -726,7 +726,7 @@ ontinue3:
                 End If
             End If
 
-            Call ExportSrcFile(tempSaveFile, CatalogName, PropertyName, SolveFor)
+            If System.IO.File.Exists(tempSaveFile) Then Call ExportSrcFile(tempSaveFile, CatalogName, PropertyName, SolveFor)
         Else
             MsgBox("Action Forbidden! Please check for the incident ray table! ", MsgBoxStyle.OkOnly, "Warning")
             Exit Sub
@@ -804,7 +804,7 @@ ontinue3:
                 End If
 
                 ' Runs only after the user confirms the file dialog.
-                Call ExportSrcFile(SaveFileDialog1.FileName, CatalogName, PropertyName, SolveFor)
+                If System.IO.File.Exists(SaveFileDialog1.FileName) Then Call ExportSrcFile(SaveFileDialog1.FileName, CatalogName, PropertyName, SolveFor)
             End If
         Else
             MsgBox("Action Forbidden! Please check for the incident ray table! ", MsgBoxStyle.OkOnly, "Warning")
@@ -876,6 +876,8 @@ ontinue3:
         '**********************************************
         Dim strToWrite As String
         Dim wFile As New System.IO.StreamWriter(fName)
+        Dim wDone As Boolean = False
+        Try
 
         wFile.WriteLine("SollaTor Surface Property Data")
         wFile.WriteLine("File Name" & Chr(9) & "C:\Program Files\Lambda Research Corporation\SollaTor\SollaTor.mdb")
@@ -1270,7 +1272,12 @@ ontinue3:
         wFile.WriteLine("SAVE-DATA")
 
         wFile.Flush()
-        wFile.Close()
+        wDone = True
+        Finally
+            ' An early exit leaves no partial file behind, so Export finds nothing to import.
+            wFile.Close()
+            If Not wDone Then System.IO.File.Delete(fName)
+        End Try
 
     End Sub
 

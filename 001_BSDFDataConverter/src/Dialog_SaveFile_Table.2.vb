@@ -180,11 +180,11 @@ Partial Public Class Dialog_SaveFile_Table
             With GlobalVariables.gData_Drawn
                 .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).MakeCandela(.SphereData(1).Value_A, .SphereData(1).Value_B, .SphereData(1).Value_g, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
                 SphData0 = New MathTool.clsBSDFDistribute("BSDFTable", .SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc)
-                SphData0.SetData(MathTool.clsBSDFDistribute.CreationModes.BSDFTable, .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).Candela.AxisBeta, .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).Candela.AxisAzi, .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).Candela.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
+                SphData0.SetData(MathTool.clsBSDFDistribute.CreationModes.BetaPhi, .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).Candela.AxisBeta, .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).Candela.AxisAzi, .SphereData(.SphereData(1).IncidentAngle_Inc, .SphereData(1).AzimuthAngle_Inc).Candela.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
                 If RB_Intelligent.Checked = True Then
                     GetBetaArr_SmartSampling(SphData0, CInt(TextBox_BetaNum.Text), BetaArr)
                     SphData0.CreateBetaTable_Intelligent(BetaArr)
-                    SphData0.SetData(MathTool.clsBSDFDistribute.CreationModes.BSDFTable, SphData0.AxisBeta, SphData0.AxisAzi, SphData0.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
+                    SphData0.SetData(MathTool.clsBSDFDistribute.CreationModes.BetaPhi, SphData0.AxisBeta, SphData0.AxisAzi, SphData0.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
                     ' BetaArr is taken again from SphData0 after it has been rebuilt on the
                     ' adaptive table. This second result is the one applied to every distribution
                     ' below.
@@ -199,12 +199,12 @@ Partial Public Class Dialog_SaveFile_Table
                 .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).MakeCandela(.SphereData(N0).Value_A, .SphereData(N0).Value_B, .SphereData(N0).Value_g, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
                 pSphUse = New MathTool.clsBSDFDistribute("BSDFTable", .SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc)
 
-                pSphUse.SetData(MathTool.clsBSDFDistribute.CreationModes.BSDFTable, .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).Candela.AxisBeta, .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).Candela.AxisAzi, .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).Candela.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
+                pSphUse.SetData(MathTool.clsBSDFDistribute.CreationModes.BetaPhi, .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).Candela.AxisBeta, .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).Candela.AxisAzi, .SphereData(.SphereData(N0).IncidentAngle_Inc, .SphereData(N0).AzimuthAngle_Inc).Candela.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
                 If RB_Intelligent.Checked = True Then
                     ' BetaArr is only filled in the adaptive branch above. It must not be used
                     ' when equal spacing is selected.
                     pSphUse.CreateBetaTable_Intelligent(BetaArr)
-                    pSphUse.SetData(MathTool.clsBSDFDistribute.CreationModes.BSDFTable, pSphUse.AxisBeta, pSphUse.AxisAzi, pSphUse.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
+                    pSphUse.SetData(MathTool.clsBSDFDistribute.CreationModes.BetaPhi, pSphUse.AxisBeta, pSphUse.AxisAzi, pSphUse.BSDFTable, 91, 361, CInt(TextBox_BetaNum.Text), CInt(TextBox_AziNum.Text))
                 End If
 
                 ' The rows below read IntegratedVal from Candela_Rebuild, so this loop must finish

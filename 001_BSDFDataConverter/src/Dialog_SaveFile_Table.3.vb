@@ -372,14 +372,13 @@ Partial Public Class Dialog_SaveFile_Table
             Exit Sub
         End If
 
-        ' This handler always passes False for anisotropy, whatever mAniso_Flag holds.
-        UpdateDataGridView_Table(False, True)
+        UpdateDataGridView_Table(Me.mAniso_Flag, True)
 
     End Sub
 
     Private Sub RB_Intelligent_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RB_Intelligent.CheckedChanged
    
-        UpdateDataGridView_Table(False, True)
+        UpdateDataGridView_Table(Me.mAniso_Flag, True)
 
     End Sub
 

@@ -151,7 +151,7 @@ Partial Public Class Dialog_SaveFile_Table
 
                 ' This runs even when no surface property file was written above, for example when
                 ' gWvList is empty.
-                ExportSrcFile(SavePath, CatalogName, PropertyName, SValue)
+                If System.IO.File.Exists(SavePath) Then ExportSrcFile(SavePath, CatalogName, PropertyName, SValue)
 
 
             End If
@@ -224,7 +224,7 @@ Partial Public Class Dialog_SaveFile_Table
                         End If
                     End If
 
-                    ExportSrcFile(SaveFileDialog1.FileName, CatalogName, PropertyName, SValue)
+                    If System.IO.File.Exists(SaveFileDialog1.FileName) Then ExportSrcFile(SaveFileDialog1.FileName, CatalogName, PropertyName, SValue)
                 End If
 
             End If
@@ -294,5 +294,43 @@ Partial Public Class Dialog_SaveFile_Table
         Next
         Return False
     End Function
+
+    ''' <summary>
+    ''' Scales each selected cell of the table by the Scale/Setting value, as in Dialog_SaveFile_ABg.
+    ''' </summary>
+    Private Sub btn_Scale_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_Scale.Click
+        Try
+            With DGV_Table
+                If .GetCellCount(DataGridViewElementStates.Selected) = 0 Then
+                    MsgBox("No selected item!", MsgBoxStyle.OkOnly, "Warning")
+                    Exit Sub
+                End If
+                For Each cell As DataGridViewCell In .SelectedCells
+                    cell.Value = Format(CDbl(txt_ScaleSet.Text) * CDbl(cell.Value), "0.######")
+                Next
+            End With
+        Catch ex As Exception
+            MsgBox("Action Forbidden! Please Check the Scale/Set Value !", MsgBoxStyle.OkOnly, "Warning")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Writes the Scale/Setting value into each selected cell of the table.
+    ''' </summary>
+    Private Sub btn_SetTo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_SetTo.Click
+        Try
+            With DGV_Table
+                If .GetCellCount(DataGridViewElementStates.Selected) = 0 Then
+                    MsgBox("No selected item!", MsgBoxStyle.OkOnly, "Warning")
+                    Exit Sub
+                End If
+                For Each cell As DataGridViewCell In .SelectedCells
+                    cell.Value = Format(CDbl(txt_ScaleSet.Text), "0.######")
+                Next
+            End With
+        Catch ex As Exception
+            MsgBox("Action Forbidden! Please Check the Scale/Set Value !", MsgBoxStyle.OkOnly, "Warning")
+        End Try
+    End Sub
 
 End Class

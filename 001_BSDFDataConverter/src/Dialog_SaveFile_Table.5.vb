@@ -52,6 +52,8 @@ Partial Public Class Dialog_SaveFile_Table
         ' Passing False overwrites an existing file. ASCII encoding turns any non-ASCII character
         ' in the names or path into "?".
         Dim tSW As New StreamWriter(fName, False, System.Text.Encoding.ASCII)
+        Dim tDone As Boolean = False
+        Try
         tSW.WriteLine("SollaTor Surface Property Data")
         tSW.WriteLine("File Name" & vbTab & fName)
         tSW.WriteLine("SollaTor Release: 7 0 0")
@@ -588,7 +590,12 @@ Partial Public Class Dialog_SaveFile_Table
         ' The closing marker follows the last table line, then the stream is flushed and closed.
         tSW.WriteLine("SAVE-DATA")
         tSW.Flush()
-        tSW.Close()
+        tDone = True
+        Finally
+            ' An early exit leaves no partial file behind, so Export finds nothing to import.
+            tSW.Close()
+            If Not tDone Then File.Delete(fName)
+        End Try
     End Sub
 
 End Class

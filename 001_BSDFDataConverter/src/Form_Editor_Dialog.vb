@@ -25,6 +25,8 @@ End Class
 
 Public Class frmWvLEditor
     Private Sub frmWvLEditor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Update_dgvWVs may have made the columns before the form is first shown.
+        If dgvWVs.Columns.Count > 0 Then Exit Sub
         dgvWVs.Columns.Add("Wavelength", "Wavelength")
         dgvWVs.Columns.Add("Weight", "Weight")
         dgvWVs.Columns("Wavelength").Width = 115
@@ -86,12 +88,7 @@ Public Class frmWvLEditor
         dgvWVs.Rows.Clear()
         ' Nothing leaves the grid empty.
         If WvList Is Nothing Then Exit Sub
-        dgvWVs.Columns.Add("Wavelength", "Wavelength")
-        dgvWVs.Columns.Add("Weight", "Weight")
-        dgvWVs.Columns("Wavelength").Width = 115
-        dgvWVs.Columns("Weight").Width = 120
-        dgvWVs.ColumnHeadersDefaultCellStyle.Font = New Font("Arial", 7)
-        dgvWVs.BackgroundColor = Color.WhiteSmoke
+        If dgvWVs.Columns.Count = 0 Then frmWvLEditor_Load(Me, EventArgs.Empty)
         With dgvWVs
             For idx As Integer = 0 To UBound(WvList) Step 1
                 .Rows.Add()

@@ -72,6 +72,8 @@ Public Class frmIncRaySelector
     Private Sub DGV_IncRay_SelectionChanged(sender As Object, e As System.EventArgs) Handles DGV_IncRay.SelectionChanged
         ' Rows can change before data is loaded, and the handler below reads gData_Drawn.
         If Not gData_LoadChk Then Exit Sub
+        ' Under Mono the grid also reports the moment its old selection is cleared.
+        If DGV_IncRay.SelectedCells.Count = 0 Then Exit Sub
 
         ' With FullRowSelect and no MultiSelect, any selected cell gives the chosen row.
         gIncAngle_INC = CDbl(DGV_IncRay("Incident Angle", DGV_IncRay.SelectedCells(0).RowIndex).Value)

@@ -351,10 +351,10 @@ Partial Module subroutine
                 AddIncRay2DGV_IncRay(IncPol, IncAzi)
 
                 ObjWB.Close(False)
-                Marshal.ReleaseComObject(ObjWB)
+                If Marshal.IsComObject(ObjWB) Then Marshal.ReleaseComObject(ObjWB)
                 ObjWB = Nothing
                 objXL.Quit()
-                Marshal.ReleaseComObject(objXL)
+                If Marshal.IsComObject(objXL) Then Marshal.ReleaseComObject(objXL)
                 objXL = Nothing
 
                 objXL = CreateObject("Excel.Application")
@@ -364,10 +364,10 @@ Partial Module subroutine
             Next
 
             ObjWB.Close(False)
-            Marshal.ReleaseComObject(ObjWB)
+            If Marshal.IsComObject(ObjWB) Then Marshal.ReleaseComObject(ObjWB)
             ObjWB = Nothing
             objXL.Quit()
-            Marshal.ReleaseComObject(objXL)
+            If Marshal.IsComObject(objXL) Then Marshal.ReleaseComObject(objXL)
             objXL = Nothing
 
         Catch ex As Exception

@@ -430,10 +430,10 @@ Imports System.Drawing
         ' With one slice, the given A, B and g parameters build the distribution; with more
         ' slices, the measured data builds it.
         If arc_Azimuth.Length = 3 Then
-            mCandela.SetData(clsBSDFDistribute.CreationModes.ABg, arc_Beta, arc_Azimuth, arc_Intensity, A, B, g, _
+            mCandela.SetData(clsBSDFDistribute.CreationModes.ThetaABg, arc_Beta, arc_Azimuth, arc_Intensity, A, B, g, _
                              91, 361, betaNum, aziNum)
         Else
-            mCandela.SetData(clsBSDFDistribute.CreationModes.BSDF, arc_Beta, arc_Azimuth, arc_Intensity, _
+            mCandela.SetData(clsBSDFDistribute.CreationModes.BetaPhi, arc_Beta, arc_Azimuth, arc_Intensity, _
                              31, 91, betaNum, aziNum)
         End If
 

@@ -29,7 +29,7 @@ Partial Class frmAngManagerII
         Me.Label2 = New System.Windows.Forms.Label
         Me.TxtFbdAng_Fwd = New System.Windows.Forms.TextBox
         Me.BtnApply_Fbd = New System.Windows.Forms.Button
-        Me.CtrlAngSelector = New controlAngSelector.ctrlAngSelector
+        Me.CtrlAngSelector = New ctrlAngularCompass.InteractiveAngularSelector
         Me.RBtn_Intensity = New System.Windows.Forms.RadioButton
         Me.RBtn_BSDF = New System.Windows.Forms.RadioButton
         Me.Label3 = New System.Windows.Forms.Label
@@ -63,8 +63,8 @@ Partial Class frmAngManagerII
         Me.AngEditor_Chart2D._LabelX_Digit = "0.000"
         Me.AngEditor_Chart2D._LabelY_Digit = "0.000"
         Me.AngEditor_Chart2D._LegendPos = New Double() {0, 0}
-        Me.AngEditor_Chart2D._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_scale
-        Me.AngEditor_Chart2D._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_scale
+        Me.AngEditor_Chart2D._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
+        Me.AngEditor_Chart2D._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
         Me.AngEditor_Chart2D._SetBorderSize = New Integer() {40, 50, 65, 30}
         Me.AngEditor_Chart2D._SetDataRange = New Double() {-89, 89, 0, 1}
         Me.AngEditor_Chart2D._SetTickNum_x = 6
@@ -352,7 +352,7 @@ Partial Class frmAngManagerII
     Friend WithEvents AngEditor_Chart2D As ControL_GraphChart2D.Chart2D
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents CBox_AziAngle As System.Windows.Forms.ComboBox
-    Friend WithEvents CtrlAngSelector As controlAngSelector.ctrlAngSelector
+    Friend WithEvents CtrlAngSelector As ctrlAngularCompass.InteractiveAngularSelector
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents TxtFbdAng_Fwd As System.Windows.Forms.TextBox
     Friend WithEvents BtnApply_Fbd As System.Windows.Forms.Button

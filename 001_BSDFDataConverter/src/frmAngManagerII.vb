@@ -215,16 +215,17 @@ Public Class frmAngManagerII
                     .ClearPopupMenu()
                     .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", .Light)
                     .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.AlphaBlend, "AlphaBlend", .AlphaBlend)
-                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Wired_Solid, "Wired/Solid", .Wireframe)
-                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Line)
-                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Property)
-                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.About)
+                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Wired, "Wired/Solid", .Wireframe)
+                    ' D3DGraphChart has no Line, Property or About menu items:
+                    '.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Line)
+                    '.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Property)
+                    '.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.About)
                     .UserOperation.AllowUserScale = True
                     .RemoveCallbackProc()
-                    .SetColorBar(D3DGraphicChart.ColorModes.Jet, 16, 0, 8)
+                    .SetColorBar(D3DGraphicChart.ColorModes.ColorBar_Abs, 16, 0, 8)
                     .AspectRatio = New Microsoft.DirectX.Vector3(1, 1, 1)
                     .PlotType = D3DGraphicChart.PlotTypes.Polar
-                    .ZeroAxis = D3DGraphicChart.PolarZeroAxis.AxisY
+                    .ZeroAxis = D3DGraphicChart.PolarZeroAxis.PositiveYAxis
                     .XTickNum = 4
                     .YTickNum = 4
                 End If
@@ -239,8 +240,8 @@ Public Class frmAngManagerII
                     ReDim mArrow(1)
                     ' The arrow pair is built the same way in both branches. Keep the two copies
                     ' identical so the arrows do not change when the data disappears.
-                    mArrow(0) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, gAziAngle_INC, False, D3DGraphicChart.PolarZeroAxis.AxisY)
-                    mArrow(1) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, 180 + gAziAngle_INC, True, D3DGraphicChart.PolarZeroAxis.AxisY) ' y axis
+                    mArrow(0) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, gAziAngle_INC, False, D3DGraphicChart.PolarZeroAxis.PositiveYAxis)
+                    mArrow(1) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, 180 + gAziAngle_INC, True, D3DGraphicChart.PolarZeroAxis.PositiveYAxis) ' y axis
 
                     mArrow(0).SolidOrLineStru = False
                     mArrow(1).SolidOrLineStru = False
@@ -260,8 +261,8 @@ Public Class frmAngManagerII
 
                 ' fill the candela distribution table on the 2D plotting engine
                 ReDim mArrow(1)
-                mArrow(0) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, gAziAngle_INC, False, D3DGraphicChart.PolarZeroAxis.AxisY)
-                mArrow(1) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, 180 + gAziAngle_INC, True, D3DGraphicChart.PolarZeroAxis.AxisY) ' y axis
+                mArrow(0) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, gAziAngle_INC, False, D3DGraphicChart.PolarZeroAxis.PositiveYAxis)
+                mArrow(1) = New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, gIncAngle_INC, 180 + gAziAngle_INC, True, D3DGraphicChart.PolarZeroAxis.PositiveYAxis) ' y axis
 
                 mArrow(0).SolidOrLineStru = False
                 mArrow(1).SolidOrLineStru = False
@@ -1076,4 +1077,25 @@ NextSlice:
     End Sub
 #End Region
 #End Region
+
+    ''' <summary>
+    ''' Draws the current slice (gCurrentAzimuth) of the current incident ray as "curve0", X being
+    ''' the signed polar angle.
+    ''' </summary>
+    Public Sub UpdateAngularEditor()
+        If gData_Drawn.SphereData(gIncAngle_INC, gAziAngle_INC) Is Nothing Then Exit Sub
+        Dim Slice As clsSliceData = gData_Drawn.SphereData(gIncAngle_INC, gAziAngle_INC).Slice(gCurrentAzimuth)
+        If Slice Is Nothing Then Exit Sub
+        Dim n As Integer = Slice.CtrlPntCollection.Count
+        Dim X(n - 1), Y(n - 1) As Double
+        For i As Integer = 1 To n
+            Dim Pnt As PointF = Slice.CtrlPntCollection.Item(i)
+            X(i - 1) = Pnt.X
+            Y(i - 1) = Pnt.Y
+        Next
+        AngEditor_Chart2D._DeleteCurve("curve0")
+        AngEditor_Chart2D._AddCurve(X, Y, "curve0")
+        AngEditor_Chart2D.Refresh()
+        UpdateTextbox_YaxisMaxMin_AngEditor_Chart2D()
+    End Sub
 End Class

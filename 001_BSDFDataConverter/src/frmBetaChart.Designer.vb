@@ -329,8 +329,8 @@ Partial Class frmBetaChart
         Me.BSDFChart._LabelX_Digit = "0.000"
         Me.BSDFChart._LabelY_Digit = "0.000"
         Me.BSDFChart._LegendPos = New Double() {0, 0}
-        Me.BSDFChart._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Logscale
-        Me.BSDFChart._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Logscale
+        Me.BSDFChart._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Log_Scale
+        Me.BSDFChart._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Log_Scale
         Me.BSDFChart._SetBorderSize = New Integer() {40, 50, 60, 40}
         Me.BSDFChart._SetDataRange = New Double() {0.01, 1, 0.01, 1}
         Me.BSDFChart._SetTickNum_x = 6

@@ -28,14 +28,14 @@ Public Class frmBetaChart
             ._Frame_Color = Me.BackColor
             ._AxisLabel_x = "| β-β0 |"
             ._AxisLabel_y = "BSDF (1/sr)"
-            ._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Logscale
+            ._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Log_Scale
             .Xmin = 0.01
             ' Fixed X range 0.01 to 2 with autoscale off; 2 is the x of rp and the end of the ABg
             ' curve.
             .Xmax = 2
             ._AT_Scale_x = False
             ._AT_Scale_y = True
-            ._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Logscale
+            ._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Log_Scale
             ._ShowLegend = False
         End With
         GroupBox1.BackColor = Me.BackColor
@@ -795,4 +795,16 @@ Public Class frmBetaChart
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' Sets the incident, specular and beta0 directions of the ray shown (degrees), the specular
+    ''' one reflected, or refracted from index n1 into n2.
+    ''' </summary>
+    Public Sub UpdateGeneralInfo(ByVal IncAngle As Double, ByVal AziAngle As Double, ByVal Reflection As Boolean, ByVal n1 As Double, ByVal n2 As Double)
+        Dim t As Double = IncAngle * Math.PI / 180, p As Double = AziAngle * Math.PI / 180
+        Dim ts As Double = If(Reflection, t, Math.Asin(n1 / n2 * Math.Sin(t)))
+        IncDirection = New struVector(-Math.Sin(t) * Math.Cos(p), -Math.Sin(t) * Math.Sin(p), -Math.Cos(t))
+        SpeDirection = New struVector(Math.Sin(ts) * Math.Cos(p), Math.Sin(ts) * Math.Sin(p), If(Reflection, 1, -1) * Math.Cos(ts))
+        Beta0 = New struVector(SpeDirection.X, SpeDirection.Y, 0)
+    End Sub
 End Class

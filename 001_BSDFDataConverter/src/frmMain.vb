@@ -239,7 +239,7 @@ Public Class frmMain
         frmAngManagerII.Refresh()
 
         'Update frm3DViewer
-        frm3DViewer.D3DCandelaPreview.SetData(Nothing)
+        frm3DViewer.D3DCandelaPreview.SetData(CType(Nothing, Double(,)))
         frm3DViewer.D3DCandelaPreview.DrawArrowOrNot = False
         frm3DViewer.D3DCandelaPreview.Draw3DMap()
         frm3DViewer.Label_Integral.Text = ""
@@ -305,6 +305,16 @@ Public Class frmMain
             Exit Sub
         End If
 
+        ' The chosen filter gives the format (the filters in the order set in frmMain_Load); under
+        ' "All files" an Excel workbook is read as PIDC, anything else in the last format.
+        Dim FilterFormats() As FileFormat = {FileFormat.CSV_SM, FileFormat.CSV_OT, FileFormat.LTW, FileFormat.Candela, FileFormat.CASI, FileFormat.ALANOD, FileFormat.bsdf}
+        If mFileDialogEx.FileDlgFilterIndex <= FilterFormats.Length Then
+            gFileFormat = FilterFormats(mFileDialogEx.FileDlgFilterIndex - 1)
+        ElseIf LCase(mFileDialogEx.FileDlgFileName) Like "*.xls*" Then
+            gFileFormat = FileFormat.PIDC
+        End If
+        LoadedFileInEuropeanDecimalFormat = mFileDialogEx.SavedinEuropeanDecimal
+
         ' These stay 0 if Dialog_ImportFile closes with any result other than OK or Cancel.
         ' CDbl throws if the text boxes do not hold a number.
         Dim gInc, gAzi, gIncAngle, gAziAngle As Double
@@ -325,7 +335,7 @@ Public Class frmMain
                 End If
 
                 'Load the data
-                Flag = subroutine.Import_Scattermaster(mFileDialogEx.FileDlgFileName, gIncAngle, gAziAngle)
+                Flag = subroutine.Import_Scattermaster_SR(mFileDialogEx.FileDlgFileName, gIncAngle, gAziAngle)
                 ' Scattermaster, OxyTech, PIDC, LTW and Candela data use a chart minimum of
                 ' 0.01; CASI and ALANOD use 0.0001.
                 frmBetaChart.BSDFChart.Xmin = 0.01
@@ -370,7 +380,7 @@ Public Class frmMain
 
                 gFileFormat = FileFormat.LTW
 
-            Case FileFormat.Candela
+            Case FileFormat.Candela, FileFormat.bsdf
 
                 'Get ready the incident angle
                 Dialog_ImportFile.ShowDialog()
@@ -393,7 +403,7 @@ Public Class frmMain
 
                 ' Takes the last non-empty path segment as the file name, so a trailing
                 ' backslash is tolerated. Example: "C:\d\s1.dat" gives "s1.dat".
-                Dim filesplit() As String = mFileDialogEx.FileDlgFileName.Split("\"c)
+                Dim filesplit() As String = mFileDialogEx.FileDlgFileName.Split("\"c, "/"c)
                 Dim i As Integer
                 Dim dFileName As String
                 Dim SigFileName As String
@@ -703,5 +713,24 @@ Public Class frmMain
             Case Else
                 mFileDialogEx.ShowChkBox = True
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' File > Load: starts a new data set from one measurement file, as Close then Add do, with the
+    ''' export wavelength list reset to 0.5 um at weight 1 (a CASI file sets its own wavelength).
+    ''' </summary>
+    Private Sub LoadToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        CloseToolStripMenuItem_Click(sender, e)
+        ReDim gWvList(0)
+        gWvList(0).X = 0.5
+        gWvList(0).Y = 1
+        AddToolStripMenuItem_Click(sender, e)
+        frmWvLEditor.Update_dgvWVs(gWvList)
+        If gData_LoadChk Then
+            LoadToolStripMenuItem.Visible = False
+            AddToolStripMenuItem.Visible = True
+            CloseToolStripMenuItem.Visible = True
+            ToolStripDropDownButton3.Visible = True
+        End If
     End Sub
 End Class

@@ -55,12 +55,12 @@ Module modABgOptimization
             arrFitting_Y(i) = Math.Log10(arrDataToFit(i).Y)
         Next
         clsFitting.StraightLineFit(arrFitting_X, arrFitting_Y, arrFlag, False, slope, intercept, 0, 0, RSquare, SSE)
-        Dim Y0 As Double = Math.Exp(intercept)
+        Dim Y0 As Double = 10 ^ intercept
         Dim Y As Double
         g0 = -slope
-        ' Y is the fitted line taken at Beta = 0.001. Example: slope -2 and intercept 0 give Y0 =
-        ' 1, Y = Exp(6) ≈ 403.4, B0 ≈ 1/402.4 ≈ 0.00249 and A0 ≈ 1.0025.
-        Y = Math.Exp(slope * Math.Log10(0.001) + intercept)
+        ' Y is the fitted line taken at Beta = 0.001, back from log10. Example: slope -2 and
+        ' intercept 0 give Y0 = 1, Y = 10^6, B0 ≈ 1E-06 and A0 ≈ 1.
+        Y = 10 ^ (slope * Math.Log10(0.001) + intercept)
         ' With a slope of 0, Y equals Y0 and B0 is infinite.
         B0 = Y0 / (Y - Y0)
 
@@ -146,7 +146,7 @@ Module modABgOptimization
     End Function
     Public Sub OPTDone(ByVal result As clsSimplexAlgo.OptimResults)
         Select Case result
-            Case clsSimplexAlgo.OptimResults.OK
+            Case clsSimplexAlgo.OptimResults.FindBestSolution
                 Dim arrResult() As Double = opt.BestSoFarVarList()
                 ' The fit runs on normalized data, so only A is scaled back by maxBSDF. B and g
                 ' carry over unchanged.
@@ -177,7 +177,7 @@ Module modABgOptimization
                 gDialogSave_ABg_Chk = False
                 gDialogSave_Table_Chk = False
             ' TotalFail is ignored silently. Any other result that is not OK throws.
-            Case clsSimplexAlgo.OptimResults.TotalFail
+            Case clsSimplexAlgo.OptimResults.NoResult
             Case Else
                 Throw New Exception("Fail in searching fitted A, B and g")
         End Select

@@ -513,18 +513,19 @@ Partial Module subroutine
             Dim TheScatterAngle As Double
             Dim TheIntensity As Double
             Dim NewCtrlPnt As PointF
+            Dim Sep As String = If(LoadedFileInEuropeanDecimalFormat, ";", ",")
             While sr.EndOfStream <> True
                 CPStr = sr.ReadLine
-                If CPStr.Split(",")(0) = "Zenith" Then
+                If CPStr.Split(Sep)(0) = "Zenith" Then
                     Exit While
                 End If
             End While
-            ' Data rows are split on commas here.
+            ' Data rows are split on the same separator as the header.
             While sr.EndOfStream <> True
                 CPStr = sr.ReadLine
-                TheScatterAngle = CPStr.Split(",")(0)
-                TheAzimuth = CPStr.Split(",")(1)
-                TheIntensity = CPStr.Split(",")(2)
+                TheScatterAngle = _CDbl(CPStr.Split(Sep)(0))
+                TheAzimuth = _CDbl(CPStr.Split(Sep)(1))
+                TheIntensity = _CDbl(CPStr.Split(Sep)(2))
 
                 CoordinateTransform_SM_NM(TheScatterAngle, TheAzimuth, NewTheta, NewAzi)
 

@@ -95,7 +95,7 @@ Partial Module subroutine
 
     Private Function GetThetaListOfOxyCSV(ByVal FilePath As String) As Double()
         Dim rd As New System.IO.StreamReader(FilePath)
-        GetThetaListOfOxyCSV = Nothing
+        Dim ThetaList() As Double = Nothing
         Dim index As Integer = 0
         Dim e As String = ""
         Dim Theta_List_Passed As Boolean = False
@@ -111,8 +111,8 @@ Partial Module subroutine
                     Theta_List_Passed = True
                 End If
                 If Theta_List_Passed = True Then
-                    ReDim Preserve GetThetaListOfOxyCSV(index)
-                    GetThetaListOfOxyCSV(index) = _CDbl(e)
+                    ReDim Preserve ThetaList(index)
+                    ThetaList(index) = _CDbl(e)
                     index += 1
                 End If
             Catch ex As Exception
@@ -120,12 +120,12 @@ Partial Module subroutine
             End Try
         Loop
         rd.Close()
-        Return GetThetaListOfOxyCSV
+        Return ThetaList
     End Function
 
     Private Function GetAziListOfOxyCSV(ByVal FilePath As String) As Double()
         Dim rd As New System.IO.StreamReader(FilePath)
-        GetAziListOfOxyCSV = Nothing
+        Dim AziList() As Double = Nothing
         Dim index As Integer = 0
         Dim pointer_Header As Integer = 0
         Dim e As String = ""
@@ -160,21 +160,21 @@ Partial Module subroutine
         ' The first field (the row label) and the last field are dropped, so the header must have
         ' exactly one field after the last azimuth.
         For i As Integer = 1 To UBound(AziBuff) - 1 Step 1
-            ReDim Preserve GetAziListOfOxyCSV(index)
+            ReDim Preserve AziList(index)
             ' Decimal commas in the header are turned into dots before conversion.
             AziBuff(i) = AziBuff(i).Replace(",", ".")
-            GetAziListOfOxyCSV(index) = _CDbl(AziBuff(i))
+            AziList(index) = _CDbl(AziBuff(i))
             index += 1
         Next
         rd2.Close()
 
-        Return GetAziListOfOxyCSV
+        Return AziList
     End Function
 
     Private Function GetDataListOfOxyCSV(ByVal FilePath As String, ByVal ThetaCount As Integer, ByVal AziCount As Integer) As Double(,)
         Dim rd As New System.IO.StreamReader(FilePath)
         ' The matrix is azimuth by theta. For example, 3 azimuths and 5 thetas give Double(2, 4).
-        GetDataListOfOxyCSV = New Double(AziCount - 1, ThetaCount - 1) {}
+        Dim DataList(,) As Double = New Double(AziCount - 1, ThetaCount - 1) {}
         Dim index As Integer = 0
         Dim pointer_Header As Integer = 0
         Dim e As String = ""
@@ -212,12 +212,12 @@ Partial Module subroutine
             Dim DataBuff As String()
             DataBuff = strtypeData.Split(Str_split)
             For i As Integer = 1 To AziCount
-                GetDataListOfOxyCSV(i - 1, j) = _CDbl(DataBuff(i))
+                DataList(i - 1, j) = _CDbl(DataBuff(i))
             Next
         Next
         rd2.Close()
 
-        Return GetDataListOfOxyCSV
+        Return DataList
     End Function
 
     Public Function GetFileInfo(ByVal FilePath As String) As String
@@ -241,6 +241,7 @@ Partial Module subroutine
         If tmpreadline = "DataFormat: ltw" Then
             '-- load check file (*ltw)
         Else
+            rd.Close()
             MsgBox("File Import Failure! Please check the file format! ", , "Warning")
             Return False
         End If
@@ -357,6 +358,8 @@ Partial Module subroutine
         Catch ex As Exception
             MsgBox("File Import Failure! Please check the data point accuracy! ", , "Warning")
             Return False
+        Finally
+            rd.Close()
         End Try
 
         frmImportDataInfo.txtDataInfo.Text = FilecontentToShow

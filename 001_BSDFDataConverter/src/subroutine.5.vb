@@ -11,7 +11,7 @@ Partial Module subroutine
         oCn.Open("Provider=MSDASQL.1;DRIVER={Microsoft Excel Driver (*.xls)};DBQ=" & XlsFile) 'Connection String
         rs = oCn.OpenSchema(20)
         GetXls = rs.GetRows(-1, 1, 2) '(period,schema_name) 
-        Marshal.ReleaseComObject(oCn) 'Release COM to avoid file still Lock in EXCEL.
+        If Marshal.IsComObject(oCn) Then Marshal.ReleaseComObject(oCn) 'Release COM to avoid file still Lock in EXCEL.
         ' GetRows returns an array copy of the rows, which stays usable after the connection is
         ' released.
         Return GetXls
@@ -30,7 +30,12 @@ Partial Module subroutine
             tmpPhi = Nothing
             ThetaDeg_List_whole = Nothing 'Reset
             CandelaData = Nothing 'Reset
-            GetWholeDataAndVerticalAngles(FilePath, Num_Theta, ThetaDeg_List_whole, tmpPhi, CandelaData)
+            If gFileFormat = FileFormat.bsdf Then
+                ' A SPEOS file holds the same horizontal/vertical table as one OPTIS block.
+                GetMeasuredData_EachIncAng_OPTIS(FilePath, 0, ThetaDeg_List_whole, tmpPhi, CandelaData)
+            Else
+                GetWholeDataAndVerticalAngles(FilePath, Num_Theta, ThetaDeg_List_whole, tmpPhi, CandelaData)
+            End If
             ThetaDeg_List = Nothing
             PhiDeg_List = Nothing
             CandelaD = Nothing

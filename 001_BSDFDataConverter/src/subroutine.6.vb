@@ -252,6 +252,7 @@ Partial Module subroutine
 
             Next
         End If
+        sr1.Close()
 
     End Sub
 
@@ -416,28 +417,6 @@ Partial Module subroutine
         End If
     End Function
 
-    ''' <summary>
-    ''' Sets USformatchk to True only when the current culture parses "12.34" as 12.34. A
-    ''' comma-decimal culture either throws or reads another value, and both give False.
-    ''' </summary>
-    Public Sub FormatChk()
-        Dim A1 As Double = 12.34
-        Dim A2 As String = "12.34"
-        Dim B As Double
-
-        Try
-            B = CDbl(A2)
-        Catch ex As Exception
-            USformatchk = False
-            Exit Sub
-        End Try
-
-        If A1 = B Then
-            USformatchk = True
-        Else
-            USformatchk = False
-        End If
-    End Sub
 
 
     Public Function _CDbl(ByVal str As String) As Double

@@ -312,9 +312,6 @@ Public Class D3DGraphicChart
             XYView
             YZView
             XZView
-            ' Enable the menu without an item of their own (023's preview adds them).
-            N_A
-            Help
         End Enum
 
 #End Region

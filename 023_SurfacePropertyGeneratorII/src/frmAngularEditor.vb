@@ -122,8 +122,9 @@ Public Class frmAngularEditor
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", .Light)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.AlphaBlend, "AlphaBlend", .AlphaBlend)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Wired, "Wired/Solid", .Wireframe)
-                .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.N_A)
-                .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Help)
+                ' D3DGraphChart has no N_A or Help menu items:
+                '.AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.N_A)
+                '.AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Help)
                 .UserOperation.AllowUserScale = True
 
                 .RemoveCallbackProc()
