@@ -169,7 +169,7 @@ Public Class clsSQLiteFluoresData
         mCmd.CommandText = "SELECT * FROM [FLUORES-" & Replace(mCatalog, "]", "]]") & "-ExcitationData] WHERE Name = @Name ORDER BY Temperature"
         mCmd.Parameters.AddWithValue("@Name", mName)
         mReader = mCmd.ExecuteReader
-        ReDim mEmissionData(0)
+        ReDim mExcitationData(0)
         Dim mCounter As Integer = 0
         Do While mReader.Read
 

@@ -23,7 +23,7 @@ Public Class clsSingleData
     ''' </summary>
     Public Shared Function GetWavelengthList(DataList As clsSingleData()) As Double()
         Dim mDelistedListCount As Integer
-        Dim mDelistedList() As Double = New Double(0) {}
+        Dim mDelistedList() As Double = New Double(-1) {}
 
         mDelistedListCount = 0
         For i As Integer = 0 To UBound(DataList)
@@ -52,7 +52,7 @@ Public Class clsSingleData
 
     Public Shared Function GetPolarDegList(DataList As clsSingleData()) As Double()
         Dim mDelistedListCount As Integer
-        Dim mDelistedList() As Double = New Double(0) {}
+        Dim mDelistedList() As Double = New Double(-1) {}
 
         mDelistedListCount = 0
         For i As Integer = 0 To UBound(DataList)
@@ -89,7 +89,7 @@ Public Class clsSingleData
 
     Public Shared Function GeAziDegList(DataList As clsSingleData()) As Double()
         Dim mDelistedListCount As Integer
-        Dim mDelistedList() As Double = New Double(0) {}
+        Dim mDelistedList() As Double = New Double(-1) {}
 
         mDelistedListCount = 0
         For i As Integer = 0 To UBound(DataList)
@@ -113,12 +113,17 @@ Public Class clsSingleData
                                             Optional ExtraAddPolar90Deg As Boolean = False) As clsEmissionProfile
 
         Dim PolarDegList() As Double = GetPolarDegList(DataList)
+        ' The 90-degree boundary the caller appended to its own polar list is added here too.
+        If ExtraAddPolar90Deg Then
+            ReDim Preserve PolarDegList(UBound(PolarDegList) + 1)
+            PolarDegList(UBound(PolarDegList)) = 90
+        End If
         Dim Intensity() As Double = New Double(UBound(PolarDegList)) {}
         For PolarCounter As Integer = 0 To UBound(PolarDegList)
             Intensity(PolarCounter) = GetEmissivity(DataList, Wavelength, PolarDegList(PolarCounter), AziDeg)
-            ' When the 90-degree sample exists but reads exactly 0, the flag replaces it with the
-            ' value at the first polar angle of the list.
-            If ExtraAddPolar90Deg = True And Intensity(PolarCounter) = 0 And Math.Abs(PolarDegList(PolarCounter) - 90) < 0.01 Then
+            ' With the flag, the appended 90-degree boundary (no sample, -1) or a 90-degree sample
+            ' that reads exactly 0 takes the value at the first polar angle of the list.
+            If ExtraAddPolar90Deg = True And Intensity(PolarCounter) <= 0 And Math.Abs(PolarDegList(PolarCounter) - 90) < 0.01 Then
                 Intensity(PolarCounter) = GetEmissivity(DataList, Wavelength, PolarDegList(0), AziDeg)
             End If
 

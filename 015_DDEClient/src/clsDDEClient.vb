@@ -1,7 +1,7 @@
 Imports NDde.Client
 Imports NDde
 Public Class clsDDEClient
-    Private cDDE As DdeClient 'Ndde
+    Private cDDE As Global.NDde.Client.DdeClient 'Ndde
     Private bConnected As Boolean = False
     ''' <summary>
     ''' Timeout in milliseconds for each Execute and Request call; it is read at call time, so
@@ -53,7 +53,7 @@ Public Class clsDDEClient
 
         Try
 
-            cDDE = New DdeClient(sService, sTopic)
+            cDDE = New Global.NDde.Client.DdeClient(sService, sTopic)
 
             cDDE.Connect()
         Catch ex As NDde.DdeException
@@ -67,6 +67,8 @@ Public Class clsDDEClient
 
     End Sub
     Public Sub Dispose()
+        If cDDE IsNot Nothing Then cDDE.Dispose()
+        bConnected = False
         Me.Finalize()
     End Sub
     Public Sub Execute(ByVal CMDString As String)

@@ -158,7 +158,7 @@ Public Class c2DRaytrace
                     ' asin(0.667), about 0.730 rad or 41.8°.
                     critAngle = Math.Asin(mEnvRI / RI)  'critical angle
                     If normal >= critAngle Then 'totla reflection
-                        r.RayType = ctrlDrawer.c2DRay.RayTypes.TIR
+                        r.RayType = c2DRay.RayTypes.TIR
                         r.OutAngle = r.InAngle
                         dir = New struPoint(dir.X, dir.Y * -1)
                         mOutRay = r.Clone
@@ -175,7 +175,7 @@ Public Class c2DRaytrace
                         ' envRI·sin(out) = RI·sin(in).
                         RefrAngle = Math.Asin(RI * Math.Sin(normal) / (mEnvRI))
                         r.OutAngle = RefrAngle
-                        r.RayType = ctrlDrawer.c2DRay.RayTypes.Refracted
+                        r.RayType = c2DRay.RayTypes.Refracted
                         ' The output is built in the local frame with length one. X keeps the sign
                         ' of the incoming local direction.
                         dir = New struPoint(Math.Sign(r.Direction.X) * Math.Sin(RefrAngle), Math.Cos(RefrAngle))
@@ -195,7 +195,7 @@ Public Class c2DRaytrace
                     ' PI - normal. The refracted ray then points to -Y.
                     RefrAngle = Math.Asin(mEnvRI * Math.Sin(Math.PI - normal) / (RI))
                     r.OutAngle = RefrAngle
-                    r.RayType = ctrlDrawer.c2DRay.RayTypes.Refracted
+                    r.RayType = c2DRay.RayTypes.Refracted
                     dir = New struPoint(Math.Sign(r.Direction.X) * Math.Sin(RefrAngle), -1 * Math.Cos(RefrAngle))
                     mOutRay = r.Clone
                     ptGlobal(0) = StruPoint2Pointf(isec)
@@ -280,7 +280,7 @@ Public Class c2DRaytrace
         If minL < 1.0E+15 Then
             mOutRay = mRay.Clone
             mOutRay.Origin = finalIsec
-            mOutRay.RayType = ctrlDrawer.c2DRay.RayTypes.Eliminated
+            mOutRay.RayType = c2DRay.RayTypes.Eliminated
             mResult = TraceResults.Refracted
         Else
             mResult = TraceResults.NoIntersection
@@ -562,14 +562,14 @@ Public Class c2DRaytrace
                     Return
                 Else
                     r.Direction.Normalize()
-                    Dim k, refract As struPoint
+                    Dim k, refracted As struPoint
                     ' The normal is negated so that it faces against the incident ray, as Refract
                     ' expects, and the indices are passed in exit order. Refract writes the
                     ' refraction angle back into r.OutAngle.
                     k = Refract(-1 * LineNormal, r.Direction, s.RefractiveIndex, mEnvRI, r.OutAngle)
-                    refract = k
+                    refracted = k
                     ptGlobal(0) = StruPoint2Pointf(isec)
-                    ptGlobal(1) = StruPoint2Pointf(isec + refract)
+                    ptGlobal(1) = StruPoint2Pointf(isec + refracted)
                     r.RayType = c2DRay.RayTypes.Refracted
                     m.TransformPoints(ptGlobal)
                     mOutRay = r.Clone
@@ -580,11 +580,11 @@ Public Class c2DRaytrace
                 End If
             Else
                 r.Direction.Normalize()
-                Dim k, refract As struPoint
+                Dim k, refracted As struPoint
                 k = Refract(LineNormal, r.Direction, mEnvRI, s.RefractiveIndex, r.OutAngle)
-                refract = k
+                refracted = k
                 ptGlobal(0) = StruPoint2Pointf(isec)
-                ptGlobal(1) = StruPoint2Pointf(isec + refract)
+                ptGlobal(1) = StruPoint2Pointf(isec + refracted)
                 r.RayType = c2DRay.RayTypes.Refracted
                 m.TransformPoints(ptGlobal)
                 mOutRay = r.Clone

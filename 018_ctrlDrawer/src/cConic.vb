@@ -28,7 +28,10 @@ Partial Public Class cConic
             StartSegPnt = MyBase.StartSegPnt
         End Get
         Set(ByVal value As cSegmentPoint)
+            ' The central point follows the real end points, not only the constructor's.
+            If msPnt IsNot Nothing Then RemoveHandler msPnt.SegPntMoved, AddressOf UpdateCentralPnt
             MyBase.StartSegPnt = value
+            If value IsNot Nothing Then AddHandler value.SegPntMoved, AddressOf UpdateCentralPnt
         End Set
     End Property
     Public Overrides Property EndSegPnt() As cSegmentPoint
@@ -36,7 +39,10 @@ Partial Public Class cConic
             EndSegPnt = MyBase.EndSegPnt
         End Get
         Set(ByVal value As cSegmentPoint)
+            ' The central point follows the real end points, not only the constructor's.
+            If mePnt IsNot Nothing Then RemoveHandler mePnt.SegPntMoved, AddressOf UpdateCentralPnt
             MyBase.EndSegPnt = value
+            If value IsNot Nothing Then AddHandler value.SegPntMoved, AddressOf UpdateCentralPnt
         End Set
     End Property
 
@@ -239,8 +245,8 @@ Partial Public Class cConic
         Curve2.IsFresnel = IsFresnel
         Curve1.IsFaceted = IsFaceted
         Curve2.IsFaceted = IsFaceted
-        Curve1.FresnelingMethod = FacetizingMethod
-        Curve2.FresnelingMethod = FacetizingMethod
+        Curve1.FresnelingMethod = FresnelingMethod
+        Curve2.FresnelingMethod = FresnelingMethod
         Curve1.FresnelType = FresnelType
         Curve2.FresnelType = FresnelType
         Curve1.Fringe = Fringe

@@ -2,7 +2,7 @@
 ''' Elliptical arc between the start and end points, shaped by one control point at Item(1) that
 ''' moves only in Y. Both radii are recomputed on every GetLocalY call.
 ''' </summary>
-Public Class cEllipse
+Partial Public Class cEllipse
     Inherits cSpline
 
     Private mRadiusX As Double

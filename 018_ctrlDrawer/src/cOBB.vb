@@ -1,6 +1,6 @@
 Imports System.Drawing
 
-Public Class cOBB
+Partial Public Class cOBB
     Private mBOX As RectangleF
 
     Public Property OBB() As RectangleF

@@ -6,7 +6,7 @@ Imports MathTool
 ''' control points and parameters in 1-based VB collections. It maps data coordinates to the screen
 ''' through mTransformMatrix.
 ''' </summary>
-Public MustInherit Class cSegment
+Partial Public MustInherit Class cSegment
     ''' <summary>
     ''' These names are also the type text written by ToString, the type names compared in
     ''' StringToObject and the item names built in InitPopupMenu. Renaming a member breaks saved
@@ -897,6 +897,7 @@ Public MustInherit Class cSegment
         text = text & "IsFaceted:" & Me.mIsFaceted & separator
         text = text & "FacetizingMethod:" & Me.FacetizingMethod & separator
         text = text & "FacetSegNum:" & Me.FacetSegNum & separator
+        text = text & "Name:" & Me.mAliasName & separator
 
         ' The control point count must stay the last field, because on loading every line after it
         ' is treated as control point text.
@@ -960,6 +961,8 @@ Public MustInherit Class cSegment
                         line.EndSegPnt = segpnt
                     Case "objectid"
                         line.ObjectID = CInt(vItem(1))
+                    Case "name"
+                        line.Name = vItem(1)
                     Case "isreflector"
                         If LCase(vItem(1)) = "true" Then
                             line.IsReflector = True
@@ -1002,6 +1005,8 @@ Public MustInherit Class cSegment
                         splineseg.EndSegPnt = segpnt
                     Case "objectid"
                         splineseg.ObjectID = CInt(vItem(1))
+                    Case "name"
+                        splineseg.Name = vItem(1)
                     Case "isreflector"
                         If LCase(vItem(1)) = "true" Then
                             splineseg.IsReflector = True
@@ -1118,6 +1123,8 @@ Public MustInherit Class cSegment
                         sphereseg.EndSegPnt = segpnt
                     Case "objectid"
                         sphereseg.ObjectID = CInt(vItem(1))
+                    Case "name"
+                        sphereseg.Name = vItem(1)
                     Case "isreflector"
                         If LCase(vItem(1)) = "true" Then
                             sphereseg.IsReflector = True
@@ -1221,6 +1228,8 @@ Public MustInherit Class cSegment
                         ellipseseg.EndSegPnt = segpnt
                     Case "objectid"
                         ellipseseg.ObjectID = CInt(vItem(1))
+                    Case "name"
+                        ellipseseg.Name = vItem(1)
                     Case "isreflector"
                         If LCase(vItem(1)) = "true" Then
                             ellipseseg.IsReflector = True
@@ -1324,6 +1333,8 @@ Public MustInherit Class cSegment
                         conicseg.EndSegPnt = segpnt
                     Case "objectid"
                         conicseg.ObjectID = CInt(vItem(1))
+                    Case "name"
+                        conicseg.Name = vItem(1)
                     Case "isreflector"
                         If LCase(vItem(1)) = "true" Then
                             conicseg.IsReflector = True

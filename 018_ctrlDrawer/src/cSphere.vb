@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Circular-arc segment whose shape comes from one control point and the radius.
 ''' </summary>
-Public Class cSphere
+Partial Public Class cSphere
     Inherits cSpline
     Private mRadius As Double 'radius
     Private mCenter As PointF 'center of circle
@@ -105,8 +105,8 @@ Public Class cSphere
         Curve2.IsFresnel = IsFresnel
         Curve1.IsFaceted = IsFaceted
         Curve2.IsFaceted = IsFaceted
-        Curve1.FresnelingMethod = CType(FacetizingMethod, cSegment.FresnelizingMethods)
-        Curve2.FresnelingMethod = CType(FacetizingMethod, cSegment.FresnelizingMethods)
+        Curve1.FresnelingMethod = FresnelingMethod
+        Curve2.FresnelingMethod = FresnelingMethod
         Curve1.FresnelType = FresnelType
         Curve2.FresnelType = FresnelType
         Curve1.Fringe = Fringe

@@ -8,7 +8,7 @@ Imports clsParser
 Imports MathTool
 
 Partial Public Class cSpline
-    Inherits ctrlDrawer.cSegment
+    Inherits cSegment
 
     Public Overrides Sub DrawCurve(ByVal g As System.Drawing.Graphics, ByVal sPntCoord As System.Drawing.Point, ByVal ePntCoord As System.Drawing.Point)
 

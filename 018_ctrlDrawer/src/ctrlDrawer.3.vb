@@ -291,9 +291,9 @@ Partial Public Class ctrlDrawer
                 Else
                     If TypeOf Seg Is cSphere Or TypeOf Seg Is cEllipse Then
 
-                        ' For a sphere or ellipse the mirror curve's second control point is
+                        ' For a sphere or ellipse the mirror curve's only control point is
                         ' returned directly, without a position match.
-                        Return Seg1.GetCtrlPnt.Item(2)
+                        Return Seg1.GetCtrlPnt.Item(1)
                     Else
                         For Each CtrlPnt As cSegmentPoint In Seg1.GetCtrlPnt()
                             If dist(CtrlPnt.Position, New PointF(Pnt.Position.X * -1.0!, Pnt.Position.Y)) < 0.001 And CtrlPnt.ObjectID = Pnt.ObjectID Then

@@ -500,7 +500,7 @@ Partial Public Class ctrlDrawer
     ''' same center. A zoom-in step scales mSize by 1.1, for example 100x80 to 110x88. A zoom-out
     ''' step divides by 1.1.
     ''' </summary>
-    Private Sub ctrlDrawer_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub ctrlDrawer_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel
 
         Dim Pos As PointF = ConvertMousePosToRealPos(e.Location)
 

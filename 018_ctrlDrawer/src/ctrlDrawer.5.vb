@@ -397,7 +397,7 @@ ContinueNextSeg:
 
 #Region "Others"
 
-    Private Sub ctrlDrawer_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub ctrlDrawer_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         ' Painting the control forces the canvas to redraw as well.
         picCanvas.Invalidate()
     End Sub

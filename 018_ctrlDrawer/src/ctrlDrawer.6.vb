@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports System.Math
 Imports System.Drawing.Drawing2D
-Imports System.String
 Imports MathTool
 Imports clsParser
 Imports clsTPBasicClass
@@ -109,7 +108,7 @@ Partial Public Class ctrlDrawer
         myCmd = Replace(myCmd, "\", Chr(34))
         SollaTor.SendCommand(myCmd)
 
-        myCmd = "(define sweep (sweep:law (tools:face-in-body 0 sheet) (position " & _CStr(midpoint.X, 5) & " 0 " & _CStr(midpoint.Y, 5) & _
+        myCmd = "(define sweep (sweep:law (tools:face-in-body 0 sheet) (position " & _CStr(midpoint.X * 10 ^ mUnit, 5) & " 0 " & _CStr(midpoint.Y * 10 ^ mUnit, 5) & _
                ") (gvector " & _CStr(directline.X, 5) & " 0 " & _CStr(directline.Y, 5) & ") op))"
         SollaTor.SendCommand(myCmd)
 
@@ -320,13 +319,13 @@ Nextp:
         Dim obb As cOBB
         For Each p In mSeg
             If p.ObjectID = objID_1 Then
-                obb = p.OBB
+                obb = p.GetGlobalOBB()
                 nearestX = Min(nearestX, obb.OBB.Left)
                 farestX = Max(farestX, obb.OBB.Right)
                 lowestY = Min(lowestY, obb.OBB.Bottom)
                 highestY = Max(highestY, obb.OBB.Top)
             ElseIf p.ObjectID = objID_2 Then
-                obb = p.OBB
+                obb = p.GetGlobalOBB()
                 Dim y3, y4 As Double
                 ' Maps profile 2's Y range onto profile 1's central height: y' = origin1 + (y -
                 ' origin2) * HeightRatio. With origin1 = 0, Height = 10, origin2 = 2 and Height2 =

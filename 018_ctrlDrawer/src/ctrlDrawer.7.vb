@@ -753,7 +753,7 @@ OUTT:
 
 #Region "Everything related to unit systems"
 
-    Private Sub ctrlDrawer_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ctrlDrawer_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         CalculateScalingFactor()
         mNeedRefreshBitmap = True
     End Sub
@@ -781,8 +781,8 @@ OUTT:
         ' direction.
         mUp = saveUp
         mRotationAxisDir += 1
-        ' The direction stops at PosY and does not wrap around.
-        If mRotationAxisDir > ScreenDirs.PosY Then
+        ' After NegX the direction wraps back to PosY.
+        If mRotationAxisDir > ScreenDirs.NegX Then
             mRotationAxisDir = ScreenDirs.PosY
         End If
 

@@ -195,7 +195,7 @@ Partial Public Class ctrlDrawer
 
 #Region "Child events"
 
-    Private Sub ctrlDrawer_ValueChanged(ByVal sender As Object)
+    Private Sub ctrlDrawer_ValueChanged(ByVal sender As Object) Handles Me.ValueChanged
         If TypeOf sender Is cSegmentPoint Then
             Dim segpnt As cSegmentPoint = CType(sender, cSegmentPoint)
             ' Only points without a parent are handled here; control point changes do not reach
@@ -398,7 +398,7 @@ End Class
     ''' A design value bound to a target object, with optional bounds, that can be saved to text and
     ''' read back.
     ''' </summary>
-    Public Class cVariableItem
+    Partial Public Class cVariableItem
 
         ''' <summary>
         ''' These numbers are written into saved text by ToString and read back by StringToObject,

@@ -2,7 +2,7 @@ Imports MathTool
 
 Partial Public Class ctrlDrawer
 #Region "Declare Events of User Interface"
-    Public Event MouseMove As MouseMoveEventHandler
+    Public Shadows Event MouseMove As MouseMoveEventHandler
 
     Public Event SegmentSelected As SegmentSelectedEventHandler
     Public Event ValueChanged As ValueChangedEventHandler
@@ -481,7 +481,7 @@ Partial Public Class ctrlDrawer
 
 #End Region
 
-    Private Sub ctrlDrawer_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub ctrlDrawer_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         ' Shift is tested before Control, so holding both starts a ray array, never a fan. A new
         ' array starts only while a ray is being drawn and its reference ray already exists.
         ' Otherwise Shift only changes the cursor.
@@ -507,7 +507,7 @@ Partial Public Class ctrlDrawer
     ''' Releasing any key ends both fan and array generation and restores the cursor, even if a
     ''' modifier key is still held.
     ''' </summary>
-    Private Sub ctrlDrawer_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub ctrlDrawer_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         picCanvas.Cursor = Cursors.Default
         mGeneratingRayFan = False
         mGeneratingRayArray = False
@@ -515,7 +515,7 @@ Partial Public Class ctrlDrawer
 
 
 #Region "Initialization"
-    Private Sub ctrlDrawer_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ctrlDrawer_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         mSegPnt = New Collection
         mSeg = New Collection
         mVariablePool = New Collection

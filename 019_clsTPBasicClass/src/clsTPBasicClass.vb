@@ -202,7 +202,7 @@ Public Class clsTPBasicClass
                 Exit Sub
             End If
             For Each ps In protraceps
-                If InStr(LCase(ps.ProcessName), "sollator") > 0 Then
+                If InStr(LCase(ProcessNameOf(ps)), "sollator") > 0 Then
                     ps.Kill()
                     Exit Sub
 
@@ -223,25 +223,24 @@ Public Class clsTPBasicClass
 
         If AutoSearch Then
             Dim SerialNo As Integer
-            ' Install info is a flat array in groups of three: index i*3+1 holds a version string
-            ' and i*3+2 a folder. Fewer than three entries means nothing to launch.
+            ' Install info is a flat array in groups of four: index i*4+1 holds a version string
+            ' and i*4+3 a folder. Fewer than four entries means nothing to launch.
             Dim AllInstallInfo() As String = Subroutines.GetSollaTorInstallInfo()
-            If AllInstallInfo.Length < 3 Then Exit Sub
+            If AllInstallInfo.Length < 4 Then Exit Sub
             Dim len As Integer = AllInstallInfo.Length
             Dim i As Integer
             Dim TMPver As System.Version
             Dim Highestver As System.Version = New System.Version(AllInstallInfo(1))
             SerialNo = 0
-            ' Picks the highest version. With 6 entries (two installs) only i = 1 is compared
-            ' against the first group, reading index 4.
-            For i = 1 To len / 3 - 1
-                TMPver = New System.Version(AllInstallInfo(i * 3 + 1))
+            ' Picks the highest version.
+            For i = 1 To len / 4 - 1
+                TMPver = New System.Version(AllInstallInfo(i * 4 + 1))
                 If TMPver > Highestver Then
                     Highestver = TMPver.Clone
                     SerialNo = i
                 End If
             Next
-            Dim alltpexe() As String = IO.Directory.GetFiles(AllInstallInfo(SerialNo * 3 + 2), "*.exe")
+            Dim alltpexe() As String = IO.Directory.GetFiles(AllInstallInfo(SerialNo * 4 + 3), "*.exe")
             If alltpexe Is Nothing Then Exit Sub
             Dim filename As String
             For i = 0 To alltpexe.Length - 1
@@ -249,7 +248,7 @@ Public Class clsTPBasicClass
                 ' Every executable in the chosen folder whose name contains "sollator" is started,
                 ' not just the first.
                 If InStr(LCase(filename), "sollator") > 0 Then
-                    mSollaTorFile = filename
+                    mSollaTorFile = alltpexe(i)
                     Dim TP As Process = Process.Start(alltpexe(i))
                 End If
             Next
@@ -290,7 +289,7 @@ Public Class clsTPBasicClass
             Return False
         End If
         For Each ps In protraceps
-            If InStr(LCase(ps.ProcessName), "sollator") > 0 Then
+            If InStr(LCase(ProcessNameOf(ps)), "sollator") > 0 Then
 
                 Return True
 
@@ -312,13 +311,17 @@ Public Class clsTPBasicClass
         If protraceps Is Nothing Or protraceps.Length = 0 Then
             Exit Function
         End If
+        ' The IDs gather in a local array: inside this function GetTPProcessID(num) would be a
+        ' recursive call, not an element of the result.
+        Dim ids() As Integer = Nothing
         For Each ps In protraceps
-            If InStr(LCase(ps.ProcessName), "sollator") > 0 Then
-                ReDim Preserve GetTPProcessID(num)
-                GetTPProcessID(num) = ps.Id
+            If InStr(LCase(ProcessNameOf(ps)), "sollator") > 0 Then
+                ReDim Preserve ids(num)
+                ids(num) = ps.Id
                 num += 1
             End If
         Next
+        Return ids
 
     End Function
     Public Sub ExecuteScheme(ByVal SchemeSubName As String)
@@ -540,7 +543,7 @@ Public Class clsTPBasicClass
         End If
 
         Try
-            mDDE = New DDEClient.clsDDEClient(DDEClient.clsDDEClient.DDEServerTypes.LENSAx_for_DLL_layers, DDEClient.clsDDEClient.DDETopicTypes.OpenAccess)
+            mDDE = New DDEClient.clsDDEClient(DDEClient.clsDDEClient.DDEServerTypes.SollaTor, DDEClient.clsDDEClient.DDETopicTypes.SollaTor_Scheme)
             mDDE.Unicode = mUnicode
             mDDE.TimeOut = mDDETimeOut
 
@@ -569,7 +572,7 @@ Public Class clsTPBasicClass
 
         Dim TMP() As Integer = GetTPProcessID()
         ' Keeps the first matching process ID.
-        mTPProcessID = TMP(0)
+        If TMP IsNot Nothing Then mTPProcessID = TMP(0)
 
         Return True
 
@@ -716,6 +719,18 @@ Public Class clsTPBasicClass
 
 
     End Sub
+
+    ''' <summary>
+    ''' Under Mono a listed process that has exited since throws on ProcessName; it then counts as
+    ''' no match.
+    ''' </summary>
+    Private Shared Function ProcessNameOf(ByVal ps As Process) As String
+        Try
+            Return ps.ProcessName
+        Catch ex As InvalidOperationException
+            Return ""
+        End Try
+    End Function
 
     Public Function GetCurrentUsedSQLiteDatabasePath() As String
         GetCurrentUsedSQLiteDatabasePath = SendCommand("(file:get-property-database)")
