@@ -149,8 +149,8 @@ Partial Public Class Dialog_SaveFile_Table
                     End If
                 End If
 
-                ' This runs even when no surface property file was written above, for example when
-                ' gWvList is empty.
+                ' Skipped when no surface property file was written above, for example when gWvList
+                ' is empty.
                 If System.IO.File.Exists(SavePath) Then ExportSrcFile(SavePath, CatalogName, PropertyName, SValue)
 
 

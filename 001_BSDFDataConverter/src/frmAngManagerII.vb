@@ -216,10 +216,9 @@ Public Class frmAngManagerII
                     .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", .Light)
                     .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.AlphaBlend, "AlphaBlend", .AlphaBlend)
                     .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Wired, "Wired/Solid", .Wireframe)
-                    ' D3DGraphChart has no Line, Property or About menu items:
-                    '.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Line)
-                    '.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Property)
-                    '.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.About)
+                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Line)
+                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Property)
+                    .AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.About)
                     .UserOperation.AllowUserScale = True
                     .RemoveCallbackProc()
                     .SetColorBar(D3DGraphicChart.ColorModes.ColorBar_Abs, 16, 0, 8)

@@ -176,7 +176,7 @@ Module modABgOptimization
                 If Not My.Forms.m_Dialog_SaveFile_ABg Is Nothing Then Dialog_SaveFile_ABg.Close()
                 gDialogSave_ABg_Chk = False
                 gDialogSave_Table_Chk = False
-            ' TotalFail is ignored silently. Any other result that is not OK throws.
+            ' NoResult is ignored silently. Any other result that is not FindBestSolution throws.
             Case clsSimplexAlgo.OptimResults.NoResult
             Case Else
                 Throw New Exception("Fail in searching fitted A, B and g")

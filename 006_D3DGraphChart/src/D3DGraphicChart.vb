@@ -312,6 +312,12 @@ Public Class D3DGraphicChart
             XYView
             YZView
             XZView
+            ' Items 001 and 023 add that only enable the menu; no entry of their own is shown.
+            N_A
+            Help
+            Line
+            [Property]
+            About
         End Enum
 
 #End Region

@@ -20,7 +20,7 @@ Partial Public Class frmMain
         Return CType(-1, PlotItems)
     End Function
 
-    Private Sub tcFluo_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tcFluo_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tcFluo.SelectedIndexChanged
         '切换编辑不同的曲线
 
         Select Case tcFluo.SelectedIndex
@@ -218,12 +218,12 @@ Partial Public Class frmMain
     End Function
 
 
-    Private Sub CIEPlot_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub CIEPlot_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles CIEPlot.MouseUp
         '更新颜色图
         pbRainbow.Refresh()
     End Sub
 
-    Private Sub CIEPlot_UpdateColorInfo(ByVal PICPos As System.Drawing.Point, ByVal CIExy As System.Drawing.PointF, ByVal RGB As System.Drawing.Color, ByVal CCT As Double)
+    Private Sub CIEPlot_UpdateColorInfo(ByVal PICPos As System.Drawing.Point, ByVal CIExy As System.Drawing.PointF, ByVal RGB As System.Drawing.Color, ByVal CCT As Double) Handles CIEPlot.UpdateColorInfo
         ' "#K" rounds to a whole number, so 6504.3 shows as "6504K".
         lblCCT.Text = "CCT:" & Format(CCT, "#K")
         lblRGB.Text = "R:" & RGB.R & " G:" & RGB.G & " B:" & RGB.B
@@ -360,7 +360,7 @@ Partial Public Class frmMain
         End With
     End Sub
 
-    Private Sub txtWV1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtWV1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtWV1.TextChanged
         '手动修改时
         If Not mTextManualInput Then
             Exit Sub
@@ -388,7 +388,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub txtWV2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtWV2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtWV2.TextChanged
         '手动修改时
         If Not mTextManualInput Then
             Exit Sub
@@ -411,7 +411,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub txtINT1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtINT1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtINT1.TextChanged
         '手动修改时
         If Not mTextManualInput Then
             Exit Sub
@@ -434,7 +434,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub txtINT2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub txtINT2_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtINT2.TextChanged
         '手动修改时
         If Not mTextManualInput Then
             Exit Sub

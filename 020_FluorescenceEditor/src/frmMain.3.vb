@@ -99,7 +99,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "Handles"
-    Private Sub cbSetRef1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cbSetRef1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbSetRef1.Click
         Dim wb As ctrlwbEx
         wb = GetEditingWB(-1)
         If cbSetRef1.Checked = True Then
@@ -107,7 +107,7 @@ Partial Public Class frmMain
 
         End If
     End Sub
-    Private Sub cbSetRef2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cbSetRef2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbSetRef2.Click
         Dim wb As ctrlwbEx
         wb = GetEditingWB(-1)
         If cbSetRef2.Checked = True Then
@@ -115,7 +115,7 @@ Partial Public Class frmMain
 
         End If
     End Sub
-    Private Sub ctrlBMP_ClickOnLayer(ByVal LayerName As String)
+    Private Sub ctrlBMP_ClickOnLayer(ByVal LayerName As String) Handles ctrlBMP.ClickOnLayer
         If LayerName = "input" Then
             If ctrlBMP.GetLayerStatus("input") = True Then
                 'Source plot layer on
@@ -317,7 +317,7 @@ Partial Public Class frmMain
         End Select
     End Sub
 
-    Private Sub chkA_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub chkA_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkA.Click
         If chkA.Checked = True Then
             wbA.Enabled = True
             wbA.Refresh()
@@ -326,7 +326,7 @@ Partial Public Class frmMain
             wbA.Refresh()
         End If
     End Sub
-    Private Sub tbAbRatio_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub tbAbRatio_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbAbRatio.MouseUp
         txtResidueFlux.Text = tbAbRatio.Value
 
         If rbSolveResidue.Checked Then rbSolveThickness.Checked = True
@@ -357,7 +357,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub pbLogo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub pbLogo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pbLogo.Click
         System.Diagnostics.Process.Start("http://www.vendor.example")
     End Sub
 
@@ -417,7 +417,7 @@ Partial Public Class frmMain
 
 #End Region
 
-    Private Sub tcCIE_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tcCIE_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tcCIE.SelectedIndexChanged
         '(1)Actice the residue plot tab
         If tcCIE.SelectedIndex = 1 Then
             tbAbRatio_MouseUp(tbAbRatio, _
@@ -446,7 +446,7 @@ Partial Public Class frmMain
         End If
         RelocateItem()
     End Sub
-    Private Sub Tool_File_Save_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Tool_File_Save_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tool_File_Save.Click
 
         SaveFileDialog1.Filter = "FluoEditor File(*.flu)|*.flu"
         If SaveFileDialog1.ShowDialog() = DialogResult.Cancel Then Exit Sub
@@ -454,7 +454,7 @@ Partial Public Class frmMain
         SaveFile(SaveFileDialog1.FileName)
     End Sub
 
-    Private Sub Tool_File_Load_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Tool_File_Load_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tool_File_Load.Click
 
         OpenFileDialog1.Filter = "FluoEditor File(*.flu)|*.flu"
         If OpenFileDialog1.ShowDialog() = DialogResult.Cancel Then
@@ -464,12 +464,12 @@ Partial Public Class frmMain
         LoadFile(OpenFileDialog1.FileName)
     End Sub
 
-    Private Sub Tool_File_Exit_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Tool_File_Exit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tool_File_Exit.Click
 
         End
     End Sub
 
-    Private Sub Tool_File_Export_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Tool_File_Export_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tool_File_Export.Click
 
         Dim tX() As Double = Nothing
         Dim tY() As Double = Nothing
@@ -548,7 +548,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub ResiduePlotCal_Success()
+    Private Sub ResiduePlotCal_Success() Handles ResiduePlotCal.Success
         Try
             Dim tM As New System.Windows.Forms.MethodInvoker(AddressOf UpdateRediduePlotInfo)
             Me.BeginInvoke(tM)
@@ -594,7 +594,7 @@ Partial Public Class frmMain
     End Sub
 
 #Region "Add residue solving code"
-    Private Sub btnSolve_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnSolve_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSolve.Click
         If rbSolveResidue.Checked Then
             ResiduePlotCal.SolveMode = clsResiduePlotUpdater.SolveModes.ResidueFlux
         ElseIf rbSolveConcentration.Checked Then
@@ -613,7 +613,7 @@ Partial Public Class frmMain
             ResiduePlotCal.ExEquation = ""
         End If
         ResiduePlotCal.tr = txtResidueFlux.Text / 100
-        tbAbRatio.Value = txtResidueFlux.Text
+        tbAbRatio.Value = Math.Max(0, Math.Min(100, CDbl(txtResidueFlux.Text)))
         lblARatio.Text = tbAbRatio.Value & "%"
         ResiduePlotCal.Concentration = txtConcentration.Text
         ResiduePlotCal.Thickness = txtThickness.Text
@@ -623,7 +623,7 @@ Partial Public Class frmMain
         txtMixCRI.Text = ""
     End Sub
 
-    Private Sub chkUserDefinedEx_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub chkUserDefinedEx_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkUserDefinedEx.CheckedChanged
         If chkUserDefinedEx.Checked Then
             Label7.Enabled = True
             txtExEq.Enabled = True

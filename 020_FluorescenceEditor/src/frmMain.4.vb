@@ -139,14 +139,16 @@ Partial Public Class frmMain
           CurrentThetaCount = 0
           OldTheta = -1
           OldPhi = -1
-        ElseIf OldTheta <> _CSng(strArray(2)) Then
+        End If
+        If OldTheta <> _CSng(strArray(2)) Then
           CurrentWLCount += 1
           CurrentThetaCount = 0
           OldPhi = -1
           ReDim Preserve PhiArray(CurrentWLCount - 1)
           PhiArray(UBound(PhiArray)) = _CDbl(strArray(2)) * Math.PI / 180
           OldTheta = _CSng(strArray(2))
-        ElseIf OldPhi <> _CSng(strArray(3)) Then
+        End If
+        If OldPhi <> _CSng(strArray(3)) Then
           CurrentThetaCount += 1
           ReDim Preserve ThetaArray(CurrentThetaCount - 1)
           ThetaArray(UBound(ThetaArray)) = _CDbl(strArray(3)) * Math.PI / 180
@@ -321,19 +323,19 @@ Partial Public Class frmMain
   ''' Clearing any one plot disables both reference boxes, even if another plot still has a
   ''' background.
   ''' </summary>
-  Private Sub wbEm_ClearAll()
+  Private Sub wbEm_ClearAll() Handles wbEm.ClearAll
     PastedBgOrNotwbEm = False
     cbSetRef1.Enabled = PastedBgOrNotwbEm
     cbSetRef2.Enabled = PastedBgOrNotwbEm
   End Sub
 
-  Private Sub wbEx_ClearAll()
+  Private Sub wbEx_ClearAll() Handles wbEx.ClearAll
     PastedBgOrNotwbEx = False
     cbSetRef1.Enabled = PastedBgOrNotwbEx
     cbSetRef2.Enabled = PastedBgOrNotwbEx
   End Sub
 
-  Private Sub wbS_ClearAll()
+  Private Sub wbS_ClearAll() Handles wbS.ClearAll
     PastedBgOrNotwbS = False
     cbSetRef1.Enabled = PastedBgOrNotwbS
     cbSetRef2.Enabled = PastedBgOrNotwbS
@@ -377,7 +379,7 @@ Partial Public Class frmMain
   ''' Uses fixed positions: three rows 24 px apart, radio buttons at x 15, text boxes at 116 and
   ''' labels at 191.
   ''' </summary>
-  Private Sub tbResidue_Resize(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub tbResidue_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles tbResidue.Resize
     rbSolveResidue.Location = New Size(15, 12)
     rbSolveConcentration.Location = New Size(15, 36)
     rbSolveThickness.Location = New Size(15, 60)
@@ -393,7 +395,7 @@ Partial Public Class frmMain
 #End Region
 
 #Region "About window part"
-  Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AboutToolStripMenuItem.Click
     AboutBox.Show()
     AboutBox.BringToFront()
   End Sub
@@ -405,7 +407,7 @@ Partial Public Class frmMain
   ''' A failed parse shows a warning but leaves that property unchanged, and CalCRI still runs with
   ''' the previous value.
   ''' </summary>
-  Private Sub btnCRI_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub btnCRI_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCRI.Click
     Try
       ResiduePlotCal.SrcRefCT = CDbl(txtSrcRefCT.Text)
     Catch ex As Exception
@@ -423,7 +425,7 @@ Partial Public Class frmMain
   ''' BeginInvoke queues UpdateCRI on the form's UI thread without waiting. Any exception, such as a
   ''' missing window handle, is swallowed and the CRI boxes stay unchanged.
   ''' </summary>
-  Private Sub CRICal_Success()
+  Private Sub CRICal_Success() Handles ResiduePlotCal.CRICalSuccess
     Try
 
       Me.BeginInvoke(CType(AddressOf UpdateCRI, MethodInvoker))
@@ -453,17 +455,17 @@ Partial Public Class frmMain
   ''' <summary>
   ''' Clears the shown CRI so it is never displayed next to a reference CT it was not computed from.
   ''' </summary>
-  Private Sub txtSrcRefCT_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub txtSrcRefCT_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtSrcRefCT.TextChanged
     txtSrcCRI.Text = ""
   End Sub
 
-  Private Sub txtMixRefCT_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub txtMixRefCT_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtMixRefCT.TextChanged
     txtMixCRI.Text = ""
   End Sub
 #End Region
 
 #Region "Help topic part"
-  Private Sub HelpTopicToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub HelpTopicToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles HelpTopicToolStripMenuItem.Click
     Help.ShowHelp(Me, HelpProvider1.HelpNamespace)
   End Sub
 
@@ -509,11 +511,11 @@ Partial Public Class frmMain
     RelocateItem()
   End Sub
 #Region "bgr input item"
-  Private Sub FluorescencePropertyPlotToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub FluorescencePropertyPlotToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles FluorescencePropertyPlotToolStripMenuItem.Click
     Call frmMakeFluBG.Show()
   End Sub
 
-  Private Sub SrcPropertyPlotToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub SrcPropertyPlotToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles SrcPropertyPlotToolStripMenuItem.Click
     Call frmMakeSrcBG.Show()
   End Sub
 

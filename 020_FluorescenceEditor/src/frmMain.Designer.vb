@@ -155,8 +155,8 @@ Partial Class frmMain
         Me.Chart2DBG._LabelX_Digit = "0.000"
         Me.Chart2DBG._LabelY_Digit = "0.000"
         Me.Chart2DBG._LegendPos = New Double() {0.0R, 0.0R}
-        Me.Chart2DBG._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear
-        Me.Chart2DBG._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear
+        Me.Chart2DBG._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
+        Me.Chart2DBG._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
         Me.Chart2DBG._SetBorderSize = New Integer() {40, 60, 80, 40}
         Me.Chart2DBG._SetDataRange = New Double() {0.0R, 1.0R, 0.0R, 1.0R}
         Me.Chart2DBG._SetTickNum_x = 6
@@ -666,8 +666,8 @@ Partial Class frmMain
         Me.Chart2D._LabelX_Digit = "0.000"
         Me.Chart2D._LabelY_Digit = "0.000"
         Me.Chart2D._LegendPos = New Double() {0.0R, 0.0R}
-        Me.Chart2D._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear
-        Me.Chart2D._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear
+        Me.Chart2D._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
+        Me.Chart2D._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
         Me.Chart2D._SetBorderSize = New Integer() {10, 30, 40, 10}
         Me.Chart2D._SetDataRange = New Double() {0.0R, 1.0R, 0.0R, 1.0R}
         Me.Chart2D._SetTickNum_x = 3
@@ -870,7 +870,7 @@ Partial Class frmMain
         Me.ctrlBMP.Location = New System.Drawing.Point(25, 16)
         Me.ctrlBMP.Name = "ctrlBMP"
         Me.ctrlBMP.Size = New System.Drawing.Size(332, 211)
-        Me.ctrlBMP.SizeMode = ctrlBMPButtons.ctrlBitmapButtons.SizeModes.Stretched
+        Me.ctrlBMP.SizeMode = ctrlBMPButtons.ctrlBitmapButtons.SizeModes.Stretch
         Me.ctrlBMP.TabIndex = 0
         '
         'ToolStrip1

@@ -119,7 +119,7 @@ Partial Public Class frmMain
     Private mEditingItem As PlotItems = -1
 
     ''' <summary>
-    ''' Stays Nothing until data is assigned, so any use before loading must check for Nothing.
+    ''' Created by frmMain_Load and replaced by LoadFile.
     ''' </summary>
     Private mFluoData As clsData
 

@@ -122,9 +122,8 @@ Public Class frmAngularEditor
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", .Light)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.AlphaBlend, "AlphaBlend", .AlphaBlend)
                 .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Wired, "Wired/Solid", .Wireframe)
-                ' D3DGraphChart has no N_A or Help menu items:
-                '.AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.N_A)
-                '.AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Help)
+                .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.N_A)
+                .AddNewPopupMenuItem(D3DGraphChart.D3DGraphicChart.cOperation.PopupMenuItems.Help)
                 .UserOperation.AllowUserScale = True
 
                 .RemoveCallbackProc()
