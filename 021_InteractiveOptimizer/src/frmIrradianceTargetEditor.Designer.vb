@@ -57,9 +57,9 @@ Partial Class frmIrradianceTargetEditor
         '
         Me.CtlChartClicker1.AutoAddBoundaryPnt = True
         Me.CtlChartClicker1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.CtlChartClicker1.ChartType = ctlChartClicker.ctlChartClicker.ChartMode.rectangular
+        Me.CtlChartClicker1.ChartType = ctlChartClicker.ctlChartClicker.ChartMode.Rect
         Me.CtlChartClicker1.CtrlPntColor = System.Drawing.Color.Red
-        Me.CtlChartClicker1.EditableArea = ctlChartClicker.ctlChartClicker.EditableAreas.All
+        Me.CtlChartClicker1.EditableArea = ctlChartClicker.ctlChartClicker.EditableAreas.Whole
         Me.CtlChartClicker1.FitPntCount = 150
         Me.CtlChartClicker1.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.CtlChartClicker1.HiBound = 90

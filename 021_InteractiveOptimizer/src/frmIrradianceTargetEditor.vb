@@ -70,6 +70,23 @@ Public Class frmIrradianceTargetEditor
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' The marker is hovered within 6 px of the cross point and, while the button is held on it,
+    ''' dragged: the cross follows the mouse in the map's -0.5..0.5 units.
+    ''' </summary>
+    Private Sub picMap_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picMap.MouseMove
+        Dim w As Integer = picMap.ClientSize.Width, h As Integer = picMap.ClientSize.Height
+        If mMovingMark Then
+            CrossPosition = New PointF(CSng(Math.Min(Math.Max(e.X / w, 0), 1) - 0.5), CSng(0.5 - Math.Min(Math.Max(e.Y / h, 0), 1)))
+            txtPosition.Text = "(" & CrossPosition.X.ToString & "," & CrossPosition.Y.ToString & ")"
+        Else
+            Dim onMark As Boolean = Math.Abs(e.X - w * (CrossPosition.X + 0.5)) <= 6 AndAlso Math.Abs(e.Y - h * (0.5 - CrossPosition.Y)) <= 6
+            If onMark = mMouseOnMark Then Exit Sub
+            mMouseOnMark = onMark
+        End If
+        picMap.Invalidate()
+    End Sub
+
     Private Sub picMap_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picMap.Click
 
     End Sub

@@ -16,7 +16,8 @@ Partial Public Class frmOptimization
 
         ' The working folder is checked on every Load. Everything after the mLoaded guard runs
         ' only once, so menus and handlers are not added twice.
-        mDefaultWorkingPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
+        ' Paths are kept with "\" only, as on Windows: a "/" in a map file name is turned into "|".
+        mDefaultWorkingPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Replace("/", "\")
         mDefaultWorkingPath = mDefaultWorkingPath + "\Contoso Optics\Interactive Optimizer"
         If My.Computer.FileSystem.DirectoryExists(mDefaultWorkingPath) = False Then
             My.Computer.FileSystem.CreateDirectory(mDefaultWorkingPath)
@@ -160,7 +161,7 @@ Partial Public Class frmOptimization
         Dim aTargetRow As Integer = -1
         ' Column 1 holds the object ID and column 2 its name. Rows whose ID will not convert are
         ' skipped, the first match wins, and "" is returned when no row matches.
-        For i As Integer = 0 To dgvObject.RowCount
+        For i As Integer = 0 To dgvObject.RowCount - 1
 
             Try
 
@@ -526,7 +527,7 @@ Partial Public Class frmOptimization
             dgvVarList.Item(5, dgvVarList.RowCount - 1).Value = 1
 
             Dim aVar As New ctrlDrawer.cVariableItem
-            aVar.VariableType = ctrlDrawer.cVariableItem.VariableItem.UserDefined
+            aVar.VariableType = ctrlDrawer.cVariableItem.VariableItem.UserDefinedVariable
             aVar.Value = 0
             aVar.Lowerlimit = 1
             aVar.Upperlimit = 1
@@ -550,9 +551,9 @@ Partial Public Class frmOptimization
         dgvVarList.Item(5, mCurrentMouseOnRowID_variable + 1).Value = 1
 
         Dim aVar2 As New ctrlDrawer.cVariableItem
-        aVar2.VariableType = ctrlDrawer.cVariableItem.VariableItem.UserDefined
+        aVar2.VariableType = ctrlDrawer.cVariableItem.VariableItem.UserDefinedVariable
         aVar2.Value = 0
-        aVar2.Lowerlimit = -1
+        aVar2.Lowerlimit = 1
         aVar2.Upperlimit = 1
 
         ' VarPool is 1-based and sits one above the grid index, so inserting below grid row m
@@ -576,7 +577,7 @@ Partial Public Class frmOptimization
         ' at 0. The grid row is removed first, and the item is also removed from the drawer on
         ' frmEditor2.
         Dim aVar As ctrlDrawer.cVariableItem = CType(VarPool.Item(mCurrentMouseOnRowID_variable + 1), ctrlDrawer.cVariableItem)
-        frmEditor2.CtrlDrawer1.RemoveVariable(aVar)
+        frmEditor2.CtrlDrawer1.RemoveVariable(aVar.TargetObject, aVar.VariableType, aVar.Description)
         VarPool.Remove(mCurrentMouseOnRowID_variable + 1)
         mCurrentMouseOnRowID_variable = -1
 

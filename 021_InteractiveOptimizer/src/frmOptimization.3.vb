@@ -68,14 +68,14 @@ Partial Public Class frmOptimization
 
         For idx As Integer = 1 To VarPool.Count
             VarName = VarPool.Item(idx)
-            ' Only entries of type VariableName are compared; a duplicate description stops the
+            ' Only user-defined entries are compared; a duplicate description stops the
             ' start.
-            If VarName.VariableType = VariableItem.VariableName Then
+            If VarName.VariableType = VariableItem.UserDefinedVariable Then
                 For idx2 As Integer = idx + 1 To VarPool.Count
                     VarNameTemp = VarPool.Item(idx2)
-                    If VarNameTemp.VariableType = VariableItem.VariableName Then
+                    If VarNameTemp.VariableType = VariableItem.UserDefinedVariable Then
                         If VarName.Description = VarNameTemp.Description Then
-                            MsgBox("Duplicated variable name " & dgvVarList.Item(0, idx).Value.ToString & " found, please check!", MsgBoxStyle.OkOnly, "Error")
+                            MsgBox("Duplicated variable name " & dgvVarList.Item(0, idx - 1).Value.ToString & " found, please check!", MsgBoxStyle.OkOnly, "Error")
                             btnStart.Text = "Start"
                             Exit Sub
                         End If
@@ -175,7 +175,8 @@ Partial Public Class frmOptimization
                 ' The same "/" to "|" mapping is applied wherever a map file name is built, for
                 ' deleting, reading and copying, so all of them must stay consistent.
                 fname = fname.Replace("/", "|")
-                If My.Computer.FileSystem.FileExists(fname) Then My.Computer.FileSystem.DeleteFile(fname)
+                For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
+                Next
             Next
 
         End If
@@ -185,7 +186,8 @@ Partial Public Class frmOptimization
             For idx2 As Integer = 0 To UBound(mCandelalist)
                 Dim fname As String = mDefaultWorkingPath & "\!candela_" & mCandelalist(idx2)
                 fname = fname.Replace("/", "|")
-                If My.Computer.FileSystem.FileExists(fname) Then My.Computer.FileSystem.DeleteFile(fname)
+                For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
+                Next
             Next
 
         End If
@@ -194,7 +196,8 @@ Partial Public Class frmOptimization
             For idx2 As Integer = 0 To UBound(mCIExymaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!ciexy_" & mCIExymaplist(idx2)
                 fname = fname.Replace("/", "|")
-                If My.Computer.FileSystem.FileExists(fname) Then My.Computer.FileSystem.DeleteFile(fname)
+                For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
+                Next
             Next
 
         End If
@@ -203,7 +206,8 @@ Partial Public Class frmOptimization
             For idx2 As Integer = 0 To UBound(mCIEuvmaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!cieuv_" & mCIEuvmaplist(idx2)
                 fname = fname.Replace("/", "|")
-                If My.Computer.FileSystem.FileExists(fname) Then My.Computer.FileSystem.DeleteFile(fname)
+                For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
+                Next
             Next
 
         End If
@@ -256,7 +260,7 @@ Partial Public Class frmOptimization
         ReDim Preserve OptOperationType(0 To IteCnt)
         ' An action not listed here leaves the code at 0.
         Select Case CurrentSimplexOperationType
-            Case ActionTypes.SimplexStart
+            Case ActionTypes.InitialSimplex
                 OptOperationType(IteCnt) = 1
             Case ActionTypes.Reflection
                 OptOperationType(IteCnt) = 2
@@ -264,7 +268,7 @@ Partial Public Class frmOptimization
                 OptOperationType(IteCnt) = 3
             Case ActionTypes.Contraction
                 OptOperationType(IteCnt) = 4
-            Case ActionTypes.MultiContraction
+            Case ActionTypes.MultipleContraction
                 OptOperationType(IteCnt) = 5
         End Select
 
@@ -441,7 +445,7 @@ Partial Public Class frmOptimization
             Candelamap.Set_ThetaPhiTable_Target(TargetThetaList, TargetPhiList, TargetCandelaTP, 19, 6)
             ' The error is the weight from column 2 times the MSE. Example: weight 2 and MSE 0.5
             ' give 1.0. Double.Parse uses the current culture.
-            Dim Err As Double = Double.Parse(dgvOperand.Item(2, RowID).Value.ToString) * Candelamap.GetErrorValue(clsCandelaOptimization.ErrorTypes.MSE)
+            Dim Err As Double = Double.Parse(dgvOperand.Item(2, RowID).Value.ToString) * Candelamap.GetErrorValue(clsCandelaOptimization.ErrorTypes.Normalized_MaxValue_SingleSlice_Difference)
 
 
             Candelamap = Nothing
@@ -462,7 +466,7 @@ Partial Public Class frmOptimization
             ConvertThetaInt2ThetaPhiInt(TargetPhiList(0), TargetThetaList, targetCandelaArray2, targetThetaList2, targetPhiList2, targetCandelaTP2, 10)
 
             Candelamap.Set_ThetaPhiTable_Target(targetThetaList2, targetPhiList2, targetCandelaTP2, 19, 6)
-            Dim Err As Double = Double.Parse(dgvOperand.Item(2, RowID).Value.ToString) * Candelamap.GetErrorValue(clsCandelaOptimization.ErrorTypes.MSE)
+            Dim Err As Double = Double.Parse(dgvOperand.Item(2, RowID).Value.ToString) * Candelamap.GetErrorValue(clsCandelaOptimization.ErrorTypes.Normalized_MaxValue_SingleSlice_Difference)
 
 
             Candelamap = Nothing
@@ -506,8 +510,10 @@ Partial Public Class frmOptimization
         Dim tmpProfile As mapcalculate.Profile
 
         tmpProfile = New mapcalculate.Profile
-        tmpProfile.X = ProfileX
-        tmpProfile.Y = ProfileY
+        ' The target editor works in map-centred units (-0.5..0.5 of the map); the map takes its
+        ' own coordinates for the cross and 0..1 ratios along the cut.
+        tmpProfile.X = irrmap.LeftTopCorner.X + (ProfileX + 0.5) * irrmap.MapWidth
+        tmpProfile.Y = irrmap.LeftTopCorner.Y - (0.5 - ProfileY) * irrmap.MapHeight
         ' Only "h" (any case) selects horizontal; every other value, including empty, is vertical.
         If LCase(tmpStr2) = "h" Then
             tmpProfile.View = mapcalculate.ViewModes.Horizontal
@@ -515,9 +521,9 @@ Partial Public Class frmOptimization
             tmpProfile.View = mapcalculate.ViewModes.Vertical
         End If
 
-        tmpProfile.ratioXY = targetY
+        tmpProfile.ratioXY = targetY.Select(Function(v) v + 0.5).ToArray()
         tmpProfile.mZ = targetZ
-        irrmap.CompareMode = mapcalculate.ProfileCompareModes.MSE
+        irrmap.CompareMode = mapcalculate.ProfileCompareModes.MaxValue
         irrmap.AddTargetProfiles(tmpProfile)
 
         irrmap.ProfilesCompare()

@@ -148,7 +148,7 @@ Partial Public Class frmOptimization
                     End With
                 End If
             ElseIf dgvOperand.Item(0, e.RowIndex).Value = "CIEu'v'" Then
-                frmCIESelector.ctrlCIEPlot.CIEType = ctrlColorCalculator.ctrlColorCalculator.CIETypes.CIEu_v
+                frmCIESelector.ctrlCIEPlot.CIEType = ctrlColorCalculator.ctrlColorCalculator.CIETypes.CIEupvp
                 If dgvOperand.CurrentCell.Value <> "" Then
                     Dim tmp As String = dgvOperand.CurrentCell.Value
                     tmp = tmp.Replace("(", "")

@@ -216,7 +216,7 @@ Partial Public Class frmOptimization
 
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         SingleRun = False
-        mSavePath = txtPath.Text
+        mSavePath = txtPath.Text.Replace("/", "\")
         mPrefix = txtPrefix.Text
         ' The button caption selects the mode: "Start" begins a run and anything else stops the
         ' running one.

@@ -24,7 +24,7 @@ Partial Public Class frmOptimization
       If Me.Visible = False Then Me.Visible = True
       Call SetdgvOperandTemplate()
       Call SetdgvObjectTemplate()
-      frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Normal
+      frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.EditSeg
       ' Updates stay off while cells are filled, so CellValueChanged does not write loaded values
       ' into the drawer's objects.
       mManualUpdate = False
@@ -174,7 +174,7 @@ Partial Public Class frmOptimization
          Call UpdatedgvObject()
       End If
       ' After loading, the drawer goes back to Optimization mode and updates are turned back on.
-      frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Optimization
+      frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Optimizing
       mManualUpdate = True
    End Sub
    Private Sub InitComboCell(ByVal combo As DataGridViewComboBoxCell)
@@ -242,7 +242,7 @@ Partial Public Class frmOptimization
          Call UpdatedgvObject()
          ' The previous mode is saved and then restored when the form hides.
          mLastInterfaceMode = frmEditor2.CtrlDrawer1.InterfaceMode
-         frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Optimization
+         frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Optimizing
          mManualUpdate = True
       Else
          ' The mode saved on the last show is restored.

@@ -380,8 +380,8 @@ Partial Class frmOptimizationLog
         Me.c2dTrendChart._LabelX_Digit = "0"
         Me.c2dTrendChart._LabelY_Digit = "0.000"
         Me.c2dTrendChart._LegendPos = New Double() {0.0R, 0.0R}
-        Me.c2dTrendChart._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear
-        Me.c2dTrendChart._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear
+        Me.c2dTrendChart._ScaleType_x = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
+        Me.c2dTrendChart._ScaleType_y = ControL_GraphChart2D.Chart2D.ScaleTypes.Linear_Scale
         Me.c2dTrendChart._SetBorderSize = New Integer() {10, 50, 60, 20}
         Me.c2dTrendChart._SetDataRange = New Double() {0.0R, 1.0R, 0.0R, 1.0R}
         Me.c2dTrendChart._SetTickNum_x = 6

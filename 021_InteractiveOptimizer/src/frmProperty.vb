@@ -329,7 +329,7 @@ Public Class frmProperty
                     If Not tmpSegPnt.Parent Is Nothing AndAlso TypeOf tmpSegPnt.Parent Is cSphere Then
                         Dim pSphere As cSphere = tmpSegPnt.Parent
                         .Item(1, 2).Value = pSphere.GetControlPointDistance(tmpSegPnt)
-                    ElseIf Not tmpSegPnt.Parent Is Nothing AndAlso tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.OffsetX Then
+                    ElseIf Not tmpSegPnt.Parent Is Nothing AndAlso tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.Yonly Then
                         Dim pEllipse As cEllipse = tmpSegPnt.Parent
                         .Item(1, 2).Value = pEllipse.GetControlPointDistance(tmpSegPnt)
                     End If
@@ -352,7 +352,7 @@ Public Class frmProperty
             dgvcb = .Item(2, rowBase)
             ' Only points in Free moving mode can be edited or made variable or pickup. In other
             ' modes the value is locked, and the combobox holds only "Specified".
-            If tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.Free Then
+            If tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.XY Then
                 dgvcb.Items.AddRange(New String() {"Specified", "Variable", "Pickup"})
                 dgvcb.ReadOnly = False
                 .Item(1, rowBase).ReadOnly = False
@@ -366,7 +366,7 @@ Public Class frmProperty
             Dim tmpVar As cVariableItem = Me.IsVariable(cVariableItem.VariableItem.PosX)
             Dim tmpPickup As cPickupItem = Nothing
             If tmpVar Is Nothing Then
-                tmpPickup = Me.IsPickup(cPickupItem.Types.GlobalPosX)
+                tmpPickup = Me.IsPickup(cPickupItem.Types.PosX)
                 If tmpPickup Is Nothing Then 'Not a Variable then specified
                     dgvcb.Value = dgvcb.Items(0).ToString
                     .Item(3, rowBase).Value = 0.0
@@ -396,7 +396,7 @@ Public Class frmProperty
             .Item(0, rowBase).Value = "Position-" & Ystr
             .Item(1, rowBase).Value = tmpSegPnt.Position.Y
             dgvcb = .Item(2, rowBase)
-            If tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.Free Then
+            If tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.XY Then
                 dgvcb.Items.AddRange(New String() {"Specified", "Variable", "Pickup"})
                 dgvcb.ReadOnly = False
                 .Item(1, rowBase).ReadOnly = False
@@ -407,7 +407,7 @@ Public Class frmProperty
             End If
             tmpVar = Me.IsVariable(cVariableItem.VariableItem.PosY)
             If tmpVar Is Nothing Then
-                tmpPickup = Me.IsPickup(cPickupItem.Types.GlobalPosY)
+                tmpPickup = Me.IsPickup(cPickupItem.Types.PosY)
                 If tmpPickup Is Nothing Then
                     dgvcb.Value = dgvcb.Items(0).ToString
                     .Item(3, rowBase).Value = 0.0
@@ -430,7 +430,7 @@ Public Class frmProperty
             End If
 
             ''Entry3. Entry of distance for Control point.
-            If Not tmpSegPnt.Parent Is Nothing AndAlso tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.OffsetX Then
+            If Not tmpSegPnt.Parent Is Nothing AndAlso tmpSegPnt.MovingMode = cSegmentPoint.MovingModes.Yonly Then
                 rowBase = rowBase + 1
                 .Rows.Add()
                 .Item(0, rowBase).Value = "Distance"
@@ -440,9 +440,9 @@ Public Class frmProperty
 
                 dgvcb = .Item(2, rowBase)
                 dgvcb.Items.AddRange(New String() {"Specified", "Variable", "Pickup"})
-                tmpVar = Me.IsVariable(cVariableItem.VariableItem.Distance)
+                tmpVar = Me.IsVariable(cVariableItem.VariableItem.SphereControlPointDistance)
                 If tmpVar Is Nothing Then
-                    tmpPickup = Me.IsPickup(cPickupItem.Types.GlobalDistance)
+                    tmpPickup = Me.IsPickup(cPickupItem.Types.SphereControlPointDistance)
                     If tmpPickup Is Nothing Then
                         dgvcb.Value = dgvcb.Items(0).ToString
                         .Item(3, rowBase).Value = 0.0
@@ -747,7 +747,7 @@ SkipFacet:
                     .Item(2, rowBase) = dgvcb1
                     Dim tmpPickup As cPickupItem = Nothing
                     If tmpVar Is Nothing Then
-                        tmpPickup = IsPickup(cPickupItem.GetPickupTypeID(.Item(0, rowBase).Value.ToString))
+                        tmpPickup = IsPickup(GetPickupTypeID(.Item(0, rowBase).Value.ToString))
                         If tmpPickup Is Nothing Then
                             .Item(2, rowBase).Value = dgvcb1.Items(0)
                             .Item(3, rowBase).Value = 0.0
@@ -949,7 +949,7 @@ SkipFacet:
                 ' Reflector and Fresnel are not kept together. Changing the reflector flag clears
                 ' IsFresnel on the segment and on its mirror curve. The grid is rebuilt because
                 ' the set of Fresnel rows depends on that flag.
-                If tmpType = cVariableItem.VariableItem.IsReflector Then
+                If tmpType = cVariableItem.VariableItem.Reflector Then
                     Dim tmpvar As Boolean = dgvProperty.CurrentCell.Value
                     Dim tmpSeg As cSegment = Me.EditingItem
                     tmpSeg.IsReflector = tmpvar
@@ -966,7 +966,7 @@ SkipFacet:
                 End If
                 ' Changing the Fresnel flag always clears IsFaceted, whether Fresnel is turned on
                 ' or off. The mirror curve gets the same two values.
-                If tmpType = cVariableItem.VariableItem.IsFresnel Then
+                If tmpType = cVariableItem.VariableItem.Fresnelized Then
                     Dim tmpvar As Boolean = dgvProperty.CurrentCell.Value
                     Dim tmpSpline As cSpline = Me.EditingItem
                     tmpSpline.IsFresnel = tmpvar
@@ -992,7 +992,7 @@ SkipFacet:
                     frmEditor2.CtrlDrawer1.ReTrace()
                     Exit Sub
                 End If
-                If tmpType = cVariableItem.VariableItem.PrismNumber Then
+                If tmpType = cVariableItem.VariableItem.PrismNum Then
                     Dim tmpvar As Integer
                     Try
                         ' Integer.Parse accepts only whole-number text. "3.5" or an empty cell
@@ -1009,7 +1009,7 @@ SkipFacet:
                     End Try
                     Exit Sub
                 End If
-                If tmpType = cVariableItem.VariableItem.FresnelFringe Then
+                If tmpType = cVariableItem.VariableItem.Fringe Then
                     Dim tmpvar As Single
                     Try
                         tmpvar = dgvProperty.CurrentCell.Value
@@ -1024,7 +1024,7 @@ SkipFacet:
                     End Try
                     Exit Sub
                 End If
-                If tmpType = cVariableItem.VariableItem.FresnelingMethod Then
+                If tmpType = cVariableItem.VariableItem.FresnelizingMethod Then
                     Dim tmpvar As DataGridViewComboBoxCell = dgvProperty.CurrentCell
                     Dim tmpSpline As cSpline = Me.EditingItem
                     tmpSpline.FresnelingMethod = ctrlDrawer.ctrlDrawer.GetFresnelizingMethodID(tmpvar.Value.ToString)
@@ -1083,7 +1083,7 @@ SkipFacet:
                     dgvCB.Value = dgvCB.Items(0)
                     Exit Sub
                 End If
-                If tmpType = cVariableItem.VariableItem.SurfPropProperty Then
+                If tmpType = cVariableItem.VariableItem.SurfProperty Then
                     Dim tmpvar As String = dgvProperty.CurrentCell.Value.ToString
                     Dim tmpSeg As cSegment = Me.EditingItem
                     tmpSeg.SurfPropProperty = tmpvar
@@ -1095,7 +1095,7 @@ SkipFacet:
                 ' The distance is applied through the parent spline. The same distance is then
                 ' applied to the matching control point of the mirror spline, but only when both
                 ' the mirror spline and that point exist.
-                If tmpType = cVariableItem.VariableItem.Distance Then
+                If tmpType = cVariableItem.VariableItem.SphereControlPointDistance Then
                     Dim tmpCtrlPnt As cSegmentPoint = Me.EditingItem
                     Dim pSpline As cSpline = tmpCtrlPnt.Parent
                     Dim pVar As Double
@@ -1162,7 +1162,7 @@ SkipFacet:
                 ' Radius, conic constant and curvature are written through the parameter whose
                 ' description matches the row label, and only the first match is used. These
                 ' blocks have no Exit Sub, but tmpType can match only one of them.
-                If tmpType = cVariableItem.VariableItem.RADIUS Then
+                If tmpType = cVariableItem.VariableItem.SphereRadius Then
                     Dim tmpSphere As cSphere = Me.EditingItem
                     Dim tmpVar As Double
                     Try
@@ -1196,7 +1196,7 @@ SkipFacet:
                         Exit Sub
                     End Try
                 End If
-                If tmpType = cVariableItem.VariableItem.CURVATURE Then
+                If tmpType = cVariableItem.VariableItem.ConicCurvature Then
                     Dim tmpCon As cConic = Me.EditingItem
                     Dim tmpVar As Double
                     Try
@@ -1270,17 +1270,17 @@ SkipFacet:
             Case "curve type"
                 Return cVariableItem.VariableItem.CurveType
             Case "reflector?"
-                Return cVariableItem.VariableItem.IsReflector
+                Return cVariableItem.VariableItem.Reflector
             Case "fresnelized?"
-                Return cVariableItem.VariableItem.IsFresnel
+                Return cVariableItem.VariableItem.Fresnelized
             Case "fresnel type"
                 Return cVariableItem.VariableItem.FresnelType
             Case "fresnel segment num."
-                Return cVariableItem.VariableItem.PrismNumber
+                Return cVariableItem.VariableItem.PrismNum
             Case "fresnel fringe"
-                Return cVariableItem.VariableItem.FresnelFringe
+                Return cVariableItem.VariableItem.Fringe
             Case "fresnelizing method"
-                Return cVariableItem.VariableItem.FresnelingMethod
+                Return cVariableItem.VariableItem.FresnelizingMethod
             Case "height"
                 Return cVariableItem.VariableItem.FresnelHeight
             Case "name"
@@ -1288,11 +1288,11 @@ SkipFacet:
             Case "surfprop catalog"
                 Return cVariableItem.VariableItem.SurfPropCatalog
             Case "surface property"
-                Return cVariableItem.VariableItem.SurfPropProperty
+                Return cVariableItem.VariableItem.SurfProperty
             Case "user-defined-variable"
-                Return cVariableItem.VariableItem.UserDefined
+                Return cVariableItem.VariableItem.UserDefinedVariable
             Case "distance"
-                Return cVariableItem.VariableItem.Distance
+                Return cVariableItem.VariableItem.SphereControlPointDistance
             Case "faceted?"
                 Return cVariableItem.VariableItem.Faceted
             Case "facetizing method"
@@ -1300,13 +1300,13 @@ SkipFacet:
             Case "facet seg num"
                 Return cVariableItem.VariableItem.FacetSegNum
             Case "radius"
-                Return cVariableItem.VariableItem.RADIUS
+                Return cVariableItem.VariableItem.SphereRadius
             Case "conic constant"
                 Return cVariableItem.VariableItem.ConicConstant
             Case "curvature"
-                Return cVariableItem.VariableItem.CURVATURE
+                Return cVariableItem.VariableItem.ConicCurvature
             Case Else
-                Return cVariableItem.VariableItem.U_Defined
+                Return cVariableItem.VariableItem.UserDefinedVariable
         End Select
     End Function
 
@@ -1317,17 +1317,17 @@ SkipFacet:
     Private Function GetPickupTypeID(ByVal description As String) As cPickupItem.Types
         Select Case LCase(description)
             Case "position-" & LCase(Xstr)
-                Return cPickupItem.Types.GlobalPosX
+                Return cPickupItem.Types.PosX
             Case "position-" & LCase(Ystr)
-                Return cPickupItem.Types.GlobalPosY
+                Return cPickupItem.Types.PosY
             Case "distance"
-                Return cPickupItem.Types.GlobalDistance
+                Return cPickupItem.Types.SphereControlPointDistance
             Case "radius"
                 Return cPickupItem.Types.Radius
             Case "conic constant"
                 Return cPickupItem.Types.ConicConstant
             Case "curvature"
-                Return cPickupItem.Types.Curvature
+                Return cPickupItem.Types.ConicCurvature
         End Select
     End Function
 
@@ -1377,7 +1377,7 @@ SkipFacet:
         Dim tmpVar As cVariableItem
         For Each tmpVar In VariableList
             If tmpVar.VariableType = type Then
-                If type = cVariableItem.VariableItem.U_Defined Then
+                If type = cVariableItem.VariableItem.UserDefinedVariable Then
                     If LCase(tmpVar.Description) = LCase(desc) Then
                         Return tmpVar
                     End If

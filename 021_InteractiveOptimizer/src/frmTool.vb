@@ -11,14 +11,14 @@ Public Class frmTool
             ' drawer and retraces. This happens only when the value actually changes.
             chkShowRays.Checked = True
             chkShowRays.Enabled = False
-            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Rays
+            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.RayAdder
         End If
     End Sub
 
     Private Sub rbEditSegment_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbEditSegment.CheckedChanged
         If (rbEditSegment.Checked() = True) Then
             chkShowRays.Enabled = True
-            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Segments
+            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.EditSeg
             My.Forms.frmEditor2.CtrlDrawer1.Invalidate()
         End If
     End Sub
@@ -26,7 +26,7 @@ Public Class frmTool
     Private Sub rbEditObject_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbEditObject.CheckedChanged
         If (rbEditObject.Checked() = True) Then
             chkShowRays.Enabled = True
-            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Faces
+            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.EditObj
         End If
     End Sub
 
@@ -35,7 +35,7 @@ Public Class frmTool
         If rbBitmap.Checked Then
             ' Bitmap mode hides rays but leaves the checkbox enabled.
             chkShowRays.Checked = False
-            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.Bitmaps
+            My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.EditBitmap
             My.Forms.frmEditor2.CtrlDrawer1.ReTrace()
         End If
     End Sub
