@@ -11,7 +11,7 @@ Module Declarations
     ''' indexing.
     ''' </summary>
     Public TP() As clsTPBasicClass.clsTPBasicClass
-    Public TPCopyNum As Integer
+    Public TPCopyNum As Integer = 1
     Public TPDoneNum As Integer
     Public TPSchemeFileName() As String
     Public TPTextFileName() As String

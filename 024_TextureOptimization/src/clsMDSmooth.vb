@@ -65,7 +65,7 @@ Imports Amib.Threading
     Private mSpecifyCellSmooth As Boolean = False
     Private mRegenerateDots As Boolean = True   ' Set this as True, the algrithm will generate new dots before smooth iteration beginning
     Private mDithering As Boolean = False
-    Private mDitherFlag As clsTextureMap.DitherTypes = clsTextureMap.DitherTypes.RandomShift
+    Private mDitherFlag As clsTextureMap.DitherTypes = clsTextureMap.DitherTypes.ByDensity
     Private mRandomizeDot As Boolean = False
 
 
@@ -418,15 +418,15 @@ Imports Amib.Threading
                 Else
                     mTexture.AddDensityMap("D1", mDensityMap, True, True, density)
 
-                    ' RandomizeDots takes precedence over Dither: Relocate mode is used and
+                    ' RandomizeDots takes precedence over Dither: Random mode is used and
                     ' DitherFlag is ignored.
                     If RandomizeDots Then
-                        mTexture.DitherMode = clsTextureMap.DitherTypes.Relocate
-                        mTexture.Dither(0, 0)
+                        mTexture.DitherMode = clsTextureMap.DitherTypes.Random
+                        mTexture.Dither()
                     Else
                         If mDithering Then
                             mTexture.DitherMode = mDitherFlag
-                            mTexture.Dither(0, 0)
+                            mTexture.Dither()
                         End If
 
                     End If
@@ -463,12 +463,12 @@ Imports Amib.Threading
                     mTexture.AddDensityMap("D1", mDensityMap, True, True, density)
 
                     If RandomizeDots Then
-                        mTexture.DitherMode = clsTextureMap.DitherTypes.Relocate
-                        mTexture.Dither(0, 0)
+                        mTexture.DitherMode = clsTextureMap.DitherTypes.Random
+                        mTexture.Dither()
                     Else
                         If mDithering Then
                             mTexture.DitherMode = mDitherFlag
-                            mTexture.Dither(0, 0)
+                            mTexture.Dither()
                         End If
 
                     End If
@@ -549,7 +549,7 @@ Imports Amib.Threading
         Dim SmartThreadPool1 As SmartThreadPool = New SmartThreadPool()
 
         '-- Start smooth iteration --
-        IteCnt = 0
+        mIteCnt = 0
         ' This is set only now, so SimTimeInterval changes made during dot generation apply at
         ' once. From here on they wait for the end of a pass.
         mRunning = True
@@ -597,20 +597,20 @@ Imports Amib.Threading
                 mTextureBitmap = mTexture.DrawTextureImage(0, w)
             End If
 
-            RaiseEvent SingleIterationDone(IteCnt)
+            RaiseEvent SingleIterationDone(mIteCnt)
 
             ' IteCnt counts from 0. With MaxIteNum 1000 the loop runs 1000 passes and the last
             ' SingleIterationDone reports 999. A MaxIterationCnt of 1 or less still runs one pass.
             ' SpecifiedDisplacement and Auto neither count nor stop here.
             Select Case mStopCondition
                 Case StopConditions.MaxIteNum
-                    If (IteCnt + 1) >= mMaxIteNum Then
+                    If (mIteCnt + 1) >= mMaxIteNum Then
                         mAborted = True
                     Else
-                        IteCnt += 1
+                        mIteCnt += 1
                     End If
                 Case StopConditions.NoneStop
-                    IteCnt += 1
+                    mIteCnt += 1
 
             End Select
 

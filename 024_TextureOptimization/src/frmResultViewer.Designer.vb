@@ -390,8 +390,8 @@ Partial Class frmResultViewer
         Me.IRMAPDrawer.BackColor = System.Drawing.SystemColors.ActiveBorder
         Me.IRMAPDrawer.LabelFont = New System.Drawing.Font("Microsoft Sans Serif", 12.0!)
         Me.IRMAPDrawer.Location = New System.Drawing.Point(8, 25)
-        Me.IRMAPDrawer.MapColorMode = IrradianceMapDrawer.MapColorType.Full_Color_Map
-        Me.IRMAPDrawer.MouseActiont = IrradianceMapDrawer.MouseActionType.Profile_Line
+        Me.IRMAPDrawer.MapColorMode = IrradianceMapDrawer.MapColorType.Rainbow_Black
+        Me.IRMAPDrawer.MouseActiont = IrradianceMapDrawer.MouseActionType.CatchProfile
         Me.IRMAPDrawer.Name = "IRMAPDrawer"
         Me.IRMAPDrawer.ProfileLineColor = System.Drawing.Color.Black
         Me.IRMAPDrawer.ReferenceLineNumX = 3
@@ -402,7 +402,7 @@ Partial Class frmResultViewer
         Me.IRMAPDrawer.ShowReferenceLineOrNot = True
         Me.IRMAPDrawer.ShowScaleLabelOrNot = True
         Me.IRMAPDrawer.Size = New System.Drawing.Size(258, 176)
-        Me.IRMAPDrawer.SizeMode = IrradianceMapDrawer.SizeType.NaturalMode
+        Me.IRMAPDrawer.SizeMode = IrradianceMapDrawer.SizeType.None
         Me.IRMAPDrawer.TabIndex = 3
         '
         'Label2

@@ -302,7 +302,7 @@ Public Class frmResultViewer
     End Sub
 
 
-    Private Sub UpdateTrendChart()
+    Friend Sub UpdateTrendChart()
         Dim i As Integer
         ' X is the 0-based iteration index, one point per arrErr entry.
         Dim arrIteration(UBound(arrErr)) As Double

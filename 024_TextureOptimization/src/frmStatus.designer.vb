@@ -198,9 +198,9 @@ Partial Class frmStatus
         Me.BestSoFarDrawer.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.BestSoFarDrawer.LabelFont = New System.Drawing.Font("Microsoft Sans Serif", 12.0!)
         Me.BestSoFarDrawer.Location = New System.Drawing.Point(336, 29)
-        Me.BestSoFarDrawer.MapColorMode = IrradianceMapDrawer.MapColorType.Type2
+        Me.BestSoFarDrawer.MapColorMode = IrradianceMapDrawer.MapColorType.Color_Black
         Me.BestSoFarDrawer.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
-        Me.BestSoFarDrawer.MouseActiont = IrradianceMapDrawer.MouseActionType.Cursor
+        Me.BestSoFarDrawer.MouseActiont = IrradianceMapDrawer.MouseActionType.None
         Me.BestSoFarDrawer.Name = "BestSoFarDrawer"
         Me.BestSoFarDrawer.ProfileLineColor = System.Drawing.Color.Black
         Me.BestSoFarDrawer.ReferenceLineNumX = 3
@@ -211,7 +211,7 @@ Partial Class frmStatus
         Me.BestSoFarDrawer.ShowReferenceLineOrNot = True
         Me.BestSoFarDrawer.ShowScaleLabelOrNot = True
         Me.BestSoFarDrawer.Size = New System.Drawing.Size(259, 178)
-        Me.BestSoFarDrawer.SizeMode = IrradianceMapDrawer.SizeType.Type2
+        Me.BestSoFarDrawer.SizeMode = IrradianceMapDrawer.SizeType.Stretch
         Me.BestSoFarDrawer.TabIndex = 13
         '
         'frmStatus

@@ -9,7 +9,7 @@ Partial Public Class frmTexture
 
     ''' <summary>
     ''' The map settings come from the form's controls, and the method returns 0 on every path it
-    ''' reaches. The UserDefinedSingleCell path imports the existing texture file and exports it
+    ''' reaches. The TextureFile path imports the existing texture file and exports it
     ''' straight away, skipping dither and smoothing.
     ''' </summary>
     Public Function ExportTextureFile(ByVal fName As String, Optional ByVal YRev As Boolean = False, Optional ByVal XRev As Boolean = False) As Integer
@@ -18,18 +18,18 @@ Partial Public Class frmTexture
         AddHandler TextureMap.PostMessage, AddressOf UpdateProgressBar
         DM = BuildDensityMapClass()
         If YRev = True Then
-            DM.YAxisOrientation = clsDensityMap.Ydirection.UpperLeft
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Upward
         Else
-            DM.YAxisOrientation = clsDensityMap.Ydirection.LowerLeft
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Downward
         End If
         If XRev = True Then
-            DM.XAxisOrientation = clsDensityMap.Xdirection.RightDown
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Leftward
         Else
-            DM.XAxisOrientation = clsDensityMap.Xdirection.LeftUp
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Rightward
         End If
 
         If chkAdvancedUI.Checked = True And chkSmartDot.Checked = True Then
-            If DM.DistributionType = clsDensityMap.DistributionTypes.UserDefinedSingleCell Then
+            If DM.DistributionType = clsDensityMap.DistributionTypes.TextureFile Then
                 TextureMap.ImportSollaTorTextureFile(txtTextureFileName.Text, DM.MapWidth, DM.MapHeight, DM.CellWidth, DM.CellHeight, DM.OriginX, DM.OriginY)
                 TextureMap.AddDensityMap(0, DM, True, False, 1)
                 TextureMap.ExportSollaTorTextureFile(fName)
@@ -40,7 +40,7 @@ Partial Public Class frmTexture
                 TextureMap.AddDensityMap("D1", DM, cboSecondaryVariable.SelectedIndex, CDbl(txtHiSV.Text), CDbl(txtLoSV.Text))
             End If
         Else
-            If DM.DistributionType = clsDensityMap.DistributionTypes.UserDefinedSingleCell Then
+            If DM.DistributionType = clsDensityMap.DistributionTypes.TextureFile Then
                 TextureMap.ImportSollaTorTextureFile(txtTextureFileName.Text, DM.MapWidth, DM.MapHeight, DM.CellWidth, DM.CellHeight, DM.OriginX, DM.OriginY)
                 TextureMap.AddDensityMap(0, DM, True, False, 1)
                 TextureMap.ExportSollaTorTextureFile(fName)
@@ -51,16 +51,16 @@ Partial Public Class frmTexture
         End If
 
         ' A uniform distribution is exported without dithering or smoothing.
-        If DM.DistributionType <> clsDensityMap.DistributionTypes.UniformDistribution Then
+        If DM.DistributionType <> clsDensityMap.DistributionTypes.StaggerGrid Then
             'Dithering
             Select Case cboDither.SelectedIndex
                 ' Index 0, or any other index not listed, leaves the map undithered.
                 Case 1
-                    TextureMap.DitherMode = clsTextureMap.DitherTypes.DotOneThroughMany
-                    TextureMap.Dither(0, 0)
+                    TextureMap.DitherMode = clsTextureMap.DitherTypes.ByDensity
+                    TextureMap.Dither()
                 Case 2
-                    TextureMap.DitherMode = clsTextureMap.DitherTypes.AllSmartDot
-                    TextureMap.Dither(0, 0)
+                    TextureMap.DitherMode = clsTextureMap.DitherTypes.Random
+                    TextureMap.Dither()
             End Select
 
             ' The case numbers follow the order of the items in cboSmooth, and 0 means no
@@ -68,15 +68,15 @@ Partial Public Class frmTexture
             Select Case cboSmooth.SelectedIndex
                 Case 0
                 Case 1
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.DM)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CH_FixDensity)
                 Case 2
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.DA)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CH_DynamicDensity)
                 Case 3
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.YB)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.SolnoRa)
                 Case 4
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CE)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CentralExpansion)
                 Case 5
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.AdvanceCE)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.AdvancedCentralExpansion)
                 Case Else
             End Select
         End If
@@ -103,18 +103,18 @@ Partial Public Class frmTexture
         DM.CellHeight = h
 
         If YRev = True Then
-            DM.YAxisOrientation = clsDensityMap.Ydirection.UpperLeft
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Upward
         Else
-            DM.YAxisOrientation = clsDensityMap.Ydirection.LowerLeft
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Downward
         End If
         If XRev = True Then
-            DM.XAxisOrientation = clsDensityMap.Xdirection.RightDown
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Leftward
         Else
-            DM.XAxisOrientation = clsDensityMap.Xdirection.LeftUp
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Rightward
         End If
 
         If SYSSmartDotVariation = True Then
-            If DM.DistributionType = clsDensityMap.DistributionTypes.UserDefinedSingleCell Then
+            If DM.DistributionType = clsDensityMap.DistributionTypes.TextureFile Then
                 TextureMap.ImportSollaTorTextureFile(SYSTF_TextureFileName, DM.MapWidth, DM.MapHeight, DM.CellWidth, DM.CellHeight, DM.OriginX, DM.OriginY)
                 TextureMap.AddDensityMap(0, DM, True, False, 1)
                 TextureMap.ExportSollaTorTextureFile(fName)
@@ -123,7 +123,7 @@ Partial Public Class frmTexture
                 TextureMap.AddDensityMap("D1", DM, CInt(SYSSmartDotSecondaryVariable), SYSSmartDotHiValue, SYSSmartDotLoValue)
             End If
         Else
-            If DM.DistributionType = clsDensityMap.DistributionTypes.UserDefinedSingleCell Then
+            If DM.DistributionType = clsDensityMap.DistributionTypes.TextureFile Then
                 TextureMap.ImportSollaTorTextureFile(SYSTF_TextureFileName, DM.MapWidth, DM.MapHeight, DM.CellWidth, DM.CellHeight, DM.OriginX, DM.OriginY)
                 TextureMap.AddDensityMap(0, DM, True, False, 1)
                 TextureMap.ExportSollaTorTextureFile(fName)
@@ -132,29 +132,29 @@ Partial Public Class frmTexture
                 TextureMap.AddDensityMap("D1", DM, True, False, 1)
             End If
         End If
-        If DM.DistributionType <> clsDensityMap.DistributionTypes.UniformDistribution Then
+        If DM.DistributionType <> clsDensityMap.DistributionTypes.StaggerGrid Then
 
             'Dithering
             Select Case cboDither.SelectedIndex
                 Case 1
-                    TextureMap.DitherMode = clsTextureMap.DitherTypes.DotOneThroughMany
-                    TextureMap.Dither(0, 0)
+                    TextureMap.DitherMode = clsTextureMap.DitherTypes.ByDensity
+                    TextureMap.Dither()
                 Case 2
-                    TextureMap.DitherMode = clsTextureMap.DitherTypes.AllSmartDot
-                    TextureMap.Dither(0, 0)
+                    TextureMap.DitherMode = clsTextureMap.DitherTypes.Random
+                    TextureMap.Dither()
             End Select
             Select Case SYSSmoothingType
                 Case SmoothingTypes.None
                 Case SmoothingTypes.CHSmoothingFixedDensity
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.DM)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CH_FixDensity)
                 Case SmoothingTypes.CHSmoothingDynamicDensity
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.DA)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CH_DynamicDensity)
                 Case SmoothingTypes.YiBo
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.YB)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.SolnoRa)
                 Case SmoothingTypes.CentralExpansion
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CE)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CentralExpansion)
                 Case SmoothingTypes.AdvancedCentralExpansion
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.AdvanceCE)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.AdvancedCentralExpansion)
                 Case Else
             End Select
         End If

@@ -35,15 +35,15 @@ Partial Public Class frmTexture
         DM = BuildDensityMapClass()
 
         If YRev Then
-            DM.YAxisOrientation = clsDensityMap.Ydirection.UpDown
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Upward
         Else
-            DM.YAxisOrientation = clsDensityMap.Ydirection.DownUp
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Downward
         End If
 
         If XRev Then
-            DM.XAxisOrientation = clsDensityMap.Xdirection.RighttoLeft
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Leftward
         Else
-            DM.XAxisOrientation = clsDensityMap.Xdirection.LefttoRight
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Rightward
         End If
 
         ' Only with both boxes checked is the secondary variable used, with its range read from
@@ -52,7 +52,7 @@ Partial Public Class frmTexture
         If chkAdvancedUI.Checked = True And chkSmartDot.Checked = True Then
             ' A texture file is drawn straight after import and the function exits, so dithering
             ' and smoothing never apply to it.
-            If DM.DistributionType = DistributionTypes.SollaTorTextureFile Then
+            If DM.DistributionType = DistributionTypes.TextureFile Then
                 TextureMap.ImportSollaTorTextureFile(txtTextureFileName.Text, DM.MapWidth, DM.MapHeight, DM.CellWidth, DM.CellHeight, DM.OriginX, DM.OriginY)
                 TextureMap.AddDensityMap(0, DM, True, False, 1)
                 ' 100 pixels per unit of the larger map side, held between 1000 and 6000: a 25 x 8
@@ -64,7 +64,7 @@ Partial Public Class frmTexture
                 TextureMap.AddDensityMap("D1", DM, cboSecondaryVariable.SelectedIndex, CDbl(txtHiSV.Text), CDbl(txtLoSV.Text))
             End If
         Else
-            If DM.DistributionType = DistributionTypes.SollaTorTextureFile Then
+            If DM.DistributionType = DistributionTypes.TextureFile Then
                 TextureMap.ImportSollaTorTextureFile(txtTextureFileName.Text, DM.MapWidth, DM.MapHeight, DM.CellWidth, DM.CellHeight, DM.OriginX, DM.OriginY)
                 TextureMap.AddDensityMap(0, DM, True, False, 1)
                 ImageWidth = Math.Max(1000, Math.Min(6000, Math.Max(DM.MapHeight * 100, DM.MapWidth * 100)))
@@ -80,23 +80,23 @@ Partial Public Class frmTexture
         If DM.DistributionType <> DistributionTypes.staggergrid Then
             ' Dithering always runs before smoothing.
             If cboDither.SelectedIndex = 1 Then 'floyed
-                TextureMap.DitherMode = clsTextureMap.DitherTypes.Floyd
-                TextureMap.Dither(0, 0)
+                TextureMap.DitherMode = clsTextureMap.DitherTypes.ByDensity
+                TextureMap.Dither()
             ElseIf cboDither.SelectedIndex = 2 Then
-                TextureMap.DitherMode = clsTextureMap.DitherTypes.UrkinForpDur
-                TextureMap.Dither(0, 0)
+                TextureMap.DitherMode = clsTextureMap.DitherTypes.Random
+                TextureMap.Dither()
             End If
             Select Case cboSmooth.SelectedIndex
                 Case 1
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.Avg)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CH_FixDensity)
                 Case 2
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.Max)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CH_DynamicDensity)
                 Case 3
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.Min)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.SolnoRa)
                 Case 4
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.orig)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.CentralExpansion)
                 Case 5
-                    TextureMap.Smooth(clsTextureMap.SmoothTypes.orig2)
+                    TextureMap.Smooth(clsTextureMap.SmoothTypes.AdvancedCentralExpansion)
             End Select
         End If
 
@@ -475,7 +475,7 @@ Partial Public Class frmTexture
             Next
 
             ' Rows run downward from the top edge YUp.
-            YArray(0) = tempOY - 0.5 * dencellheight(dgvDensityMap.RowCount - 1)
+            YArray(0) = tempOY - 0.5 * dencellheight(0)
 
             For j = 1 To dgvDensityMap.RowCount - 1
                 YArray(j) = YArray(j - 1) - (0.5 * dencellheight(j - 1) + 0.5 * dencellheight(j))
@@ -501,7 +501,7 @@ Partial Public Class frmTexture
             If D3DMap.Visible Then
                 With D3DMap
                     ' 16 colour levels from 0 to 110% of the grid maximum.
-                    .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.HeightLevel, 16, 0, dgvDensityMap.MaxValue * 1.1)
+                    .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.ColorBar_Abs, 16, 0, dgvDensityMap.MaxValue * 1.1)
                     Dim tempData(dgvDensityMap.ColumnCount - 1, dgvDensityMap.RowCount - 1) As Double
                     ' The preview is centred on the map whatever origin is chosen.
                     tempOX = -0.5 * CDbl(txtSizeX.Text)
@@ -529,7 +529,7 @@ Partial Public Class frmTexture
                         Next
                     Next
                     .SetData(XArray, YArray, tempData)
-                    .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.HeightMap
+                    .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.Cartesian
                     .ShowIndicator = True
                     Try
                         .Draw3DMap()

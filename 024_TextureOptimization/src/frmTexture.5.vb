@@ -47,7 +47,7 @@ Partial Public Class frmTexture
             With D3DMap
                 .Visible = True
                 ' The colour range runs from 0 to 110% of the largest density.
-                .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.Standard, 16, 0, dgvDensityMap.MaxValue * 1.1)
+                .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.ColorBar_Abs, 16, 0, dgvDensityMap.MaxValue * 1.1)
 
                 'Modify
                 ReDim MapDrawX(dgvDensityMap.ColumnCount - 1)
@@ -90,7 +90,7 @@ Partial Public Class frmTexture
                 .SetData(MapDrawX, MapDrawY, MapDrawZ)
 
                 'Draw the density map in 3D.
-                .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.S3D
+                .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.Cartesian
 
                 ' A drawing failure is swallowed, and the grid is still hidden afterwards.
                 Try
@@ -334,7 +334,7 @@ Partial Public Class frmTexture
             If D3DMap.Visible Then
                 'Draw the density map in D3D.
                 With D3DMap
-                    .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.Standard, 16, 0, dgvDensityMap.MaxValue * 1.1)
+                    .SetColorBar(D3DGraphChart.D3DGraphicChart.ColorModes.ColorBar_Abs, 16, 0, dgvDensityMap.MaxValue * 1.1)
                     'Modify
                     Dim MapDrawX(dgvDensityMap.ColumnCount - 1) As Double
                     Dim MapDrawY(dgvDensityMap.RowCount - 1) As Double
@@ -363,7 +363,7 @@ Partial Public Class frmTexture
 
                     'Setup the graph according to the variety of density function.
                     .AutoScale = True
-                    .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.S3D
+                    .PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.Cartesian
                     .ShowIndicator = True  'in order not to display the left bottom error message.
                     .XTitle = "X Axis"
                     .YTitle = "Y Axis"

@@ -54,17 +54,17 @@ Partial Public Class frmTexture
         DM.ShapeInfo.Height = dval
 
         ' LCase makes the match case-insensitive. The "rectangular" entry maps to
-        ' ShiftRectangular.
+        ' Grid.
         dist = LCase(cboDistType.Text)
         Select Case dist
             Case "rectangular"
-                DM.DistributionType = DistributionTypes.ShiftRectangular
+                DM.DistributionType = DistributionTypes.Grid
             Case "hexagonal"
-                DM.DistributionType = DistributionTypes.Hexagonal
+                DM.DistributionType = DistributionTypes.Hexagon
             Case "random"
                 DM.DistributionType = DistributionTypes.Random
             Case "staggergrid"
-                DM.DistributionType = DistributionTypes.StaggeredGrid
+                DM.DistributionType = DistributionTypes.StaggerGrid
             Case "fixedposition"
                 DM.DistributionType = DistributionTypes.FixedPosition
                 ' These CDbl calls are outside any Try, so bad unit text throws out of this method
@@ -104,7 +104,7 @@ Partial Public Class frmTexture
             Case "sphere"
                 DM.ShapeInfo.ShapeType = clsShapeInfo.ShapeTypes.Sphere
             Case "thin disk"
-                DM.ShapeInfo.ShapeType = clsShapeInfo.ShapeTypes.ThinDisk
+                DM.ShapeInfo.ShapeType = clsShapeInfo.ShapeTypes.ThinCone
         End Select
 
         DM.SetDensityMap(denvalue)

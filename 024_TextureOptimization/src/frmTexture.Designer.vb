@@ -321,8 +321,8 @@ Partial Class frmTexture
         Me.D3DMap.AutoScale = False
         Me.D3DMap.BackColor = System.Drawing.SystemColors.ControlDark
         Me.D3DMap.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.D3DMap.ChartType = D3DGraphChart.D3DGraphicChart.ChartTypes.RectangleChart
-        Me.D3DMap.ColorMode = D3DGraphChart.D3DGraphicChart.ColorModes.AutoScaleMode
+        Me.D3DMap.ChartType = D3DGraphChart.D3DGraphicChart.ChartTypes.SolidMap
+        Me.D3DMap.ColorMode = D3DGraphChart.D3DGraphicChart.ColorModes.ColorBar_Abs
         Me.D3DMap.DrawArrowOrNot = False
         Me.D3DMap.EyePosition = CType(resources.GetObject("D3DMap.EyePosition"), Microsoft.DirectX.Vector3)
         Me.D3DMap.FOV = 0.15707963267948966R
@@ -331,7 +331,7 @@ Partial Class frmTexture
         Me.D3DMap.LookAt = CType(resources.GetObject("D3DMap.LookAt"), Microsoft.DirectX.Vector3)
         Me.D3DMap.Name = "D3DMap"
         Me.D3DMap.O_Position = CType(resources.GetObject("D3DMap.O_Position"), Microsoft.DirectX.Vector3)
-        Me.D3DMap.PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.ColorPlot
+        Me.D3DMap.PlotType = D3DGraphChart.D3DGraphicChart.PlotTypes.Cartesian
         Me.D3DMap.PolarCutProfileAngle = 0R
         Me.D3DMap.ScaleXmax = 1.0R
         Me.D3DMap.ScaleXmin = 0R
@@ -353,7 +353,7 @@ Partial Class frmTexture
         Me.D3DMap.XTitle = ""
         Me.D3DMap.YTickNum = 5
         Me.D3DMap.YTitle = ""
-        Me.D3DMap.ZeroAxis = D3DGraphChart.D3DGraphicChart.PolarZeroAxis.ZPositive
+        Me.D3DMap.ZeroAxis = D3DGraphChart.D3DGraphicChart.PolarZeroAxis.PositiveXAxis
         Me.D3DMap.ZTickNum = 5
         Me.D3DMap.ZTitle = ""
         '

@@ -4,7 +4,7 @@ Imports clsParser.clsParser
 Imports MathTool
 
 Module modEvalParametrizedDensity
-    Public mSimplexAlgo As clsAlgoSimplex
+    Public mSimplexAlgo As clsSimplexAlgo
 
     ''' <summary>
     ''' Scores one parameter set. Lower results are better, because the best-so-far test uses strict
@@ -42,6 +42,15 @@ Module modEvalParametrizedDensity
             Next J
         Next I
 
+        Return EvalDensity()
+    End Function
+
+    ''' <summary>
+    ''' One trial of arrDensity on the host copies; also the step of the cell-partitioned
+    ''' optimisation. Returns the error.
+    ''' </summary>
+    Public Function EvalDensity() As Double
+        Dim I As Integer
         ' Old temp results are removed first, because the renames below fail if their targets
         ' already exist.
         If My.Computer.FileSystem.FileExists(TempTextFileName) Then My.Computer.FileSystem.DeleteFile(TempTextFileName)
@@ -56,20 +65,27 @@ Module modEvalParametrizedDensity
         SingleIteDone = False
         TPDoneNum = 0
 
-        TP(0).SendCommand("(view:set-display-reptile #f)")
-        If SYSShowReptile Then
-            TP(0).SendCommand("(view:set-display-reptile #t)")
-        End If
-        TP(0).SendCommand("  (raytrace:set-simulation-prompt-off)")
-        TP(0).SendCommand("(RunOP)")
-        TP(0).RaiseEventByCheckFile(TPTextFileName(0))
-        TP(0).LockSollaTor()
+        For I = 0 To TPCopyNum - 1
+            If My.Computer.FileSystem.FileExists(TPTextFileName(I)) Then My.Computer.FileSystem.DeleteFile(TPTextFileName(I))
+            TP(I).SendCommand("(view:set-display-reptile #f)")
+            If SYSShowReptile Then
+                TP(I).SendCommand("(view:set-display-reptile #t)")
+            End If
+            TP(I).SendCommand("  (raytrace:set-simulation-prompt-off)")
+            TP(I).SendCommand("(RunOP)")
+            TP(I).RaiseEventByCheckFile(TPTextFileName(I))
+            TP(I).LockSollaTor()
+        Next
 
         ' DoEvents keeps messages flowing so the completion events can raise TPDoneNum; this loop
-        ' blocks until it reaches TPCopyNum.
-        While TPDoneNum <> TPCopyNum
+        ' blocks until it reaches TPCopyNum, or Stop is pressed.
+        While TPDoneNum <> TPCopyNum And Not Aborted
             Application.DoEvents()
         End While
+        If Aborted Then
+            If mSimplexAlgo IsNot Nothing Then mSimplexAlgo.Abort()
+            Return 1.0E+20
+        End If
 
         ' Polls every 0.2 s until no result file of any copy is still held open; at least one wait
         ' always occurs.
