@@ -1,18 +1,27 @@
 #!/usr/bin/env bash
-# Builds the suite and runs every test under Mono in Xvfb. Usage: tests/run.sh [NNN]  (NNN: one part's tests only)
+# Builds the suite and runs every test under Mono in Xvfb, each part's tests in a runner process of
+# their own (the programs' forms are process-wide singletons). Usage: tests/run.sh [NNN]  (one part only)
 set -e
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
-only="${1:-}"
 dotnet build Suite.slnx -nologo -v q
-dotnet build tests/Tests.vbproj -nologo -v q -p:Only="$only"
+dotnet build tests/Tests.vbproj -nologo -v q
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 set +e
-xvfb-run -a mono "$runner" "tests/bin/${only}all/Tests.dll" -noappdomain -parallel none | tee tests/last-run.log
-rc=${PIPESTATUS[0]}
-summary=$(grep -E "^=== TEST EXECUTION SUMMARY ===" -A5 tests/last-run.log | grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+")
-total=$(sed -E 's/Total: ([0-9]+).*/\1/' <<<"$summary"); failed=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$summary")
-errors=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$summary"); skipped=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$summary")
-echo "${total:-0} - ${failed:-0} - ${skipped:-0}" >/dev/null
-echo "$(( ${total:-0} - ${failed:-0} - ${skipped:-0} )) passed, $(( ${failed:-0} + ${errors:-0} )) failed"
+: > tests/last-run.log
+passed=0; failed=0; rc=0
+for props in tests/${1:-*}.props; do
+  part=$(basename "$props" .props)
+  classes=$(sed -nE 's/^Public (NotInheritable )?Class ([A-Za-z0-9_]+).*/-class Tests.\2/p' tests/${part}_*.vb)
+  xvfb-run -a mono "$runner" tests/bin/all/Tests.dll -noappdomain -parallel none $classes > tests/part.log 2>&1
+  r=$?
+  cat tests/part.log | tee -a tests/last-run.log
+  s=$(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" tests/part.log | tail -1)
+  if [ -z "$s" ]; then echo "part $part: the runner ended without a summary (exit $r)"; failed=$((failed + 1)); rc=1; continue; fi
+  read -r t e f k <<<"$(grep -oE "[0-9]+" <<<"$s" | tr '\n' ' ')"
+  passed=$((passed + t - f - k)); failed=$((failed + f + e))
+  [ "$r" -ne 0 ] && rc=1
+done
+rm -f tests/part.log
+echo "$passed passed, $failed failed"
 exit $rc
