@@ -131,6 +131,8 @@ Public Class MathToolDistributionTests
         Assert.Equal(0.0, ph, 3)
         d.ThetaPhi2BetaPhi(30, 0, beta, azi)
         Assert.Equal(0.0, beta, 4)
+        ' At the specular direction itself the azimuth has no reference and must not be NaN.
+        Assert.False(Double.IsNaN(azi))
         Assert.Equal(10.0, d.GetBSDFbyABg(1, 0.1, 2, 30, 0), 2)
         ' a constant BSDF of 1/π on theta/phi axes integrates to 1
         d = New clsBSDFDistribute("BSDF", 0, 0)

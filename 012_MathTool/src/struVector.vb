@@ -64,9 +64,10 @@ Public Structure struVector
         End If
     End Sub
 
-    ''' <summary>Unsigned angle between a and b in radians, 0..π.</summary>
+    ''' <summary>Unsigned angle between a and b in radians, 0..π; 0 when either has no length.</summary>
     Public Shared Function Angle(ByVal a As struVector, ByVal b As struVector) As Double
         Dim c As Double = (a * b) / (a.Length() * b.Length())
+        If Double.IsNaN(c) Then Return 0
         If c > 1 Then c = 1
         If c < -1 Then c = -1
         Return Math.Acos(c)
