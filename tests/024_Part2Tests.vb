@@ -34,7 +34,14 @@ Public Class TextureOptimizationRunTests
         Directory.CreateDirectory(Path.Combine(Dir, "res"))
         File.WriteAllText(Path.Combine(Dir, "model.opt"), "")
         TextureRig.Grid(30, 30, 3, 3)
-        TextureRig.F.frmTexture.cboDistType.SelectedIndex = 0
+        ' Grid dots of the designer's size, neither dithered nor smoothed (other tests change them).
+        With TextureRig.F.frmTexture
+            .cboDistType.SelectedIndex = 0
+            .cboShapeType.SelectedIndex = 0
+            .cboSmooth.SelectedIndex = 0
+            .cboDither.SelectedIndex = 0
+            .txtR.Text = "0.1" : .txtH.Text = "0.1"
+        End With
         ' A uniformity target, unweighted, with no cell flagged.
         TextureRig.F.frmTarget.rbnUniformity.Checked = True
         TextureRig.F.frmTarget.chkUsingWeight.Checked = False

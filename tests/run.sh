@@ -20,7 +20,8 @@ for props in tests/${1:-*}.props; do
   if [ -z "$s" ]; then echo "part $part: the runner ended without a summary (exit $r)"; failed=$((failed + 1)); rc=1; continue; fi
   read -r t e f k <<<"$(grep -oE "[0-9]+" <<<"$s" | tr '\n' ' ')"
   passed=$((passed + t - f - k)); failed=$((failed + f + e))
-  [ "$r" -ne 0 ] && rc=1
+  # Judged by the summary: Mono may still crash while finalising forms after it (exit 1 or 255).
+  [ $((f + e)) -ne 0 ] && rc=1
 done
 rm -f tests/part.log
 echo "$passed passed, $failed failed"
