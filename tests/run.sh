@@ -3,6 +3,8 @@
 # their own (the programs' forms are process-wide singletons). Usage: tests/run.sh [NNN]  (one part only)
 set -e
 cd "$(dirname "$0")/.."
+# One X server for the whole run: without a display, the script runs itself again inside a single xvfb-run.
+[ -z "$DISPLAY" ] && exec xvfb-run -a -s "-screen 0 1280x1024x24" "$PWD/tests/run.sh" "$@"
 export MONO_IOMAP=all
 dotnet build Suite.slnx -nologo -v q
 dotnet build tests/Tests.vbproj -nologo -v q
@@ -13,7 +15,7 @@ passed=0; failed=0; rc=0
 for props in tests/${1:-*}.props; do
   part=$(basename "$props" .props)
   classes=$(sed -nE 's/^Public (NotInheritable )?Class ([A-Za-z0-9_]+).*/-class Tests.\2/p' tests/${part}_*.vb)
-  xvfb-run -a mono "$runner" tests/bin/all/Tests.dll -noappdomain -parallel none $classes > tests/part.log 2>&1
+  mono "$runner" tests/bin/all/Tests.dll -noappdomain -parallel none $classes > tests/part.log 2>&1
   r=$?
   cat tests/part.log | tee -a tests/last-run.log
   s=$(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" tests/part.log | tail -1)
