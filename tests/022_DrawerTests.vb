@@ -33,8 +33,13 @@ Public Class IrradianceDrawerTests
       f.Show()
       Application.DoEvents()
       d._ShowMap(Ramp(4, 3))
-      d.Refresh()
       Application.DoEvents()
+      ' The map is painted with no mouse move over it, as in 024's status form.
+      Dim box As Control = d.Controls.OfType(Of PictureBox)().Single()
+      Using bmp As New Bitmap(box.Width, box.Height)
+        box.DrawToBitmap(bmp, New Rectangle(0, 0, box.Width, box.Height))
+        Assert.NotEqual(box.BackColor.ToArgb(), bmp.GetPixel(box.Width - 5, box.Height - 5).ToArgb())
+      End Using
     End Using
     RemoveHandler Application.ThreadException, onError
     Assert.Empty(errors)
@@ -59,15 +64,19 @@ Public Class IrradianceDrawerTests
     Dim path As String = IO.Path.GetTempFileName()
     Try
       Dim src = NewDrawer(SizeType.Stretch)
-      src._ShowMap(Ramp(35, 2))
+      src._ShowMap(Ramp(40, 2))
       src._SaveTxtFile(path)
+      ' X rows hold cell centres: 40 cells over -10..10 run from -9.75 to 9.75.
+      Dim lines() As String = IO.File.ReadAllLines(path)
+      Assert.Equal(-9.75, Double.Parse(lines(7).Split(","c).First()), 3)
+      Assert.Equal(9.75, Double.Parse(lines(10).Split(","c).Last()), 3)
       Dim dst = NewDrawer(SizeType.Stretch)
       dst._ScaleStartX = 0
       dst._OpenTextFile(path)
       Assert.Equal(-10.0, dst._ScaleStartX)
       Assert.Equal(20.0, dst._ScaleLengthX)
       Assert.Equal(New Double() {0, 10}, dst._GetProfileArrayY(New Point(0, 0)))
-      Assert.Equal(34.0 + 10, dst._GetMaxValue())
+      Assert.Equal(39.0 + 10, dst._GetMaxValue())
     Finally
       IO.File.Delete(path)
     End Try

@@ -309,6 +309,8 @@ Partial Public Class Drawer
                 Me.ShowScaleLabelX()
                 Me.ShowScaleLabelY()
         End Select
+        mCurrentPaint = PaintType.Load
+        Me.Refresh()
     End Sub
     '--------Back to the unzoomed, unpanned view and its scale
     Private Sub ResumeParameters()
@@ -577,11 +579,11 @@ Partial Public Class Drawer
     Public Sub _SaveTxtFile(ByVal FilePath As String)
         Dim XStep, YStep As Double
         Dim StartPntX, StartPntY As Double '参数为每一点的坐标，和图片不一样
-        ' Coordinates are cell centres: the step is the length divided by UBound, and the first
-        ' value is half a step in. Example: StartX 0, LengthX 10 and UboundX 4 give an XStep of
-        ' 2.5 and a first X of 1.25. Y runs downward from StartY in the same way.
-        XStep = _ScaleLengthX / (UBound(mDataArray, 1))
-        YStep = _ScaleLengthY / (UBound(mDataArray, 2))
+        ' Coordinates are cell centres: the step is the length divided by the cell count, and the
+        ' first value is half a step in. Example: StartX 0, LengthX 10 and UboundX 4 give an XStep
+        ' of 2 and X values 1 .. 9. Y runs downward from StartY in the same way.
+        XStep = _ScaleLengthX / (UBound(mDataArray, 1) + 1)
+        YStep = _ScaleLengthY / (UBound(mDataArray, 2) + 1)
         StartPntX = _ScaleStartX + XStep / 2
         StartPntY = _ScaleStartY - YStep / 2
         Dim sw As New StreamWriter(FilePath, False) '覆盖文件
@@ -676,8 +678,8 @@ Partial Public Class Drawer
     Public Shared Sub _SaveTxtFile(ByVal FilePath As String, ByVal DataArray(,) As Double, ByVal StartPnt As MathTool.struPoint, ByVal Size As MathTool.struPoint, ByVal SavedFileFormat As String)
         Dim XStep, YStep As Double
         Dim StartPntX, StartPntY As Double '参数为每一点的坐标，和图片不一样
-        XStep = Size.X / (UBound(DataArray, 1))
-        YStep = Size.Y / (UBound(DataArray, 2))
+        XStep = Size.X / (UBound(DataArray, 1) + 1)
+        YStep = Size.Y / (UBound(DataArray, 2) + 1)
         StartPntX = StartPnt.X + XStep / 2
         StartPntY = StartPnt.Y - YStep / 2
         Dim sw As New StreamWriter(FilePath, False) '覆盖文件
