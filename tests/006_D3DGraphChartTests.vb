@@ -183,6 +183,26 @@ Public Class D3DGraphChartTests
     End Sub
 
     <Fact>
+    Public Sub AClickGivesTheWheelZoomToTheView()
+        Using f As New Form, t As New TextBox, c = NewChart()
+            c.Top = 30
+            f.Controls.Add(t)
+            f.Controls.Add(c)
+            f.Show()
+            t.Focus()
+            Application.DoEvents()
+            Dim dist0 As Single = (c.EyePosition - c.LookAt).Length()
+            c.Mouse("down", MouseButtons.Left, 100, 100)
+            c.Mouse("up", MouseButtons.Left, 100, 100)
+            ' Wheel notches go to the focused control, as the system sends them.
+            For n As Integer = 1 To 2
+                If c.Focused Then c.Mouse("wheel", MouseButtons.None, 100, 100, 120)
+            Next
+            Assert.Equal(dist0 + 10, (c.EyePosition - c.LookAt).Length(), 3)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PopupMenuSwitchesLightWireframeAndViews()
         Using c = NewChart()
             c.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", False)

@@ -2310,6 +2310,8 @@ Public Class D3DGraphicChart
     Private Sub D3DGraphicChart_MouseDown( _
 ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
+        ' The wheel zoom reaches only the focused control, and a click alone does not focus it.
+        Me.Focus()
         If Not mInitialized Then
             Exit Sub
         End If
