@@ -199,6 +199,12 @@ Public Class FluorescenceEditorTests
         FluoWait(Function() F.txtSrcCRI.Text <> "" AndAlso F.txtMixCRI.Text <> "")
         Assert.InRange(CDbl(F.txtSrcCRI.Text), 90, 99.9)
         Assert.InRange(CDbl(F.txtMixCRI.Text), 0, 99.9)
+        ' Still on the tab, S becomes two narrow bands: Calculate rates the new source.
+        FluoCurve(F.wbS, 0.4, 0, 0.44, 0, 0.45, 1, 0.46, 0, 0.57, 0, 0.58, 1, 0.59, 0, 0.75, 0)
+        Assert.Equal("", F.txtSrcCRI.Text)
+        F.btnCRI.PerformClick()
+        FluoWait(Function() F.txtSrcCRI.Text <> "" AndAlso F.txtMixCRI.Text <> "")
+        Assert.InRange(CDbl(F.txtSrcCRI.Text), 0, 50)
     End Sub
 
     <Fact>

@@ -134,9 +134,17 @@ Partial Public Class frmMain
         RunningThread.Start()
     End Sub
 
+    ''' <summary>
+    ''' Hands ResiduePlotCal the curves on screen, then runs its Calculate and CalCRI on
+    ''' RunningThread, so the CRI rates the current source and mix.
+    ''' </summary>
     Private Sub CalCRI()
         If RunningThread IsNot Nothing Then RunningThread.Join()
-        RunningThread = New Thread(AddressOf ResiduePlotCal.CalCRI)
+        ExportCurves(ResiduePlotCal)
+        RunningThread = New Thread(Sub()
+                                       ResiduePlotCal.Calculate()
+                                       ResiduePlotCal.CalCRI()
+                                   End Sub)
         RunningThread.IsBackground = True
         RunningThread.Start()
     End Sub
