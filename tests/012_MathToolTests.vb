@@ -134,6 +134,16 @@ Public Class MathToolDistributionTests
         ' At the specular direction itself the azimuth has no reference and must not be NaN.
         Assert.False(Double.IsNaN(azi))
         Assert.Equal(10.0, d.GetBSDFbyABg(1, 0.1, 2, 30, 0), 2)
+        ' Out to beta/azimuth and back, one direction in each quadrant, at normal, near-normal and
+        ' oblique incidence.
+        For Each inc In {0.0, 0.01, 30.0}
+            d = New clsBSDFDistribute("BSDF", inc, 0)
+            For Each p In {40.0, 120.0, 210.0, 300.0}
+                d.ThetaPhi2BetaPhi(50, p, beta, azi)
+                d.BetaPhi2ThetaPhi(beta, azi, th, ph)
+                Assert.Equal(50.0, th, 1) : Assert.Equal(p, ph, 1)
+            Next
+        Next
         ' a constant BSDF of 1/π on theta/phi axes integrates to 1
         d = New clsBSDFDistribute("BSDF", 0, 0)
         Dim t(,) As Double = {{1 / Math.PI, 1 / Math.PI}, {1 / Math.PI, 1 / Math.PI}}

@@ -383,9 +383,16 @@ Public Class clsBSDFDistribute
         Else
             Dim beta_tmp As Object
             beta_tmp = struVector.Angle(mDiffOutput_Rec, SpecularPoint_Rec)
-            ' Angle's result is converted from radians and shifted by 90, the same offset
-            ' BetaPhi2ThetaPhi subtracts.
+            ' Angle is unsigned, so a difference vector clockwise of the mirror projection takes
+            ' the rest of the turn: the azimuth runs counter-clockwise about +Z, 0..2π, the way
+            ' BetaPhi2ThetaPhi turns the mirror direction back.
+            If struVector.Cross(SpecularPoint_Rec, mDiffOutput_Rec).Z < 0 Then beta_tmp = 2 * Math.PI - CDbl(beta_tmp)
+            ' It is converted from radians and shifted by 90, the same offset BetaPhi2ThetaPhi
+            ' subtracts, and wrapped once as at normal incidence.
             azi = RadToDeg(CDbl(beta_tmp)) + 90
+            If azi > 360 Then
+                azi = azi - 360
+            End If
         End If
     End Sub
 
