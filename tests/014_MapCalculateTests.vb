@@ -80,14 +80,11 @@ Public Class MapCalculateTests
     Assert.Equal(0.0, Compare(ProfileCompareModes.FixedScaling, ViewModes.Horizontal, Function(k) 1 + k, 7), 9)
     Assert.Equal(0.0, Compare(ProfileCompareModes.FixedScaling, ViewModes.Vertical, Function(k) 1 + k, 5), 9)
     Assert.Equal(Math.Sqrt(285.0), Compare(ProfileCompareModes.FixedScaling, ViewModes.Vertical, Function(k) 1 + k, 4), 9)
-    For Each mode In {ProfileCompareModes.MaxValue, ProfileCompareModes.MinValue, ProfileCompareModes.CentralValue, ProfileCompareModes.Automatic}
+    For Each mode In {ProfileCompareModes.MaxValue, ProfileCompareModes.MinValue, ProfileCompareModes.CentralValue, ProfileCompareModes.TotalArea, ProfileCompareModes.Automatic}
       For Each view In {ViewModes.Horizontal, ViewModes.Vertical}
         Assert.Equal(0.0, Compare(mode, view, Function(k) 2 + 2 * k), 6)
         Assert.True(Compare(mode, view, Function(k) 10 - k) > 1)
       Next
-    Next
-    For Each view In {ViewModes.Horizontal, ViewModes.Vertical}
-      Assert.InRange(Compare(ProfileCompareModes.TotalArea, view, Function(k) 1 + k), 0, 0.2 * Compare(ProfileCompareModes.TotalArea, view, Function(k) 10 - k))
     Next
   End Sub
 End Class

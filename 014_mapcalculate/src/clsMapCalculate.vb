@@ -1387,10 +1387,10 @@ Imports System.Windows.Forms
                 Dim FirstZval, SecondZval, FirstIrrData, SecondIrrData, tmpx, tmpy As Double
                 Dim i, j, k, l As Int32
 
-                ' Span from the first to the last cell center. Profile ratio steps are scaled by
-                ' it, so with GridSize 11 and dx 1 a step of 0.1 covers 1 unit.
-                tmpx = (GridSize - 1) * dx
-                tmpy = (GridSize - 1) * dy
+                ' Width of the whole map. Profile ratio steps are scaled by it, so a step of
+                ' 1 / GridSize covers one cell, as each step of the map's own sum does.
+                tmpx = GridSize * dx
+                tmpy = GridSize * dy
                 Select Case OneProfile.View
                     Case ViewModes.Horizontal
                         FirstZval = OneProfile.mZ(0)
