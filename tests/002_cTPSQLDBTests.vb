@@ -121,6 +121,11 @@ Public Class cTPSQLDBTests
         Assert.Equal(0.55, wl(25), 6)
         Assert.Equal(1.0, e(25), 6)
         Assert.Equal(0.0, e(50))
+        ' BW is the full width at half maximum: half the peak at 0.55 -/+ 0.01, read between the points.
+        For Each x As Double In {0.54, 0.56}
+            Dim i As Integer = Array.FindLastIndex(wl, Function(v) v <= x)
+            Assert.Equal(0.5, e(i) + (e(i + 1) - e(i)) * (x - wl(i)) / (wl(i + 1) - wl(i)), 2)
+        Next
     End Sub
 
 End Class

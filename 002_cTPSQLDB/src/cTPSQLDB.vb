@@ -316,7 +316,7 @@ Public Class clsSQLiteSrcProperty
                     WavelengthList(intTmp) = X_toView1 + dx * intTmp
                     ' Peak value is 1 at the center. Values are relative, not scaled to total
                     ' emission.
-                    RefEnergyList(intTmp) = Math.Exp(-((WavelengthList(intTmp) - Wvlngth) ^ 2) / (SD ^ 2))
+                    RefEnergyList(intTmp) = Math.Exp(-((WavelengthList(intTmp) - Wvlngth) ^ 2) / (2 * SD ^ 2))
                 Next
 
                 WavelengthList(selGaussDiv - 1) = X_toView2
