@@ -11,7 +11,7 @@ Imports InteractiveOptimizer.My
 Public Class InteractiveOptimizerHostFixture
     Implements IDisposable
 
-    Public Const Port As String = "47121"
+    Public Shared ReadOnly Port As String = CStr(48000 + Process.GetCurrentProcess().Id Mod 700)
     Public Host As Process
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "io021_" & Guid.NewGuid().ToString("N"))
 
@@ -419,6 +419,34 @@ Public Class InteractiveOptimizerTests
         Assert.Equal(0.25, ed.CrossPosition.X, 2)
         Assert.Equal(0.25, ed.CrossPosition.Y, 2)
         Assert.StartsWith("(0.2", ed.txtPosition.Text)
+    End Sub
+
+    <Fact>
+    Public Sub Objects_CatalogMaterialAndName_ReachTheObject_OnTheStartDesignAndAfterOpen()
+        Dim f As String = Path.Combine(Fx.Dir, "objects.dsn")
+        Main.CtrlDrawer1.SaveFile(f)
+        Opt.Show()
+        For Each opened As Boolean In {False, True}
+            If opened Then Main.OpenDesign(f)
+            Dim o As ctrlDrawer.cObjectInfo = CType(Main.CtrlDrawer1.ObjectInfo(1), ctrlDrawer.cObjectInfo)
+            Edit(Opt.dgvObject, 3, 1, "Glass")
+            Assert.Equal({"BK7"}, CType(Opt.dgvObject.Item(4, 1), DataGridViewComboBoxCell).Items.Cast(Of String).ToArray())
+            Edit(Opt.dgvObject, 4, 1, "BK7")
+            Edit(Opt.dgvObject, 2, 1, "LensN")
+            Assert.Equal({"Glass", "BK7", "LensN"}, {o.MaterialCatalog, o.MaterialProperty, o.Name})
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ColumnWidths_ChangedByTheUser_AreBackWhenTheWindowIsShownAgain()
+        Opt.Show()
+        Dim grids() As DataGridView = {Opt.dgvVarList, Opt.dgvOperand, Opt.dgvObject}
+        For Each g As DataGridView In grids
+            g.Columns(1).Width = 133
+        Next
+        Opt.Close()
+        Opt.Show()
+        Assert.Equal({133, 133, 133}, grids.Select(Function(g) g.Columns(1).Width).ToArray())
     End Sub
 
 End Class

@@ -250,6 +250,17 @@ Partial Public Class frmOptimization
       End If
    End Sub
 
+   Private Sub frmOptimization_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+      ' The widths recorded by the ColumnWidthChanged handlers go back on the three grids.
+      Dim grids() As DataGridView = {dgvVarList, dgvOperand, dgvObject}
+      Dim widths()() As Integer = {dgvVarListWidth, dgvOperandWidth, dgvObjectWidth}
+      For g As Integer = 0 To 2
+         For i As Integer = 0 To grids(g).ColumnCount - 1
+            grids(g).Columns(i).Width = widths(g)(i)
+         Next
+      Next
+   End Sub
+
    Private Sub dgvObject_CellMouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) _
            Handles dgvObject.CellMouseDoubleClick
       If e.ColumnIndex = 7 Then
