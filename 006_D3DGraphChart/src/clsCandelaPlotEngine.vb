@@ -101,8 +101,9 @@ Partial Public Class clsCandelaPlotEngine
             Case ColorMode.NonColorDifference
             Case ColorMode.Ranbow
                 Dim m As Integer
-                ' Equal extremes would divide by zero, so every value is shown green.
-                If (mMaxRInArray - mMinRInArray) = 0 Then
+                ' Extremes equal up to rounding (the values arrive as Single) would divide by
+                ' zero or overflow m, so every value is shown green.
+                If (mMaxRInArray - mMinRInArray) <= Math.Abs(mMaxRInArray) * 0.000001 Then
                     Color1 = New Microsoft.DirectX.Direct3D.ColorValue(0, &HFF, 0)
                 Else
                     ' m spans 0 to 509. At the minimum the colour is (0, 0, 256). At the midpoint
