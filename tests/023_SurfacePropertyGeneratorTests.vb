@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports Microsoft.DirectX
 Imports Xunit
 Imports SurfacePropertyGeneratorII
 Imports SSPG = SurfacePropertyGeneratorII.My.MyProject
@@ -39,9 +41,19 @@ Public Class SurfacePropertyGeneratorTests
         ' 60 degrees is theta index 12 of the 5-degree table: cos 60 = 0.5.
         Assert.Equal(0.5, c.AngularTable(12, 0), 2)
         Assert.False(SSPG.Forms.frmAngularEditor.AngEditor.Enabled)
+        ' Uniform's equal values draw in one colour in the preview.
+        SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Uniform"
+        Assert.Equal(1.0, GlobalVariables.gData.Candela.AngularTable(12, 0), 3)
         SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Table"
         Assert.True(SSPG.Forms.frmAngularEditor.AngEditor.Enabled)
     End Sub
+
+    ''' <summary>The line the 3-D preview shows as its cut profile, or Nothing when none is drawn.</summary>
+    Private Shared Function CutProfile() As Vector3()
+        Dim eng As D3DGraphChart.c3DGraphicEngine = GetType(D3DGraphChart.D3DGraphicChart).GetField("D3DDev", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(SSPG.Forms.frm3DViewer.D3DCandelaPreview)
+        Dim lines() As D3DGraphChart.c3DGraphicEngine.cLine = GetType(D3DGraphChart.c3DGraphicEngine).GetField("_Line", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(eng)
+        Return lines.Where(Function(l) l IsNot Nothing AndAlso l.Name = "profile" AndAlso Not l.Deleted).Select(Function(l) l.LineVectors).FirstOrDefault()
+    End Function
 
     <Fact>
     Public Sub AzimuthSlicesAreAddedSelectedAndRemoved()
@@ -53,6 +65,11 @@ Public Class SurfacePropertyGeneratorTests
             Assert.Equal({0.0, 60.0}, GlobalVariables.gData.GetAzimuth())
             Assert.Equal(60.0, GlobalVariables.gCurrentAzimuth)
             Assert.Equal(5, GlobalVariables.gData.Slice(60.0).CtrlPntCollection.Count)
+            ' The preview draws the cut profile of azimuth 60, turned a quarter as phi 0 points along +Y.
+            Dim cut() As Vector3 = CutProfile()
+            Assert.NotNull(cut)
+            Assert.InRange(cut.Max(Function(v) v.Length()), 1.0F, 100.0F)
+            Assert.All(cut, Sub(v) Assert.Equal(0, v.X * Math.Sin(150 * Math.PI / 180) - v.Y * Math.Cos(150 * Math.PI / 180), 3))
             .txtNewAngle.Text = "200"
             .btnAdd.PerformClick()
             Assert.Equal(2, GlobalVariables.gData.GetAzimuth().Length)
@@ -81,6 +98,11 @@ Public Class SurfacePropertyGeneratorTests
             .mSpectralType = ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType.Rect
             .cboSpectrumType.SelectedIndex = 2
             Assert.Equal(21, .ctrlSpectrum.GetAllData().Length)
+            ' Half width 0.05 is the full width at half maximum: half the peak at 0.625, 0.5 ^ 0.8² at 0.62.
+            .txtWV.Text = "0.6" : .txtWeight.Text = "0.05"
+            .btnAdd.PerformClick()
+            Assert.Equal(0.62, .ctrlSpectrum.GetAllData()(12).X, 4)
+            Assert.Equal(0.5 ^ (0.8 ^ 2), .ctrlSpectrum.GetAllData()(12).Y, 3)
             .cboSpectrumType.SelectedIndex = 1
             Assert.Equal(4, .ctrlSpectrum.GetAllData().Length)
             .cboSpectrumType.SelectedIndex = 0
@@ -108,5 +130,34 @@ Public Class SurfacePropertyGeneratorTests
         Dim rows = IO.File.ReadAllLines(txt).SkipWhile(Function(l) Not l.StartsWith("Temperature")).Skip(1).ToArray()
         Assert.Equal(19 * 73, rows.Length)
         Assert.Equal("300" & vbTab & "0.5" & vbTab & "0" & vbTab & "0" & vbTab & "0.25", rows(0))
+    End Sub
+
+    <Fact>
+    Public Sub LoadedDesignShowsItsTypes()
+        NewDesign()
+        SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Lambertian"
+        With SSPG.Forms.frmWavelengthList
+            .mSpectralType = ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType.Rect
+            .cboSpectrumType.SelectedIndex = 2
+            .txtWV.Text = "0.6" : .txtWeight.Text = "0.05"
+            .btnAdd.PerformClick()
+        End With
+        Dim saved() As PointF = SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData()
+        Dim f As String = IO.Path.Combine(IO.Path.GetTempPath(), "sspg023types.spg")
+        Subroutine.SaveFile(f)
+
+        ' A new design in Table types; the load then shows the saved types and keeps the saved data.
+        SSPG.Forms.frmWavelengthList.cboSpectrumType.SelectedIndex = 0
+        SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Table"
+        NewDesign()
+        Subroutine.LoadFile(f)
+        Assert.Equal(2, SSPG.Forms.frmWavelengthList.cboSpectrumType.SelectedIndex)
+        Assert.False(SSPG.Forms.frmWavelengthList.dgvWVs.Visible)
+        Assert.Equal(saved, SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData())
+        Assert.Equal("Lambertian", SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem)
+        Assert.False(SSPG.Forms.frmAngularEditor.AngEditor.Enabled)
+        Assert.False(SSPG.Forms.frmAngSelector.Enabled)
+        SSPG.Forms.frmWavelengthList.cboSpectrumType.SelectedIndex = 0
+        SSPG.Forms.frmAngularEditor.cboAngularType.SelectedItem = "Table"
     End Sub
 End Class

@@ -38,7 +38,19 @@ Partial Module Subroutine
             .UpdateCBoxSelector()
         End With
         frmAngularEditor.UpdateAngEditor()
+        ' The combo boxes show the loaded types. Their handlers find the type already set and run no
+        ' preset; the editor is locked as a preset locks it.
+        With frmAngularEditor
+            .cboAngularType.SelectedItem = .mAngularType.ToString()
+            Dim editable As Boolean = (.mAngularType = frmAngularEditor.AngularType.Table)
+            .AngEditor.Enabled = editable
+            .GroupBox1.Enabled = editable
+            frmAngSelector.Enabled = editable
+        End With
         With frmWavelengthList
+            .cboSpectrumType.SelectedIndex = CInt(.mSpectralType)
+            ' Labels and layout of the type. The points its preset makes are replaced just below.
+            .SpectralTypeChange(.mSpectralType)
             .ctrlSpectrum.ClearData()
             If spectrum IsNot Nothing Then
                 For Each p As PointF In spectrum

@@ -10,6 +10,8 @@ Public Class frm3DViewer
         D3DCandelaPreview = New D3DGraphChart.D3DGraphicChart
         SuspendLayout()
         D3DCandelaPreview.Dock = DockStyle.Fill
+        ' The cut profile of the azimuth being edited is drawn on the preview.
+        D3DCandelaPreview.ShowPolarCutProfile = True
         Controls.Add(D3DCandelaPreview)
         ClientSize = New Size(334, 284)
         ControlBox = False

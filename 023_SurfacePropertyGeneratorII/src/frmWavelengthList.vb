@@ -504,7 +504,7 @@ Partial Public Class frmWavelengthList
         Ws(0) = 0.0
         For i As Integer = 1 To KNum - 2
             WVs(i) = MinWV + deltK * i
-            Ws(i) = Math.Exp(-(WVs(i) - WVc) ^ 2 / DeltaR ^ 2)
+            Ws(i) = Math.Exp(-(WVs(i) - WVc) ^ 2 / (2 * DeltaR ^ 2))
         Next
         WVs(KNum - 1) = MaxWV
         Ws(KNum - 1) = 0.0
@@ -550,7 +550,7 @@ Partial Public Class frmWavelengthList
 
     End Sub
 
-    Private Sub SpectralTypeChange(ByVal Type As SpectrumType)
+    Friend Sub SpectralTypeChange(ByVal Type As SpectrumType)
         Select Case Type
             Case SpectrumType.Table
                 mSpectralType = SpectrumType.Table
