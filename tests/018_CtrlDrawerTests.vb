@@ -16,7 +16,7 @@ Public Class CtrlDrawerHostFixture
     Public Sub New()
         Environment.SetEnvironmentVariable("DDE_PORT", Port)
         Host = Process.Start(New ProcessStartInfo(Path.Combine(Path.GetDirectoryName(GetType(CtrlDrawerHostFixture).Assembly.Location), "SollaTor.exe")) With {.UseShellExecute = False})
-        Threading.Thread.Sleep(1500)
+        HostStandIn.WaitUntilListening(Host, Port)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -17,7 +17,7 @@ Public Class TPBasicClassHostFixture
         Environment.SetEnvironmentVariable("DDE_PORT", Port)
         Environment.SetEnvironmentVariable("SOLLATOR_PROPERTY_DB", Path.Combine(Dir, "prop.db"))
         Host = Process.Start(New ProcessStartInfo(Exe) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        Threading.Thread.Sleep(1500)
+        HostStandIn.WaitUntilListening(Host, Port)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -47,7 +47,7 @@ Public Class FluorescenceEditorHostFixture
         Environment.SetEnvironmentVariable("DDE_PORT", Port)
         Environment.SetEnvironmentVariable("SOLLATOR_PROPERTY_DB", Db)
         Host = Process.Start(New ProcessStartInfo(Path.Combine(Path.GetDirectoryName(GetType(FluorescenceEditorHostFixture).Assembly.Location), "SollaTor.exe")) With {.UseShellExecute = False})
-        Threading.Thread.Sleep(1500)
+        HostStandIn.WaitUntilListening(Host, Port)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

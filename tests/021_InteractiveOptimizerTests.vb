@@ -31,7 +31,7 @@ Public Class InteractiveOptimizerHostFixture
         Environment.SetEnvironmentVariable("SOLLATOR_PROPERTY_DB", Path.Combine(Dir, "prop.db"))
         Environment.SetEnvironmentVariable("DDE_PORT", Port)
         Host = Process.Start(New ProcessStartInfo(Path.Combine(Path.GetDirectoryName(GetType(InteractiveOptimizerHostFixture).Assembly.Location), "SollaTor.exe")) With {.UseShellExecute = False})
-        Threading.Thread.Sleep(1500)
+        HostStandIn.WaitUntilListening(Host, Port)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
