@@ -54,18 +54,36 @@ Public Class BSDFConverterImportTests
         Assert.False(App.Forms.frmMain.TableToolStripMenuItem1.Enabled)
     End Sub
 
+    ''' <summary>A/(B + sin(zenith)^2.2): the peak 8 at the normal, whatever the scale k.</summary>
+    Private Shared Function SlopedABg(ByVal z As Integer, ByVal k As Double) As Double
+        Return 0.012 * k / (0.0015 * k + Math.Sin(z * Math.PI / 180) ^ 2.2)
+    End Function
+
     <Fact>
     Public Sub ScattermasterFileIsLoadedAtTheTypedAngles()
+        ' Two slices meeting at the normal: slice 0 (azimuths 90/270 of the file) and slice 90 (0/180) with A and B doubled.
         Dim s As New Text.StringBuilder("Coordinate System: Specular" & vbLf & "Zenith,Azimuth,BSDF" & vbLf)
         For Each a In {0, 90, 180, 270}
-            For z = 0 To 85 Step 5
-                s.Append(z & "," & a & "," & ABg(z, 0) & vbLf)
+            For z = 0 To 89
+                s.Append(z & "," & a & "," & SlopedABg(z, If(a Mod 180 = 0, 2, 1)).ToString("0.########", Inv) & vbLf)
             Next
         Next
         BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, BSDFRig.Write("sm.csv", s.ToString().TrimEnd()), 1, "20", "0")
         Assert.Empty(BSDFRig.Messages)
         Assert.NotNull(gData_Origin.SphereData(20, 0))
         Assert.True(gData_Drawn.SphereData(20, 0).Value_A > 0)
+        ' Each slice gives back its own values, in the editor and in the beta chart (at |beta - beta0| from the 20 deg ray).
+        For Each sl In {New Double() {0, 1}, New Double() {90, 2}}
+            Dim i = App.Forms.frmAngManagerII.CBox_AziAngle.Items.IndexOf(sl(0).ToString())
+            App.Forms.frmAngManagerII.CBox_AziAngle.SelectedIndex = i
+            Assert.Equal(SlopedABg(30, sl(1)), App.Forms.frmAngManagerII.AngEditor_Chart2D.getYatX("curve0", 30), 4)
+            Dim d = App.Forms.frmBetaChart.BSDFChart.GetCurveData("data")
+            Dim beta = Math.Sqrt((0.5 * Math.Cos(sl(0) * Math.PI / 180) - Math.Sin(20 * Math.PI / 180)) ^ 2 + (0.5 * Math.Sin(sl(0) * Math.PI / 180)) ^ 2)
+            Assert.Contains(Enumerable.Range(0, d.GetLength(1)), Function(j) Math.Abs(d(0, j) - beta) < 0.0001 AndAlso Math.Abs(d(1, j) - SlopedABg(30, sl(1))) < 0.0001)
+        Next
+        ' The 3-D integral of the measured data is the mean of the two slices' ABg integrals.
+        Dim abg As Double = (MathTool.clsFitting.IntegrateBSDF_TrapezoidalRule_ABg(0, 0.012, 0.0015, 2.2) + MathTool.clsFitting.IntegrateBSDF_TrapezoidalRule_ABg(0, 0.024, 0.003, 2.2)) / 2
+        Assert.InRange(CDbl(App.Forms.frm3DViewer.Label_Integral.Text.Split(":"c)(1)), 0.97 * abg, 1.03 * abg)
     End Sub
 
     <Fact>
@@ -215,6 +233,17 @@ Public Class BSDFConverterEditorTests
         Assert.InRange(Chart().getYatX("curve0", 30), 0, v(40))
         Assert.Equal(v(50), Chart().getYatX("curve0", 50), 3)
         Assert.Equal(10.0, gData_Origin.SphereData(30, 0).ForbiddenRadius_Fwd)
+        ' The zone is shaded on the editor as "object0" (the backward one, "object1", is not set); File > Close removes it.
+        Dim objects = Function() CType(GetType(ControL_GraphChart2D.Chart2D).GetField("mDrawObjects", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Chart()), List(Of ControL_GraphChart2D.clsDrawingObject))
+        Dim zone = objects().Single()
+        Assert.Equal("object0", zone.DrawingObjectName)
+        Dim sl = gData_Drawn.SphereData(30, 0).Slice(0.0)
+        Assert.InRange(sl.FbdLBound_Fwd, 19, 21)
+        Assert.InRange(sl.FbdUBound_Fwd, 39, 41)
+        Dim px = Function(x As Double) Chart().ConvertXYToPBPos(New ControL_GraphChart2D.Chart2D.dblPoint With {.X = x}).X
+        Assert.Equal({px(sl.FbdLBound_Fwd), px(sl.FbdUBound_Fwd)}, zone.DrawingPointCollect.Select(Function(p) p.X))
+        BSDFRig.Run(Sub() App.Forms.frmMain.CloseToolStripMenuItem.PerformClick())
+        Assert.Empty(objects())
     End Sub
 
     <Fact>
@@ -292,6 +321,27 @@ Public Class BSDFConverterEditorTests
             Assert.NotEqual(0.5, .fittedA)
             .chkAutoFitting.Checked = True
         End With
+    End Sub
+
+    <Fact>
+    Public Sub PreFitAndReFitRecoverTheABgTheDataWasMadeFrom()
+        Dim s As New Text.StringBuilder("DataFormat: ltw" & vbLf & "DataType: BSDF" & vbLf & "IncAngle_Inc: 0" & vbLf & "AziAngle_Inc: 0" & vbLf & "x" & vbLf & "0 45 90 135" & vbLf)
+        For t = -90 To 90
+            s.Append(t & String.Concat(Enumerable.Repeat(" " & (0.012 / (0.0015 + Math.Abs(Math.Sin(t * Math.PI / 180)) ^ 2.2)).ToString("0.########", Globalization.CultureInfo.InvariantCulture), 4)) & vbLf)
+        Next
+        BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, BSDFRig.Write("abg.ltw", s.ToString() & "END" & vbLf), 3)
+        Dim sp = gData_Drawn.SphereData(0, 0)
+        Dim check = Sub(A As Double, B As Double, g As Double)
+                        Assert.InRange(A, 0.0114, 0.0126)
+                        Assert.InRange(B, 0.001425, 0.001575)
+                        Assert.InRange(g, 2.16, 2.24)
+                    End Sub
+        check(sp.Value_A, sp.Value_B, sp.Value_g)
+        ' The simplex starts from random vertices, so each Re-fit is another try.
+        For k = 1 To 3
+            App.Forms.frmBetaChart.Btn_Refit.PerformClick()
+            check(App.Forms.frmBetaChart.fittedA, App.Forms.frmBetaChart.fittedB, App.Forms.frmBetaChart.fittedg)
+        Next
     End Sub
 
     <Fact>
@@ -417,8 +467,8 @@ Public Class BSDFConverterExportTests
 
     <Fact>
     Public Sub AWriteStoppedByANegativeTermLeavesNoFile()
-        BSDFConverterImportTests.LoadLtw({0, 0, 0.02})
-        EditWavelengthList("Weight", "1.5")
+        BSDFConverterImportTests.LoadLtw({0, 0})
+        EditWavelengthList("Weight", "2")
         Dim out = Export(App.Forms.frmMain.TableToolStripMenuItem1, Sub(f)
                                                                          Dim d As Dialog_SaveFile_Table = f
                                                                          d.DGV_Table("Specular Refl.", 0).Value = "0.3"
@@ -426,7 +476,7 @@ Public Class BSDFConverterExportTests
                                                                          d.ToolStripButtonSave.PerformClick()
                                                                          d.Btn_Back.PerformClick()
                                                                      End Sub)
-        ' 1 - 1.5 * 0.549 - 0.3 is negative: the write stops and removes its partial file.
+        ' 1 - 2 * 0.41 (the integrated BRDF, weighted no higher than 1) - 0.3 is negative: the write stops and removes its partial file.
         Assert.Contains(BSDFRig.Messages, Function(m) m.Contains("Negative Solved Absorptance"))
         Assert.False(IO.File.Exists(out))
     End Sub

@@ -433,8 +433,8 @@ Imports System.Drawing
             mCandela.SetData(clsBSDFDistribute.CreationModes.ThetaABg, arc_Beta, arc_Azimuth, arc_Intensity, A, B, g, _
                              91, 361, betaNum, aziNum)
         Else
-            mCandela.SetData(clsBSDFDistribute.CreationModes.BetaPhi, arc_Beta, arc_Azimuth, arc_Intensity, _
-                             31, 91, betaNum, aziNum)
+            mCandela.SetData(clsBSDFDistribute.CreationModes.ThetaPhi, arc_Beta, arc_Azimuth, arc_Intensity, _
+                             91, 361, betaNum, aziNum)
         End If
 
 

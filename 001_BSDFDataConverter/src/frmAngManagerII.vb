@@ -1094,6 +1094,24 @@ NextSlice:
         Next
         AngEditor_Chart2D._DeleteCurve("curve0")
         AngEditor_Chart2D._AddCurve(X, Y, "curve0")
+        ' The slice's forbidden zones, forward as "object0" and backward as "object1", are shaded
+        ' over the full plot height. Bounds outside -90..90 mean no zone, as ChkPntData_FbdZone
+        ' reads them.
+        Dim Bounds(,) As Double = {{Slice.FbdLBound_Fwd, Slice.FbdUBound_Fwd}, {Slice.FbdLBound_Bck, Slice.FbdUBound_Bck}}
+        For z As Integer = 0 To 1
+            AngEditor_Chart2D.DeleteDrawObject("object" & z)
+            If Bounds(z, 0) >= -90.0 And Bounds(z, 1) <= 90.0 Then
+                Dim Zone As New clsDrawingObject
+                Zone.DrawingObjectName = "object" & z
+                Zone.DrawingObjectType = clsDrawingObject.ObjectTypes.FillRectangle
+                Zone.DrawingBrushType = clsDrawingObject.BrushTypes.SolidBrush
+                Zone.DrawingSolidBrush = New SolidBrush(Color.FromArgb(64, Color.Red))
+                Dim x0 As Integer = AngEditor_Chart2D.ConvertXYToPBPos(New Chart2D.dblPoint With {.X = Bounds(z, 0)}).X
+                Dim x1 As Integer = AngEditor_Chart2D.ConvertXYToPBPos(New Chart2D.dblPoint With {.X = Bounds(z, 1)}).X
+                Zone.DrawingPointCollect = New Point() {New Point(x0, 0), New Point(x1, AngEditor_Chart2D.Height)}
+                AngEditor_Chart2D.AddDrawObject(Zone)
+            End If
+        Next
         AngEditor_Chart2D.Refresh()
         UpdateTextbox_YaxisMaxMin_AngEditor_Chart2D()
     End Sub

@@ -5,6 +5,7 @@ Module modABgOptimization
     ''' Only points with X and Y both above zero are used. Those with X above 0.5 go into the fit
     ''' set, and points with X from 0.3 to 0.5 are ignored. At least one point must have X above
     ''' 0.5, or arrDataToFit stays Nothing and the ReDim below fails.
+    ''' The peak for B0 is read from every point.
     ''' </summary>
     Public Sub GetInitialGuess(ByVal arrData() As PointF, ByRef A0 As Double, ByRef B0 As Double, ByRef g0 As Double)
         '===============================================================
@@ -54,14 +55,17 @@ Module modABgOptimization
             arrFitting_X(i) = Math.Log10(arrDataToFit(i).X)
             arrFitting_Y(i) = Math.Log10(arrDataToFit(i).Y)
         Next
-        clsFitting.StraightLineFit(arrFitting_X, arrFitting_Y, arrFlag, False, slope, intercept, 0, 0, RSquare, SSE)
+        clsFitting.StraightLineFit(arrFitting_X, arrFitting_Y, arrFlag, False, intercept, slope, 0, 0, RSquare, SSE)
         Dim Y0 As Double = 10 ^ intercept
         Dim Y As Double
         g0 = -slope
-        ' Y is the fitted line taken at Beta = 0.001, back from log10. Example: slope -2 and
-        ' intercept 0 give Y0 = 1, Y = 10^6, B0 ≈ 1E-06 and A0 ≈ 1.
-        Y = 10 ^ (slope * Math.Log10(0.001) + intercept)
-        ' With a slope of 0, Y equals Y0 and B0 is infinite.
+        ' Y is the peak of the data, which the ABg curve reaches at Beta = 0 as A / B, and Y0 its
+        ' value at Beta = 1. Example: peak 1 and Y0 = 0.0015 give B0 ≈ A0 ≈ 0.0015.
+        Y = arrData(0).Y
+        For i = 1 To arrData.Length - 1
+            If arrData(i).Y > Y Then Y = arrData(i).Y
+        Next
+        ' With a peak equal to Y0, B0 is infinite.
         B0 = Y0 / (Y - Y0)
 
         'initial value of A

@@ -588,7 +588,9 @@ Partial Module subroutine
             Next
 
             Dim SP As New clsSphereData(IncThetaDeg, IncAziDeg) 'initialize the sublevel sphere object (will affect gdata_origin)
-            SP.RawDataType = clsSphereData.DataTypes.BSDF
+            ' Its slices are read from the candela's angular table, which holds intensity (BSDF
+            ' times cos theta).
+            SP.RawDataType = clsSphereData.DataTypes.INTENSITY
 
             Dim a3 As Integer
 
@@ -633,7 +635,7 @@ Partial Module subroutine
             Next
 
 
-            SP.RawDataType = clsSphereData.DataTypes.BSDF
+            SP.RawDataType = clsSphereData.DataTypes.INTENSITY
             SP.ForbiddenRadius_Fwd = 0
             SP.UpdateFbdVec_Fwd()
             SP.ForbiddenRadius_Bck = 0
