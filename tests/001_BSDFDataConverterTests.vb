@@ -535,7 +535,7 @@ Public Class BSDFConverterHostExportTests
         Environment.SetEnvironmentVariable("DDE_PORT", "47131")
         Dim host = Process.Start(New ProcessStartInfo(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(BSDFRig).Assembly.Location), "SollaTor.exe")) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Try
-            Threading.Thread.Sleep(1500)
+            HostStandIn.WaitUntilListening(host, "47131")
             Dim temp As String = gWorkingPath + "\tempProp.txt"
             If IO.File.Exists(temp) Then IO.File.Delete(temp)
             BSDFRig.OnDialog = Sub(f)
