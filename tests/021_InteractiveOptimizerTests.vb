@@ -173,7 +173,7 @@ Public Class InteractiveOptimizerTests
         Assert.Equal(1.0F, inserted.Lowerlimit)
         Assert.Equal("1", Opt.dgvVarList.Item(4, 1).Value.ToString)
         Popup("mPopupMenuVariable", "mCurrentMouseOnRowID_variable", 0, 1)
-        Assert.Equal(0, Main.CtrlDrawer1.GetVariables().Count)
+        Assert.Equal(2, Main.CtrlDrawer1.GetVariables().Count)
         Assert.Same(inserted, Opt.VarPool(1))
         Opt.Close()
         Assert.Equal(2, Main.CtrlDrawer1.GetVariables().Count)
@@ -196,6 +196,49 @@ Public Class InteractiveOptimizerTests
         Assert.Equal({"Flux", "Sum", "1.0", "Screen", "0,0,0.5,1", "3"}, Enumerable.Range(0, 6).Select(Function(c) CStr(Opt.dgvOperand.Item(c, 0).Value)).ToArray())
         Assert.Equal("out", Opt.txtPath.Text)
         Assert.Equal("(define a 1)" & vbLf, Opt.PreScheme)
+    End Sub
+
+    <Fact>
+    Public Sub Setup_LoadedWithTheWindowOpen_KeepsItsVariables_AndTheOperandPopupStillWorks()
+        Dim tp As New clsTPBasicClass.clsTPBasicClass(True, True)
+        tp.SendCommand("(property:apply-name (solid:block (position 0 0 0) (position 1 1 1)) ""Screen"")")
+        Opt.Show()
+        AddUserVariable("v1")
+        For Each target As String In {"1", "2", "3", "4"}
+            AddOperand("Flux", "Screen", target)
+        Next
+        Dim f As String = Path.Combine(Fx.Dir, "four.opt")
+        Main.SaveSetup(f)
+        Opt.LoadDataFromFile(f)
+        Assert.Equal(1, Opt.dgvVarList.RowCount)
+        ' Targets 4, 3, 2, 1 from the top: delete row 0, move row 2 up, move row 0 down, insert above row 0.
+        Popup("mPopupMenuOperand", "mCurrentMouseOnRowID", 0, 1)
+        Popup("mPopupMenuOperand", "mCurrentMouseOnRowID", 2, 2)
+        Popup("mPopupMenuOperand", "mCurrentMouseOnRowID", 0, 3)
+        Popup("mPopupMenuOperand", "mCurrentMouseOnRowID", 0, 0)
+        Assert.Equal({"", "1", "3", "2"}, Enumerable.Range(0, 4).Select(Function(r) CStr(Opt.dgvOperand.Item(5, r).Value) & "").ToArray())
+        Popup("mPopupMenuOperand", "mCurrentMouseOnRowID", 0, 1)
+        Edit(Opt.dgvVarList, 4, 0, "0")
+        Edit(Opt.dgvVarList, 5, 0, "2")
+        Opt.txtPath.Text = Directory.CreateDirectory(Path.Combine(Fx.Dir, "loaded")).FullName
+        Opt.btnStart.PerformClick()
+        Assert.True(IteCnt > 0)
+        Assert.Same(Opt.VarPool(1), Main.CtrlDrawer1.GetVariables()(1))
+    End Sub
+
+    <Fact>
+    Public Sub Design_OpenedWithTheWindowOpen_ListsItsVariables_AndClosingKeepsThem()
+        Dim p As ctrlDrawer.cSegmentPoint = CType(Main.CtrlDrawer1.SegmentPoint(1), ctrlDrawer.cSegmentPoint)
+        Main.CtrlDrawer1.AddVariable(p, ctrlDrawer.cVariableItem.VariableItem.PosY, 1, 1)
+        Dim f As String = Path.Combine(Fx.Dir, "onevar.dsn")
+        Main.CtrlDrawer1.SaveFile(f)
+        Opt.Show()
+        Main.NewDesign()
+        Assert.Equal(0, Opt.dgvVarList.RowCount)
+        Main.OpenDesign(f)
+        Assert.Equal("PosY", CStr(Opt.dgvVarList.Item(2, 0).Value))
+        Opt.Close()
+        Assert.Equal(1, Main.CtrlDrawer1.GetVariables().Count)
     End Sub
 
     <Fact>

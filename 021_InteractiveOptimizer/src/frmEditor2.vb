@@ -108,8 +108,8 @@ Public Class frmEditor2
     Private Sub ObjectsChanged() Handles CtrlDrawer1.ObjectAdded, CtrlDrawer1.ObjectDeleted
         frmProperty.UpdateIndexGrid()
         Report(AddressOf frmOutput.UpdateOutputGrid)
-        ' An open optimization window lists the objects of the design now shown, with their IDs.
-        If frmOptimization.Visible Then frmOptimization.UpdatedgvObject()
+        ' An open optimization window lists the variables and objects of the design now shown.
+        If frmOptimization.Visible Then frmOptimization.UpdateVarList() : frmOptimization.UpdatedgvObject()
     End Sub
 
     ''' <summary>

@@ -574,11 +574,11 @@ Partial Public Class frmOptimization
         If VarPool.Count = 0 Then Exit Sub
 
         ' The VarPool item is taken from index+1 because VarPool is 1-based while grid rows start
-        ' at 0. The grid row is removed first, and the item is also removed from the drawer on
-        ' frmEditor2.
+        ' at 0. The grid row is removed first, then the item leaves VarPool, before the drawer on
+        ' frmEditor2 is asked to remove it, as VarPool is the drawer's own pool.
         Dim aVar As ctrlDrawer.cVariableItem = CType(VarPool.Item(mCurrentMouseOnRowID_variable + 1), ctrlDrawer.cVariableItem)
-        frmEditor2.CtrlDrawer1.RemoveVariable(aVar.TargetObject, aVar.VariableType, aVar.Description)
         VarPool.Remove(mCurrentMouseOnRowID_variable + 1)
+        frmEditor2.CtrlDrawer1.RemoveVariable(aVar.TargetObject, aVar.VariableType, aVar.Description)
         mCurrentMouseOnRowID_variable = -1
 
     End Sub

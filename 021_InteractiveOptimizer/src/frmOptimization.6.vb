@@ -157,6 +157,10 @@ Partial Public Class frmOptimization
 
 
                   Next
+                  ' Under Mono a cell set through Item(c, r) goes in beside the old one, and the
+                  ' current cell is left on an old cell past the last column, where removing its
+                  ' row would fail.
+                  tempdgv.CurrentCell = Nothing
                End If
             ElseIf TypeOf tempc Is ComboBox Then
 

@@ -62,9 +62,9 @@ Partial Public Class frmOptimization
     End Sub
 
     ''' <summary>
-    ''' VarPool becomes a copy of the editor's variables (handed back on closing) and the grid
-    ''' shows them: 0 name, 1 target, 2 type, 3 value, 4 lower, 5 upper limit. Only user-defined
-    ''' rows can be edited here.
+    ''' VarPool is the editor's own variable pool, so variables added here stay in the design, and
+    ''' the grid shows them: 0 name, 1 target, 2 type, 3 value, 4 lower, 5 upper limit. Only
+    ''' user-defined rows can be edited here.
     ''' </summary>
     Public Sub UpdateVarList()
         If dgvVarListWidth Is Nothing Then dgvVarListWidth = New Integer() {70, 90, 80, 50, 50, 50}
@@ -81,9 +81,8 @@ Partial Public Class frmOptimization
                 Next
             End If
             .Rows.Clear()
-            VarPool = New Collection
-            For Each v As cVariableItem In frmEditor2.CtrlDrawer1.GetVariables()
-                VarPool.Add(v)
+            VarPool = frmEditor2.CtrlDrawer1.GetVariables()
+            For Each v As cVariableItem In VarPool
                 Dim r As Integer = .Rows.Add()
                 Dim user As Boolean = v.VariableType = cVariableItem.VariableItem.UserDefinedVariable
                 .Item(0, r).Value = v.Description
