@@ -76,6 +76,8 @@ Public Class MathToolOptimiserTests
         AddHandler s.OptimizationDone, Sub(r) Result = r
         s.SetVarLimits(0, 10, 1.5)
         s.SetVarLimits(1, 10, -10)
+        ' At the default tolerance the random start simplex at times settles about 0.01 short of the minimum.
+        s.ErrFuncTol = 1.0E-12
         s.Start()
         Assert.Equal(clsSimplexAlgo.OptimResults.FindBestSolution, Result)
         Assert.Equal(1.5, s.BestSoFarVarList(0), 2)
