@@ -113,6 +113,13 @@ Public Class InteractiveOptimizerTests
         dgv.Item(col, row).Value = value
     End Sub
 
+    ' A block named "Screen" in the host, for the flux operands to score.
+    Private Shared Function HostWithScreen() As clsTPBasicClass.clsTPBasicClass
+        Dim tp As New clsTPBasicClass.clsTPBasicClass(True, True)
+        tp.SendCommand("(property:apply-name (solid:block (position 0 0 0) (position 1 1 1)) ""Screen"")")
+        Return tp
+    End Function
+
     Private Sub AddOperand(ByVal type As String, ByVal entity As String, ByVal target As String)
         Popup("mPopupMenuOperand", "mCurrentMouseOnRowID", -1, 0)
         Edit(Opt.dgvOperand, 0, 0, type)
@@ -200,8 +207,7 @@ Public Class InteractiveOptimizerTests
 
     <Fact>
     Public Sub Setup_LoadedWithTheWindowOpen_KeepsItsVariables_AndTheOperandPopupStillWorks()
-        Dim tp As New clsTPBasicClass.clsTPBasicClass(True, True)
-        tp.SendCommand("(property:apply-name (solid:block (position 0 0 0) (position 1 1 1)) ""Screen"")")
+        HostWithScreen()
         Opt.Show()
         AddUserVariable("v1")
         For Each target As String In {"1", "2", "3", "4"}
@@ -243,8 +249,7 @@ Public Class InteractiveOptimizerTests
 
     <Fact>
     Public Sub Optimization_TwoVariablesAndAFluxOperand_TracesEachTrialInTheHost_LogsAndCopiesTheMaps()
-        Dim tp As New clsTPBasicClass.clsTPBasicClass(True, True)
-        tp.SendCommand("(property:apply-name (solid:block (position 0 0 0) (position 1 1 1)) ""Screen"")")
+        Dim tp As clsTPBasicClass.clsTPBasicClass = HostWithScreen()
         Opt.Show()
         AddUserVariable("v1")
         AddUserVariable("v2")
@@ -293,8 +298,7 @@ Public Class InteractiveOptimizerTests
 
     <Fact>
     Public Sub SingleRun_CreateModelRunAndRaytrace_ScoresEachOperandIntoTheLog()
-        Dim tp As New clsTPBasicClass.clsTPBasicClass(True, True)
-        tp.SendCommand("(property:apply-name (solid:block (position 0 0 0) (position 1 1 1)) ""Screen"")")
+        HostWithScreen()
         Opt.Show()
         AddOperand("Flux", "Screen", "0")
         SingleRun = False
