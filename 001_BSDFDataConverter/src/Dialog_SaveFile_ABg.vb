@@ -193,8 +193,9 @@ Public Class Dialog_SaveFile_ABg
         Dim AziAngle_Array() As Double
         Dim IncAngle_Array() As Double
 
-        ' Column read-only state and colours follow mIsBRDF_Flag, while the filled values follow
-        ' the IsBRDFflag argument.
+        ' Column read-only state and colours follow mIsBRDF_Flag, which is set from the IsBRDFflag
+        ' argument so that they match the filled values.
+        mIsBRDF_Flag = IsBRDFflag
         Call InitiateDataGridView_ABg(AnisotropicChk, mIsBRDF_Flag)
 
         ' With no sphere data, the grid keeps its columns but has no rows. The save handlers read
@@ -577,6 +578,8 @@ Public Class Dialog_SaveFile_ABg
     ''' first. A is recomputed last, so the written A matches the current export values.
     ''' </summary>
     Private Sub ToolStripButtonSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonSave.Click
+        ' With no rows (no data loaded, or after File > Close) there is nothing to save.
+        If DGV_ABg.RowCount = 0 Then Exit Sub
         Call DataValueCheck()
 
 
@@ -1070,8 +1073,8 @@ ontinue3:
                         ' and no transmission, absorptance is 1 - 0.6 - 0.1 = 0.3.
                         Dim exABSO = 1 - exBRDF - exBTDF - esR - esT
                         ' A negative absorptance means the weighted terms exceed 1. Writing stops
-                        ' at this row, the lines already written stay in the file, and no
-                        ' SAVE-DATA line is added.
+                        ' at this row, and the Finally below closes the writer and deletes the
+                        ' partial file.
                         If exABSO < 0 Then
                             MsgBox("Action Forbidden! Negative Solved Absorptance!" & vbCrLf & _
                                    "(wavelength: " & Format(gWvList(w).X, "0.######") & ", incident angle: " & _
@@ -1138,7 +1141,7 @@ ontinue3:
                                     BRDF_A = BRDF_A / eBRDF
                                     eBRDF = 1
                                 Else
-                                    exBRDF = 1 * CDbl(.Rows(i).Cells("Export BTDF").Value) / (eBRDF + _
+                                    exBRDF = CDbl(.Rows(i).Cells("BTDF A").Value) / (eBRDF + _
                                     CDbl(.Rows(i).Cells("Absorptance").Value) + _
                                     CDbl(.Rows(i).Cells("Specular Refl.").Value) + _
                                     CDbl(.Rows(i).Cells("Specular Trans.").Value) + _
@@ -1180,7 +1183,7 @@ ontinue3:
                                                 BRDF_A & Chr(9) & .Rows(i).Cells("BRDF B").Value & _
                                                 Chr(9) & .Rows(i).Cells("BRDF B").Value & Chr(9) & .Rows(i).Cells("BRDF g").Value & _
                                                 Chr(9) & .Rows(i).Cells("BRDF g").Value & Chr(9) & _
-                                                .Rows(i).Cells("BTDF A").Value & Chr(9) & .Rows(i).Cells("BTDF B").Value & _
+                                                exBRDF & Chr(9) & .Rows(i).Cells("BTDF B").Value & _
                                                 Chr(9) & .Rows(i).Cells("BTDF B").Value & Chr(9) & .Rows(i).Cells("BTDF g").Value & _
                                                 Chr(9) & .Rows(i).Cells("BTDF g").Value
                                 If Not USformatchk Then
@@ -1216,7 +1219,7 @@ ontinue3:
                             BRDF_A = BRDF_A / eBRDF
                             eBRDF = 1
                         Else
-                            exBRDF = 1 * CDbl(.Rows(i).Cells("Export BTDF").Value) / (eBRDF + _
+                            exBRDF = CDbl(.Rows(i).Cells("BTDF A").Value) / (eBRDF + _
                             CDbl(.Rows(i).Cells("Absorptance").Value) + _
                             CDbl(.Rows(i).Cells("Specular Refl.").Value) + _
                             CDbl(.Rows(i).Cells("Specular Trans.").Value) + _
@@ -1255,7 +1258,7 @@ ontinue3:
                                         BRDF_A & Chr(9) & .Rows(i).Cells("BRDF B").Value & _
                                         Chr(9) & .Rows(i).Cells("BRDF B").Value & Chr(9) & .Rows(i).Cells("BRDF g").Value & _
                                         Chr(9) & .Rows(i).Cells("BRDF g").Value & Chr(9) & _
-                                        .Rows(i).Cells("BTDF A").Value & Chr(9) & .Rows(i).Cells("BTDF B").Value & _
+                                        exBRDF & Chr(9) & .Rows(i).Cells("BTDF B").Value & _
                                         Chr(9) & .Rows(i).Cells("BTDF B").Value & Chr(9) & .Rows(i).Cells("BTDF g").Value & _
                                         Chr(9) & .Rows(i).Cells("BTDF g").Value
                     End With
