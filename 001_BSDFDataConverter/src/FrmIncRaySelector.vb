@@ -138,7 +138,12 @@ Public Class frmIncRaySelector
 
     Private Sub DGV_IncRay_CellEndEdit(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV_IncRay.CellEndEdit
         Dim CellNewValue As Double, RotateIncAngle As Double, RotateAziAngle As Double
-        CellNewValue = CDbl(DGV_IncRay(e.ColumnIndex, e.RowIndex).Value)
+        Try
+            CellNewValue = CDbl(DGV_IncRay(e.ColumnIndex, e.RowIndex).Value)
+        Catch ex As InvalidCastException
+            DGV_IncRay(e.ColumnIndex, e.RowIndex).Value = mCellOldValue
+            Exit Sub
+        End Try
 
         If CellNewValue <> mCellOldValue Then
             'Update value
