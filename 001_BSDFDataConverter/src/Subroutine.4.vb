@@ -37,9 +37,9 @@ Partial Module subroutine
         gData_RawDataType = clsSphereData.DataTypes.BSDF   '<-- Add-In.
 
         '---
+        Dim objXL As Object = Nothing
+        Dim ObjWB As Object = Nothing
         Try
-            Dim objXL As Object
-            Dim ObjWB As Object
             objXL = CreateObject("Excel.Application")
             objXL.Visible = False
             ObjWB = objXL.Workbooks.Open(FilePath, True)
@@ -123,9 +123,9 @@ Partial Module subroutine
                             '---
                             Zenit_Sc_Pol = CType(ObjTemp2.cells(39 + RowNum_Ze1Sc_Info, ColNum_Ze1Sc_Info).Value.ToString / PolDeg, Integer)
                             ' Reflection azimuths are mirrored as 360 - |az|. With PolDiv 10, az
-                            ' 30 goes to column 33 (330 deg), and az 0 goes to column 36 (360
-                            ' deg), not column 0.
-                            Azimu_Sc_Azi = CType((360.0 - Abs(CType(ObjTemp2.cells(39 + RowNum_Ze1Sc_Info, ColNum_AziSc_Info).Value.ToString, Double))) / PolDiv, Integer)   '<-- Do not forget the azimuth mirror!! 
+                            ' 30 goes to column 33 (330 deg), and az 0 wraps from 360 deg to
+                            ' column 0.
+                            Azimu_Sc_Azi = CType((360.0 - Abs(CType(ObjTemp2.cells(39 + RowNum_Ze1Sc_Info, ColNum_AziSc_Info).Value.ToString, Double))) / PolDiv, Integer) Mod UBound(AziAngSet)   '<-- Do not forget the azimuth mirror!! 
 
                             MatBSDF_S(Zenit_Sc_Pol, Azimu_Sc_Azi) = CType(ObjTemp2.cells(39 + RowNum_Ze1Sc_Info, ColNum_Data).Value.ToString, Double)
                         End If
@@ -234,7 +234,7 @@ Partial Module subroutine
                         Else
                             '---
                             Zenit_Sc_Pol = CType(ObjTemp2.cells(39 + RowNum_TRsBSDF, ColNum_Ze1Sc_Info).Value.ToString / PolDeg, Integer)
-                            Azimu_Sc_Azi = CType((360.0 - Abs(CType(ObjTemp2.cells(39 + RowNum_TRsBSDF, ColNum_AziSc_Info).Value.ToString, Double))) / PolDiv, Integer)   '<-- Do not forget the azimuth mirror!! 
+                            Azimu_Sc_Azi = CType((360.0 - Abs(CType(ObjTemp2.cells(39 + RowNum_TRsBSDF, ColNum_AziSc_Info).Value.ToString, Double))) / PolDiv, Integer) Mod UBound(AziAngSet)   '<-- Do not forget the azimuth mirror!! 
 
                             MatBSDF_S(Zenit_Sc_Pol, Azimu_Sc_Azi) = CType(ObjTemp2.cells(39 + RowNum_TRsBSDF, ColNum_Data).Value.ToString, Double)
                         End If
@@ -371,6 +371,16 @@ Partial Module subroutine
             objXL = Nothing
 
         Catch ex As Exception
+            Try
+                If ObjWB IsNot Nothing Then ObjWB.Close(False) : Marshal.ReleaseComObject(ObjWB)
+            Catch
+            End Try
+            Try
+                If objXL IsNot Nothing Then objXL.Quit() : Marshal.ReleaseComObject(objXL)
+            Catch
+            End Try
+            ObjWB = Nothing
+            objXL = Nothing
             ' Spheres and incident rows added for earlier pairs are not removed when a later pair
             ' fails.
             MsgBox("File Import Failure! Please check the file! ", vbOKOnly, "Warning")
