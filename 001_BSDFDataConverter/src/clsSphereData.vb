@@ -468,9 +468,13 @@ Imports System.Drawing
             If Math.Abs(DataX - currentData.X) < 0.0000001 Then
                 currentData.Y = DataY
                 myData.Remove(myDataID)
-                ' Reinserts the point before the index it was removed from, keeping the point
+                ' Reinserts the point at the index it was removed from, keeping the point
                 ' order unchanged.
-                myData.Add(currentData, CStr(myDataID), myDataID)
+                If myDataID > myData.Count Then
+                    myData.Add(currentData, CStr(myDataID))
+                Else
+                    myData.Add(currentData, CStr(myDataID), myDataID)
+                End If
                 Return
             End If
         Next myDataID
