@@ -338,6 +338,8 @@ Public Class frmAngManagerII
                     TempPnt = Slice.CtrlPntCollection.Item(j)
                     If TempPnt.X = 0 Then
                         TempPnt.Y = Ave_Bck
+                        Slice.CtrlPntCollection.Add(TempPnt, , j)
+                        Slice.CtrlPntCollection.Remove(j + 1)
                         ' Setting j past Count ends the For loop after this pass, so only the
                         ' first point with X = 0 in each slice is handled.
                         j = Slice.CtrlPntCollection.Count + 1
