@@ -101,7 +101,7 @@ Public Class frmBetaChart
             ' samples give 2.5, so every second point is kept; 350 give 3.5, so every fourth. The
             ' ratio exceeds 1 here, so the step is at least 1.
             floatSR = Data.Length / gPrefBetaSampleNumber
-            floatNum = Fix(Data.Length / floatSR)
+            floatNum = Fix((Data.Length - 1) / floatSR)
             ReDim arrBetaData(floatNum)
             ReDim arrNormalizedBetaData(floatNum)
             maxBSDF = -1.0E+20
