@@ -10,7 +10,7 @@ Partial Module subroutine
     Private Sub GetMeasuredData_EachIncAng_OPTIS(ByVal FilePath As String, ByRef lineNum As Integer, ByRef HorizontalAngleList() As Double, ByRef VerticalAngList() As Double, ByRef CandelaData(,) As Double)
 
         Dim Data() As Double
-        Dim sr1 As New IO.StreamReader(FilePath)
+        Using sr1 As New IO.StreamReader(FilePath)
         For i As Integer = 0 To lineNum - 1 Step 1
             sr1.ReadLine()
         Next
@@ -254,6 +254,7 @@ Partial Module subroutine
         End If
         sr1.Close()
 
+        End Using
     End Sub
 
 #End Region
