@@ -42,7 +42,7 @@ Public Class clsLayerData
         End Get
         Set(ByVal Value As Bitmap)
             ' Stores a clone, so the caller may dispose of or change its own bitmap afterwards.
-            mControlMask = Value.Clone
+            ReplaceWithClone(mControlMask, Value)
         End Set
     End Property
 
@@ -51,7 +51,7 @@ Public Class clsLayerData
             OnBitmapLow = mOnBitmapLow
         End Get
         Set(ByVal Value As Bitmap)
-            mOnBitmapLow = Value.Clone
+            ReplaceWithClone(mOnBitmapLow, Value)
         End Set
     End Property
 
@@ -60,7 +60,7 @@ Public Class clsLayerData
             OnBitmapHigh = mOnBitmapHigh
         End Get
         Set(ByVal Value As Bitmap)
-            mOnBitmapHigh = Value.Clone
+            ReplaceWithClone(mOnBitmapHigh, Value)
         End Set
     End Property
 
@@ -69,7 +69,7 @@ Public Class clsLayerData
             OffBitmapLow = mOffBitmapLow
         End Get
         Set(ByVal Value As Bitmap)
-            mOffBitmapLow = Value.Clone
+            ReplaceWithClone(mOffBitmapLow, Value)
         End Set
     End Property
 
@@ -78,7 +78,7 @@ Public Class clsLayerData
             OffBitmapHigh = mOffBitmapHigh
         End Get
         Set(ByVal Value As Bitmap)
-            mOffBitmapHigh = Value.Clone
+            ReplaceWithClone(mOffBitmapHigh, Value)
         End Set
     End Property
 
@@ -87,7 +87,7 @@ Public Class clsLayerData
             DisabledBitmap = mDisabledBitmap
         End Get
         Set(ByVal Value As Bitmap)
-            mDisabledBitmap = Value.Clone
+            ReplaceWithClone(mDisabledBitmap, Value)
         End Set
     End Property
 
@@ -151,4 +151,11 @@ Public Class clsLayerData
         If cmpCol.ToArgb = Color.Black.ToArgb Then Return False
         Return True
     End Function
+
+    ' Stores a clone of Value in target and disposes of the clone that target held before.
+    Private Shared Sub ReplaceWithClone(ByRef target As Bitmap, ByVal Value As Bitmap)
+        Dim old As Bitmap = target
+        target = CType(Value.Clone, Bitmap)
+        If old IsNot Nothing Then old.Dispose()
+    End Sub
 End Class
