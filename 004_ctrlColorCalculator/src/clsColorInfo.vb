@@ -852,9 +852,9 @@
         Dim dx As Double 'CIEx1
         Dim dy As Double 'CIEy1
 
-        ReDim RGBColorRibbonR(0 To ExportDataCount)
-        ReDim RGBColorRibbonG(0 To ExportDataCount)
-        ReDim RGBColorRibbonB(0 To ExportDataCount)
+        ReDim RGBColorRibbonR(0 To ExportDataCount - 1)
+        ReDim RGBColorRibbonG(0 To ExportDataCount - 1)
+        ReDim RGBColorRibbonB(0 To ExportDataCount - 1)
         dStepX = (CIEx2 - CIEx1) / ExportDataCount
         dStepY = (CIEy2 - CIEy1) / ExportDataCount
         dx = CIEx1 + 0.5 * dStepX
