@@ -113,6 +113,7 @@ Public Class clsDot
         mShapeInfo.ShapeType = Shape
         mShapeInfo.Radius = R
         mShapeInfo.Height = H
+        mRealR = mShapeInfo.ProjectedRadius
         mXpos = X
         mYpos = Y
         mDeleted = False
@@ -133,7 +134,7 @@ Public Class clsDot
         newX2 = Math.Max(x2, x1) - mRealR
         newY1 = Math.Min(y1, y2) + mRealR
         newY2 = Math.Max(y2, y1) - mRealR
-        If IsCenterInsideBox(newX1, newY1, newX2, newY2) Then
+        If newX1 <= newX2 AndAlso newY1 <= newY2 AndAlso IsCenterInsideBox(newX1, newY1, newX2, newY2) Then
             Return True
         Else
             Return False
