@@ -20,7 +20,7 @@ Imports System.Runtime.Serialization.Formatters.Binary
     ''' Raised synchronously on the generating thread, once per column by GenerateFixedPositionDots,
     ''' with CurrentStep running from 1 to TotalStep.
     ''' </summary>
-    Public Event PatternProgressUpdate(ByVal CurrentStep As Integer, ByVal TotalStep As Integer)
+    <NonSerialized()> Public Event PatternProgressUpdate(ByVal CurrentStep As Integer, ByVal TotalStep As Integer)
 
     Private mName As String
 
@@ -71,8 +71,8 @@ Imports System.Runtime.Serialization.Formatters.Binary
         Dim BinFormat As New BinaryFormatter
         Dim MemStream As New MemoryStream
 
-        ' The event's handler list is one of this object's fields, so attached handlers and their
-        ' target objects are serialized and copied along with it.
+        ' The event's handler list is not serialized, so the copy starts with no handlers
+        ' attached.
         BinFormat.Serialize(MemStream, Me)
         MemStream.Position = 0
 
