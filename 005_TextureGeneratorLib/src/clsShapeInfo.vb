@@ -103,10 +103,9 @@ Public Class clsShapeInfo
                 End If
                 Dim h As Double
                 ' Solves π(2Rh - h^2) = A to get h = R ± sqrt(R^2 - A/π). For R=5 and A=16π the
-                ' roots are 2 and 8, and only 2 is within [0, R]. The CSng call cuts the root's
-                ' argument to single precision.
-                Dim h1 As Double = Me.mRadius - Math.Sqrt(CSng(Math.Pow(Me.mRadius, 2) - (Area / Math.PI)))
-                Dim h2 As Double = Me.mRadius + Math.Sqrt(CSng(Math.Pow(Me.mRadius, 2) - (Area / Math.PI)))
+                ' roots are 2 and 8, and only 2 is within [0, R].
+                Dim h1 As Double = Me.mRadius - Math.Sqrt(Math.Pow(Me.mRadius, 2) - (Area / Math.PI))
+                Dim h2 As Double = Me.mRadius + Math.Sqrt(Math.Pow(Me.mRadius, 2) - (Area / Math.PI))
                 If h1 >= 0 And h1 <= Me.mRadius And h2 >= 0 And h2 <= Me.mRadius Then
                     h = Math.Max(h1, h2)
                 ElseIf h1 >= 0 And h1 <= Me.mRadius Then
