@@ -370,9 +370,9 @@ Partial Public Class c3DGraphicEngine
         D3DDev.RenderState.AlphaBlendEnable = _AlphaBlend
 
         If _AlphaBlend Then
-            ' The result is src * srcColour + dest * (1 - srcAlpha). With alpha 127 the old pixel
+            ' The result is src * srcAlpha + dest * (1 - srcAlpha). With alpha 127 the old pixel
             ' keeps a weight of 128/255, about 0.5.
-            D3DDev.RenderState.SourceBlend = Blend.SourceColor
+            D3DDev.RenderState.SourceBlend = Blend.SourceAlpha
             D3DDev.RenderState.DestinationBlend = Blend.InvSourceAlpha
             ' Taking the diffuse colour from the material instead of the vertex colour is what
             ' lets the alpha set above apply.
@@ -536,9 +536,9 @@ Partial Public Class c3DGraphicEngine
                     ' the mesh used by the SetData calls below.
                     Select Case Vertsformat
                         Case VertexFormats.PositionNormal Or VertexFormats.Diffuse
-                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, verts.Length, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Diffuse, D3DDev)
+                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, NewVertexData.Length, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Diffuse, D3DDev)
                         Case (VertexFormats.Position Or VertexFormats.Diffuse)
-                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, verts.Length, MeshFlags.Managed, VertexFormats.Position Or VertexFormats.Diffuse, D3DDev)
+                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, NewVertexData.Length, MeshFlags.Managed, VertexFormats.Position Or VertexFormats.Diffuse, D3DDev)
                     End Select
                     .Mesh(iMesh).VertexBuffer.SetData(NewVertexData, 0, LockFlags.None)
                     .Mesh(iMesh).IndexBuffer.SetData(NewIndexData, 0, LockFlags.None)
@@ -616,9 +616,9 @@ Partial Public Class c3DGraphicEngine
 
                     Select Case Vertsformat
                         Case VertexFormats.PositionNormal Or VertexFormats.Diffuse
-                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, verts.Length, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Diffuse, D3DDev)
+                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, NewVertexData.Length, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Diffuse, D3DDev)
                         Case (VertexFormats.Position Or VertexFormats.Diffuse)
-                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, verts.Length, MeshFlags.Managed, VertexFormats.Position Or VertexFormats.Diffuse, D3DDev)
+                            .Mesh(iMesh) = New Mesh(NewIndexData.Length / 3, NewVertexData.Length, MeshFlags.Managed, VertexFormats.Position Or VertexFormats.Diffuse, D3DDev)
                     End Select
                     .Mesh(iMesh).VertexBuffer.SetData(NewVertexData, 0, LockFlags.None)
                     .Mesh(iMesh).IndexBuffer.SetData(NewIndexData, 0, LockFlags.None)
@@ -682,7 +682,7 @@ Partial Public Class c3DGraphicEngine
             .VertsFormat = Vertsformat
 
             ReDim .Mesh(0)
-            .Mesh(0) = New Mesh(index.Length / 3, verts.Length, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Diffuse, D3DDev)
+            .Mesh(0) = New Mesh(index.Length / 3, verts.Length, MeshFlags.Managed, VertexFormats.Position Or VertexFormats.Diffuse, D3DDev)
 
             .Mesh(0).VertexBuffer.SetData(verts, 0, LockFlags.None)
             .Mesh(0).IndexBuffer.SetData(index, 0, LockFlags.None)
@@ -829,6 +829,8 @@ Partial Public Class c3DGraphicEngine
                 ibData(j) = CShort(ibStream.Read(GetType(Short)))
             Next
             NewMesh.IndexBuffer.Unlock()
+            NewMesh.Dispose()
+            .Mesh(0).Dispose()
 
             ' The mesh is rebuilt with a Diffuse colour on every vertex. Vertex count, face count
             ' and index order match the generated sphere.
@@ -876,7 +878,7 @@ Partial Public Class c3DGraphicEngine
             For i As Integer = 1 To 3
                 indices((i - 1) * 3) = 0
                 indices((i - 1) * 3 + 1) = CShort(i)
-                indices((i - 1) * 3 + 2) = CShort((i + 1) Mod 4)
+                indices((i - 1) * 3 + 2) = CShort((i Mod 3) + 1)
 
                 indices(8 + i) = CShort(i)
             Next
@@ -933,6 +935,8 @@ Partial Public Class c3DGraphicEngine
                 ibData(j) = CShort(ibStream.Read(GetType(Short)))
             Next
             NewMesh.IndexBuffer.Unlock()
+            NewMesh.Dispose()
+            .Mesh(0).Dispose()
 
             NewMesh = New Mesh(ibData.Length / 3, Vertices.Length, MeshFlags.Managed, VertexFormats.PositionNormal Or VertexFormats.Diffuse, D3DDev)
             NewMesh.VertexBuffer.SetData(VerticesColored, 0, LockFlags.None)
@@ -986,6 +990,7 @@ Partial Public Class c3DGraphicEngine
 
             ' font2D is a shared field replaced on every call, and it is always Regular.
             ' fontFamily must be set before any 3D text is added.
+            If Not font2D Is Nothing Then font2D.Dispose()
             font2D = New System.Drawing.Font(fontFamily, CSng(FontSize), Drawing.FontStyle.Regular)
             'Get Mesh from font
             .TextMesh = Mesh.TextFromFont(D3DDev, font2D, TextString, CSng(FontSize), CSng(TextStyle))
@@ -1008,6 +1013,7 @@ Partial Public Class c3DGraphicEngine
         With _3DText(New3DTextID)
             .Name = Name3DText
 
+            If Not font2D Is Nothing Then font2D.Dispose()
             font2D = New System.Drawing.Font(fontFamily, CSng(FontSize), Drawing.FontStyle.Regular)
             'Get Mesh from font
             .TextMesh = Mesh.TextFromFont(D3DDev, font2D, TextString, CSng(FontSize), CSng(TextStyle))
@@ -1347,6 +1353,7 @@ Partial Public Class c3DGraphicEngine
         D3DDev.VertexFormat = CustomVertex.TransformedColored.Format
         ' Three LineList primitives use the vertex pairs (0,1), (2,3) and (4,5), one per axis.
         D3DDev.DrawPrimitives(PrimitiveType.LineList, 0, 3)
+        SphereVB.Dispose()
 
 
         ' Each label is placed in a 30 x 30 pixel box at the tip of its axis line.
@@ -1378,6 +1385,7 @@ Partial Public Class c3DGraphicEngine
         ' linear in the number of slots.
         For i As Integer = 0 To _GeoNum - 1
             If _Geo(i).Deleted = True Then   'find a slot haden been deleted
+                _Geo(i) = New cGeometry
                 Return i
             End If
         Next
@@ -1834,7 +1842,7 @@ Partial Public Class c3DGraphicEngine
                 Case 16
                     dFormat = Format.R5G6B5
                 Case 32
-                    dFormat = Format.X8B8G8R8
+                    dFormat = Format.X8R8G8B8
             End Select
 
             'Check each adapter for this resolution
@@ -2030,7 +2038,7 @@ Partial Public Class c3DGraphicEngine
 
         ' Nothing for a Vector3 is the zero vector, so callers cannot tell a rejected ID from a
         ' point at the local origin.
-        If InteractiveID > UBound(_InteractiveSphere) Then
+        If InteractiveID < 0 OrElse InteractiveID > UBound(_InteractiveSphere) Then
             Return Nothing
         End If
 
@@ -2083,9 +2091,10 @@ Partial Public Class c3DGraphicEngine
 
             'Check if the geometry has rotation. If so, the face norm should be synced to rotation also
             Dim ImatWorld As Matrix = _Geo(GeoID).WorldMatrix
-            ' The normal is carried through the inverse of the world matrix and then normalised.
-            ' It is built from whichever of the two vertex layouts VertsFormat names.
+            ' The normal is carried through the inverse transpose of the world matrix and then
+            ' normalised. It is built from whichever of the two vertex layouts VertsFormat names.
             ImatWorld.Invert()
+            ImatWorld = Matrix.TransposeMatrix(ImatWorld)
             vNorm.TransformNormal(ImatWorld)
             vNorm.Normalize()
             Return vNorm
@@ -2104,6 +2113,7 @@ Partial Public Class c3DGraphicEngine
             'Check if the geometry has rotation. If so, the face norm should be synced to rotation also
             Dim ImatWorld As Matrix = _Geo(GeoID).WorldMatrix
             ImatWorld.Invert()
+            ImatWorld = Matrix.TransposeMatrix(ImatWorld)
             vNorm.TransformNormal(ImatWorld)
             vNorm.Normalize()
             Return vNorm
@@ -2206,6 +2216,8 @@ Partial Public Class c3DGraphicEngine
             Return sysVersion
         Catch ex As Exception
             Return Nothing
+        Finally
+            If Not key Is Nothing Then key.Close()
         End Try
 
     End Function

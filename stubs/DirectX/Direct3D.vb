@@ -39,6 +39,7 @@ Namespace Microsoft.DirectX.Direct3D
     End Enum
     Public Enum Blend
         SourceColor = 3
+        SourceAlpha = 5
         InvSourceAlpha = 6
     End Enum
     Public Enum ColorSource
@@ -225,6 +226,10 @@ Namespace Microsoft.DirectX.Direct3D
     ''' <summary>Base of the stand-in buffers: an element array that streams read and write.</summary>
     Public MustInherit Class Resource
         Friend Data As Array
+
+        Public Sub Dispose()
+            Data = Nothing
+        End Sub
 
         Friend Sub Store(ByVal values As Array, ByVal offset As Integer)
             If Data Is Nothing OrElse Data.Length < offset + values.Length Then

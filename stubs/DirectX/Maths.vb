@@ -175,6 +175,16 @@ Namespace Microsoft.DirectX
                 {-Vector3.Dot(xa, cameraPosition), -Vector3.Dot(ya, cameraPosition), -Vector3.Dot(za, cameraPosition), 1}})
         End Function
 
+        Public Shared Function TransposeMatrix(ByVal source As Matrix) As Matrix
+            Dim a(,) As Double = source.ToArray(), t(3, 3) As Double
+            For i As Integer = 0 To 3
+                For j As Integer = 0 To 3
+                    t(i, j) = a(j, i)
+                Next
+            Next
+            Return FromArray(t)
+        End Function
+
         ''' <summary>Gauss-Jordan inverse in place; a singular matrix is left unchanged.</summary>
         Public Sub Invert()
             Dim a(,) As Double = ToArray(), r(,) As Double = Identity.ToArray()
