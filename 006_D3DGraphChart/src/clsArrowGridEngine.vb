@@ -393,10 +393,10 @@ Public Class clsArrowPlotEngine
         Dim PntList() As Vector3
         Dim i, j, k, l, m As Integer
 
-        ' Each shaft primitive gives seven points: three from the triangle pass and four from the
-        ' quad pass below. With Nside = 8 this is 14*8 + 3*8 + 3*8 + 3*8 = 184 points. Any change
+        ' Each shaft side gives seven points: three from the triangle pass and four from the
+        ' quad pass below. With Nside = 8 this is 7*8 + 3*8 + 3*8 + 3*8 = 128 points. Any change
         ' to the loops below must keep this total in step.
-        VertexNumber = LogPrimNum * 7 + LogBPrimNum * 3 + AwlPrimNum * 3 + AwlBPrimNum * 3
+        VertexNumber = (LogPrimNum \ 2) * 7 + LogBPrimNum * 3 + AwlPrimNum * 3 + AwlBPrimNum * 3
 
         ReDim PntList(VertexNumber - 1)
         VertexAround = 0
@@ -406,7 +406,7 @@ Public Class clsArrowPlotEngine
             PntList(VertexAround) = LogBVerts(j).Position
             VertexAround = VertexAround + 1
         Next
-        For k = 0 To LogPrimNum - 1
+        For k = 0 To LogPrimNum \ 2 - 1
             PntList(VertexAround) = LogVerts(k * 6).Position
             VertexAround = VertexAround + 1
             PntList(VertexAround) = LogVerts(k * 6 + 1).Position
@@ -414,8 +414,8 @@ Public Class clsArrowPlotEngine
             PntList(VertexAround) = LogVerts(k * 6 + 2).Position
             VertexAround = VertexAround + 1
         Next
-        ' The second shaft pass emits four points per primitive in the order 1, 2, 0, 3.
-        For l = 0 To LogPrimNum - 1
+        ' The second shaft pass emits four points per side in the order 1, 2, 0, 3.
+        For l = 0 To LogPrimNum \ 2 - 1
             PntList(VertexAround) = LogVerts(l * 6 + 1).Position
             VertexAround = VertexAround + 1
             PntList(VertexAround) = LogVerts(l * 6 + 2).Position
