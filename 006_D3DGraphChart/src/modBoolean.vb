@@ -1558,6 +1558,7 @@ Module modBoolean
         Dim i As Integer
         ' The match uses PointPointTest's tolerance. The result is already shifted by VBIDShift,
         ' so it indexes the merged buffer.
+        If commonAddedVB Is Nothing Then Return -1
         For i = 0 To commonAddedVB.Length - 1
             If PointPointTest(pos, commonAddedVB(i).Position) Then
                 Return VBIDShift + i
