@@ -213,7 +213,10 @@ Module modGeoTest
         '***************************
         'Faces classification
         '***************************
-        Dim vaStatus() As Short = Nothing
+        Dim vaStatus(0 To vba.Length - 1) As Short
+        For i = 0 To UBound(vaStatus)
+            vaStatus(i) = CShort(PointMeshTest(vba(i).Position, TransAtoB, MeshB))
+        Next
         SegmentFaces(iba, vba, IsectPool, vaStatus)
 
         Dim ibOn() As Short = Nothing
@@ -786,7 +789,7 @@ Module modGeoTest
 
     ''' <summary>
     ''' True when the pool is simple enough to triangulate: at most one tag-0 point and at most
-    ''' one edge point in all. Vertex tags are ignored. Positive tags must be 1 to 3, since they
+    ''' one edge point on each edge. Vertex tags are ignored. Positive tags must be 1 to 3, since they
     ''' index vstatus.
     ''' </summary>
     Private Function CheckSubdivisionCriterion(ByRef isectCollection As Collection) As Boolean
@@ -811,7 +814,7 @@ Module modGeoTest
         Next
 
 
-        If OnVertNum > 1 Or vstatus(0) > 1 Or vstatus(1) > 1 Or vstatus(2) > 1 Or NewVertNum > 1 Then
+        If OnVertNum > 1 Or vstatus(0) > 1 Or vstatus(1) > 1 Or vstatus(2) > 1 Then
             Return False
         Else
             Return True
