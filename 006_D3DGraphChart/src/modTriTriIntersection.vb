@@ -84,7 +84,7 @@ Module modTriTriIntersection
 
         ' Math.Sign(0) is 0, so a vertex on the plane with the other two on one side does not
         ' count as same side; that case continues below.
-        SameSide = System.Math.Sign(du(0)) = System.Math.Sign(du(1)) And System.Math.Sign(du(1)) = System.Math.Sign(du(2))
+        SameSide = du(0) <> 0 And System.Math.Sign(du(0)) = System.Math.Sign(du(1)) And System.Math.Sign(du(1)) = System.Math.Sign(du(2))
         If SameSide Then
             isect = Nothing
             coplanar = False
