@@ -148,12 +148,15 @@ Module Module1
         dblVtick(0) = Vmin
         intCnt1 = 1
         Dim dblTmpVal As Double
+        Dim dblStepK As Double
         ' The loop moves to the first multiple above Vmin, so ValueStart is the largest multiple
         ' not above Vmin. Example: Vmin 3, Vmax 47 and step 10 give ValueStart 0, ticks 3, 10, 20,
         ' 30, 40, 47 and ValueEnd 50.
-        dblTmpVal = CInt(Vmin / (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))) * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
+        dblStepK = Math.Round(Vmin / (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)))
+        dblTmpVal = dblStepK * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
         While dblTmpVal <= Vmin
-            dblTmpVal = dblTmpVal + dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
+            dblStepK = dblStepK + 1
+            dblTmpVal = dblStepK * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
         End While
         GenerateLinearTick.ValueStart = dblTmpVal - dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
         ' Vmax is appended after the loop, so the strict < keeps it from being added twice.
@@ -161,7 +164,8 @@ Module Module1
             ReDim Preserve dblVtick(intCnt1)
             dblVtick(intCnt1) = dblTmpVal
             intCnt1 = intCnt1 + 1
-            dblTmpVal = dblTmpVal + dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
+            dblStepK = dblStepK + 1
+            dblTmpVal = dblStepK * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
         End While
         GenerateLinearTick.ValueEnd = dblTmpVal
         GenerateLinearTick.ValueStep = dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
