@@ -610,7 +610,13 @@ Public Class clsBSDFDistribute
 
             For m = 0 To mGeneratedBeta.Length - 1
                 For l = 0 To mAziNum
-                    If Not bAddSymmetryDeg And mCreationMode = CreationModes.ThetaPhi Then
+                    If bAddSymmetryDeg And mCreationMode = CreationModes.ThetaPhi Then
+                        TmpPhi = mGeneratedPhi(l) - 90
+                        If TmpPhi < 0 Then TmpPhi = TmpPhi + 360
+                        If TmpPhi > 360 Then TmpPhi = TmpPhi - 360
+
+                        mGeneratedBSDF(m, l) = clsFitting.BL_Interpolation(TmpThetaPhiArr, mGeneratedBeta, TmpPhiArr, mGeneratedBeta(m), TmpPhi)
+                    ElseIf Not bAddSymmetryDeg And mCreationMode = CreationModes.ThetaPhi Then
                         BetaPhi2ThetaPhi(mGeneratedBeta(m), mGeneratedPhi(l), TmpTheta, TmpPhi)
                         If TmpPhi < 0 Then TmpPhi = TmpPhi + 360
                         If TmpPhi > 360 Then TmpPhi = TmpPhi - 360
@@ -623,7 +629,7 @@ Public Class clsBSDFDistribute
                             If TmpPhi > 360 Then TmpPhi = TmpPhi - 360
                             mGeneratedBSDF(m, l) = clsFitting.BL_Interpolation(mOriginDataZ, mOriginDataX, mOriginDataY, TmpTheta, TmpPhi)
                         End If
-                    ElseIf Not bAddSymmetryDeg And mCreationMode = CreationModes.BetaPhi Then
+                    ElseIf mCreationMode = CreationModes.BetaPhi Then
                         ' BetaPhi originals already use beta/azimuth axes, so no conversion is
                         ' needed.
                         mGeneratedBSDF(m, l) = clsFitting.BL_Interpolation(mOriginDataZ, mOriginDataX, mOriginDataY, mGeneratedBeta(m), mGeneratedPhi(l))
