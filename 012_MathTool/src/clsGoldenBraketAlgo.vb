@@ -67,7 +67,7 @@ Public Class clsGoldenBraketAlgo
         ' Ends once f(b) <= f(c), leaving f(b) no higher than either end.
         While (fb > fc)
             Dim r As Double, q As Double, u As Double, fu As Double, ulim As Double
-            r = (bx - ax)
+            r = (bx - ax) * (fb - fc)
             q = (bx - cx) * (fb - fa)
             ' u is the vertex of the parabola through the three points.
             u = bx - ((bx - cx) * q - (bx - ax) * r) / _
