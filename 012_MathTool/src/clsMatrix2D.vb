@@ -67,7 +67,7 @@ Public Class clsMatrix2D
     End Operator
     ''' <summary>
     ''' A mismatch of Matrix1's first bound with Matrix2's second bound returns a single-element
-    ''' zero matrix. Otherwise the result takes Matrix1's bounds.
+    ''' zero matrix. Otherwise the result takes Matrix2's first bound and Matrix1's second bound.
     ''' </summary>
     Public Shared Operator *(ByVal Matrix1 As clsMatrix2D, ByVal Matrix2 As clsMatrix2D) As clsMatrix2D
         Dim result As New clsMatrix2D()
@@ -75,11 +75,11 @@ Public Class clsMatrix2D
             Return result
         End If
 
-        result = New clsMatrix2D(Matrix1.Dimension1, Matrix1.Dimension2)
+        result = New clsMatrix2D(Matrix2.Dimension1, Matrix1.Dimension2)
         For i As Integer = 0 To result.Dimension1
             For j As Integer = 0 To result.Dimension2
                 Dim temp As Double = 0
-                For k As Integer = 0 To result.Dimension1
+                For k As Integer = 0 To Matrix1.Dimension1
                     temp += Matrix1.Expression(k, j) * Matrix2.Expression(i, k)
                 Next
                 result.Expression(i, j) = temp
@@ -96,6 +96,7 @@ Public Class clsMatrix2D
         If Matrix1.Dimension <> Matrix2.Dimension2 Then
             Return Result
         End If
+        Result = New clsMatrix1D(Matrix2.Dimension1)
         For i As Integer = 0 To Result.Dimension
             Dim temp As Double = 0
             For j As Integer = 0 To Matrix2.Dimension2
