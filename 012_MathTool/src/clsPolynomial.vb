@@ -124,7 +124,7 @@ Public Class clsPolynomial
             grad2 = grad * grad
             hess = grad2 - 2 * d2f / p
 
-            sq = struComplex.Sqrt((deg - 1) * deg * hess - grad2)
+            sq = struComplex.Sqrt((deg - 1) * (deg * hess - grad2))
 
             gp = grad + sq
             gm = grad - sq
@@ -158,6 +158,7 @@ Public Class clsPolynomial
                 x0 = x0 - frac(CInt(iter / MT)) * dx
             End If
         Next iter
+        Return x0
 
     End Function
 
@@ -271,7 +272,7 @@ Public Class clsPolynomial
             grad2 = grad * grad
             hess = grad2 - 2 * d2f / p
 
-            sq = struComplex.Sqrt((deg - 1) * deg * hess - grad2)
+            sq = struComplex.Sqrt((deg - 1) * (deg * hess - grad2))
 
             gp = grad + sq
             gm = grad - sq
