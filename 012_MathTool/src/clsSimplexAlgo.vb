@@ -163,7 +163,7 @@ Public Class clsSimplexAlgo
     End Function
     ''' <summary>
     ''' This copies row 0 into a member array and returns that same array each call. Row 0 is
-    ''' guaranteed to be the best vertex only after the tolerance stop has swapped it there.
+    ''' guaranteed to be the best vertex only after the tolerance or iteration-limit stop has swapped it there.
     ''' </summary>
     Public Function BestSoFarVarList() As Double()
         For i As Integer = 0 To mVarNum - 1
@@ -378,14 +378,19 @@ Public Class clsSimplexAlgo
                     amb_p(0, j) = amb_p(ilo, j)
                     amb_p(ilo, j) = swap
                 Next j
-                mFinalStatus = OptimResults.FindBestSolution
+                If Not mAborted Then mFinalStatus = OptimResults.FindBestSolution
                 Exit Do
             End If
             'If the algorithm has done kmax iterations, swap the current best vertex (first row) with vertex(nfunc,:), put
             'the current best vertex value in the function value and leave the loop.
             If mIteCnt > mMaxIteNum Then
+                swap = amb_y(0)
+                amb_y(0) = amb_y(ilo)
+                amb_y(ilo) = swap
                 For j = 0 To mVarNum - 1
-                    at_psum(j) = amb_p(0, j)
+                    swap = amb_p(0, j)
+                    amb_p(0, j) = amb_p(ilo, j)
+                    amb_p(ilo, j) = swap
                 Next j
                 mFinalStatus = OptimResults.ExceedMaxIteNum
                 mAborted = True
