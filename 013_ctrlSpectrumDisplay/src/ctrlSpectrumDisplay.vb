@@ -122,7 +122,7 @@ Public Class ctrlSpectrumDisplay
         DrawSpectrum()
     End Sub
     Public Sub AddData(ByVal newData() As PointF)
-        If newData Is Nothing Then
+        If newData Is Nothing OrElse newData.Length = 0 Then
             Exit Sub
         End If
 
@@ -210,6 +210,7 @@ Public Class ctrlSpectrumDisplay
 
     Private Sub DrawSpectrum()
         ' The bitmap takes the control's current size, which is why Resize rebuilds it.
+        If mBG IsNot Nothing Then mBG.Dispose()
         mBG = New Bitmap(Me.Width, Me.Height)
         Dim g As Graphics = Graphics.FromImage(mBG)
         g.Clear(mBackColor)
@@ -255,6 +256,7 @@ Public Class ctrlSpectrumDisplay
             g.DrawLine(p, prevPoint, currPoint)
         End If
         'Finally, draw the axes at the lower edges of the plot range
+        p.Dispose()
         p = New Pen(Color.LightYellow)
         p.Width = 3
         p.DashStyle = Drawing2D.DashStyle.Solid
@@ -274,6 +276,7 @@ Public Class ctrlSpectrumDisplay
         ' the label measures 25 px at 10 px and the plot is 200 px wide, fScale = 10 * 30 / 25 =
         ' 12 px.
         fScale = (10 * Me.Width * mDrawPort.Width * 0.15) / textSize.Width
+        f.Dispose()
         f = New Font("Arial", fScale, FontStyle.Regular, GraphicsUnit.Pixel)
         pt = DataToPos(New PointF(mMinWV, mMinInt - (mMaxInt - mMinInt) * 0.02 * mDrawPort.Height))
         textSize = g.MeasureString(tempStr, f)
@@ -307,6 +310,8 @@ Public Class ctrlSpectrumDisplay
         pt.Y = pt.Y - textSize.Height / 2
         g.DrawString(tempStr, f, Brushes.White, pt)
 
+        p.Dispose()
+        f.Dispose()
         g.Dispose()
         ' Refresh repaints at once so the new bitmap is shown.
         Me.Refresh()
