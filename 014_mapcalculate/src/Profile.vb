@@ -20,6 +20,12 @@ Imports System.Math
         ratioXY = XY.Clone : mZ = Z.Clone
     End Sub
     Public Function Clone() As Profile
+        If ratioXY Is Nothing OrElse mZ Is Nothing Then
+            Clone.X = X : Clone.Y = Y : Clone.View = View
+            If ratioXY IsNot Nothing Then Clone.ratioXY = ratioXY.Clone
+            If mZ IsNot Nothing Then Clone.mZ = mZ.Clone
+            Exit Function
+        End If
         Clone.SetValue(X, Y, View, ratioXY, mZ)
     End Function
 End Structure
