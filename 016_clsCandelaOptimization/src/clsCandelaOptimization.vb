@@ -170,7 +170,7 @@ Public Class clsCandelaOptimization
     End Sub
 
     Private Sub ReadPolarCandela(ByVal FilePath As String)
-        Dim sRead As StreamReader = New StreamReader(FilePath)
+        Using sRead As StreamReader = New StreamReader(FilePath)
         Dim strRead As String = ""
 
         '====1. Find the start line of data "Data generated at... "
@@ -188,6 +188,9 @@ Public Class clsCandelaOptimization
         Dim HasData_Y As Boolean = False
         Dim strArr() As String = Nothing
         Do While Not HasData_Y
+            If sRead.EndOfStream Then
+                Exit Sub
+            End If
             strRead = sRead.ReadLine
             strRead = RemoveRedundantSpace(strRead, True, True)
             strArr = Split(strRead, " ")
@@ -228,11 +231,11 @@ Public Class clsCandelaOptimization
         Loop
         mOriginDataZ = ArrayTranspose(mTemp_Value_Origin, mOriginDataX, mOriginDataY)
         sRead.Close()
+        End Using
     End Sub
 
     Private Sub ReadRectangularCandela(ByVal FilePath As String)
-        ' Any exception while reading is swallowed. The caller goes on to resample whatever origin
-        ' arrays are held.
+        ' Any exception while reading is passed on to the caller.
         Try
             Dim mNum_Horizontal As Integer = GetNumberOfHorizontal(FilePath)
             Dim mVertAngs() As Double
@@ -241,12 +244,13 @@ Public Class clsCandelaOptimization
             mVertAngs = Nothing
             mIntens_Origin = Nothing
             GetWholeDataAndVerticalAngles(FilePath, mNum_Horizontal, mVertAngs, mHorizAngs, mIntens_Origin)
-            ' X and Y are assigned before Z is built. If the transpose throws, the exception is
-            ' swallowed and the new axes sit next to the old table.
+            ' X and Y are assigned before Z is built. If the transpose throws, the new axes sit
+            ' next to the old table.
             mOriginDataX = mHorizAngs
             mOriginDataY = mVertAngs
             mOriginDataZ = ArrayTranspose(mIntens_Origin, mHorizAngs, mVertAngs)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -484,6 +488,8 @@ Public Class clsCandelaOptimization
             Next
         Next
         mErrorVal = mSqr_Sum
+        Me.Resample_ThetaPhiTable_OriginData(mThetaNum_Origin, mPhiNum_Origin)
+        Me.Resample_ThetaPhiTable_TargetData(mThetaNum_Target, mPhiNum_Target)
     End Sub
 
     Private Sub ComputeError_Normalized_MaxValue_SingleSlice()
@@ -513,6 +519,8 @@ Public Class clsCandelaOptimization
             Next
         Next
         mErrorVal = mSqr_Sum
+        Me.Resample_ThetaPhiTable_OriginData(mThetaNum_Origin, mPhiNum_Origin)
+        Me.Resample_ThetaPhiTable_TargetData(mThetaNum_Target, mPhiNum_Target)
     End Sub
 
     Private Sub ComputeError_Normalized_MaxValue_SingleSlice_PearsonCorrelation()
@@ -546,6 +554,8 @@ Public Class clsCandelaOptimization
         ' A perfect positive correlation gives 0, and r = -1 gives 2. Example: r = 0.95 gives
         ' 0.05.
         mErrorVal = Abs(mPearson_Correl - 1)
+        Me.Resample_ThetaPhiTable_OriginData(mThetaNum_Origin, mPhiNum_Origin)
+        Me.Resample_ThetaPhiTable_TargetData(mThetaNum_Target, mPhiNum_Target)
     End Sub
 #End Region
 End Class
