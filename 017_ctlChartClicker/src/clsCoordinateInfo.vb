@@ -309,7 +309,8 @@ Public MustInherit Class clsBaseCoordinateInfo
     Public Overridable Function InForbidenarea(ByVal pic As PictureBox, ByVal PBPos As Point, ByVal AllowedArea As Integer) As Boolean
         Dim F As Rectangle = Me.GetForbidenArea(pic, AllowedArea)
         ' All four bounds are inclusive, so a point on the right or bottom edge counts as inside.
-        ' Even the empty rectangle still matches the pixel (0,0).
+        ' The empty rectangle matches no pixel.
+        If F.IsEmpty Then Return False
         If PBPos.X >= F.X AndAlso PBPos.X <= F.X + F.Width AndAlso _
             PBPos.Y >= F.Y AndAlso PBPos.Y <= F.Y + F.Height Then Return True
         Return False
