@@ -17,10 +17,14 @@ Module Subroutines
 
     Public Function Floor(ByVal d As Double, ByVal digit As Integer)
         ' Rounds toward negative infinity: 2.567 with 2 digits gives 2.56, -2.561 gives -2.57.
-        Return Math.Floor(d * 10 ^ digit) / 10 ^ digit
+        Dim scaled As Double = Math.Floor(d * 10 ^ digit)
+        If (scaled + 1) / 10 ^ digit <= d Then scaled += 1
+        Return scaled / 10 ^ digit
     End Function
     Public Function Floor(ByVal d As Single, ByVal digit As Integer)
-        Return Math.Floor(d * 10 ^ digit) / 10 ^ digit
+        Dim scaled As Double = Math.Floor(d * 10 ^ digit)
+        If CSng((scaled + 1) / 10 ^ digit) <= d Then scaled += 1
+        Return scaled / 10 ^ digit
     End Function
 
 
