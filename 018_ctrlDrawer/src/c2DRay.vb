@@ -144,6 +144,7 @@
                     End Try
                 Case "origin"
                     ' Parentheses are optional, but x and y must be separated by a comma.
+                    If subdata.Length < 2 Then Return Nothing
                     subdata(1) = subdata(1).Replace("(", "")
                     subdata(1) = subdata(1).Replace(")", "")
                     Dim lData() As String = subdata(1).Split(Chr(Asc(",")))
@@ -153,6 +154,7 @@
                         Return Nothing
                     End Try
                 Case "direction"
+                    If subdata.Length < 2 Then Return Nothing
                     subdata(1) = subdata(1).Replace("(", "")
                     subdata(1) = subdata(1).Replace(")", "")
                     Dim lData() As String = subdata(1).Split(Chr(Asc(",")))
@@ -174,6 +176,7 @@
                         Return Nothing
                     End Try
                 Case "type"
+                    If subdata.Length < 2 Then Return Nothing
                     Dim lName() As String = System.Enum.GetNames(GetType(RayTypes))
                     Dim lValue() As Integer = System.Enum.GetValues(GetType(RayTypes))
                     ' A name that matches no member is not an error, and the ray stays Start.
