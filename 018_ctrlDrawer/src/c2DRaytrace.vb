@@ -208,6 +208,7 @@ Public Class c2DRaytrace
             End If
 
         Else
+            mOutRay = Nothing
             mResult = TraceResults.NoIntersection
         End If
 
@@ -409,7 +410,7 @@ Public Class c2DRaytrace
                 Else
                     If dist1 > dist2 Then
                         Isec = LineEnd2
-                        Return False
+                        Return True
                     Else
                         Return False
                     End If
@@ -424,7 +425,7 @@ Public Class c2DRaytrace
     ''' <summary>
     ''' By the triangle inequality, d1 + d2 equals l only when Pnt lies on the segment. Example: for
     ''' ends (0,0) and (2,0), point (1,0) gives 0 and passes, while (3,0) gives 2 and fails. The
-    ''' 0.00001 tolerance is absolute, in coordinate units.
+    ''' 0.00001 tolerance is scaled by the segment length when that length exceeds one unit.
     ''' </summary>
     Private Function IsBetweenLine(ByVal LineEnd1 As struPoint, ByVal LineEnd2 As struPoint, ByVal Pnt As struPoint) As Boolean
         'Check whether a point is between to line ends of a line segment
@@ -433,7 +434,7 @@ Public Class c2DRaytrace
         d1 = struPoint.Length(Pnt - LineEnd1)
         d2 = struPoint.Length(Pnt - LineEnd2)
         l = struPoint.Length(LineEnd2 - LineEnd1)
-        If (d1 + d2 - l) < 0.00001 Then
+        If (d1 + d2 - l) < 0.00001 * Math.Max(l, 1) Then
             Return True
         Else
             Return False
