@@ -74,7 +74,9 @@ Partial Public Class cBitmapLayer
         End Get
         Set(ByVal value As Bitmap)
             ' The layer keeps its own copy of the bitmap.
+            Dim oldBG As Bitmap = mBG
             mBG = value.Clone
+            If oldBG IsNot Nothing Then oldBG.Dispose()
         End Set
     End Property
 
