@@ -46,15 +46,16 @@ Public Class cLine
         Me.UpdateCoordinate()
 
         Dim P1, p2 As Point
-        Dim p As New Pen(mDrawColor)
-        p.Width = mDrawWidth
-        Dim pp() As PointF
-        pp = EvaluateCurve()
+        Using p As New Pen(mDrawColor)
+            p.Width = mDrawWidth
+            Dim pp() As PointF
+            pp = EvaluateCurve()
 
 
-        P1 = DataPntToDrawPnt(pp(0))
-        p2 = DataPntToDrawPnt(pp(1))
-        g.DrawLine(p, P1, p2)
+            P1 = DataPntToDrawPnt(pp(0))
+            p2 = DataPntToDrawPnt(pp(1))
+            g.DrawLine(p, P1, p2)
+        End Using
     End Sub
 
     Overrides Sub DrawHighlightCurve(ByVal g As Graphics, ByVal sPntCoord As System.Drawing.Point, ByVal ePntCoord As System.Drawing.Point)
@@ -64,15 +65,16 @@ Public Class cLine
         UpdateCoordinate()
 
         Dim P1, p2 As Point
-        Dim p As New Pen(mHighlightColor)
-        p.Width = mHighlightDrawWidth
-        Dim pp() As PointF
-        pp = EvaluateCurve()
+        Using p As New Pen(mHighlightColor)
+            p.Width = mHighlightDrawWidth
+            Dim pp() As PointF
+            pp = EvaluateCurve()
 
 
-        P1 = DataPntToDrawPnt(pp(0))
-        p2 = DataPntToDrawPnt(pp(1))
-        g.DrawLine(p, P1, p2)
+            P1 = DataPntToDrawPnt(pp(0))
+            p2 = DataPntToDrawPnt(pp(1))
+            g.DrawLine(p, P1, p2)
+        End Using
     End Sub
 
     ''' <summary>
