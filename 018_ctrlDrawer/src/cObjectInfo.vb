@@ -262,7 +262,7 @@ Public Class cObjectInfo
                     ' the script.
                     InScheme = True
                 Case Else
-                    If InScheme Then
+                    If InScheme AndAlso Not (id = UBound(substr) AndAlso substr(id) = "") Then
                         Dim str2 As String = ""
                         ' This starts at piece 0 because a continuation line has no key, and each
                         ' line is appended after a CRLF.
