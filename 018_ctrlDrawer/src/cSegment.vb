@@ -514,6 +514,7 @@ Partial Public MustInherit Class cSegment
         Dim TransformMatrix As System.Drawing.Drawing2D.Matrix = mTransformMatrix.Clone
         TransformMatrix.Invert()
         TransformMatrix.TransformPoints(TransformPnt)
+        TransformMatrix.Dispose()
         Return TransformPnt(0)
 
     End Function
@@ -1428,7 +1429,7 @@ Partial Public MustInherit Class cSegment
 
         coef = 1
         ' The upper bound is fixed from the original value, before any division.
-        For i = 2 To CInt(Fix(OriginInt) / 2 - 1)
+        For i = 2 To OriginInt \ 2
             temp = 0
             While OriginInt Mod i = 0
                 OriginInt = CInt(OriginInt / i)
