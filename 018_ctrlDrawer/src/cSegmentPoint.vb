@@ -49,6 +49,7 @@ Public Class cSegmentPoint
     Private mScaling As Single = 1
     Private mSize As Integer = 5
     Private mColor As Color = Color.Blue
+    <NonSerialized()> _
     Private mPopupMenu As ContextMenuStrip
     Private mParent As Object
     Private mObjectID As Integer = -1
@@ -180,6 +181,7 @@ Public Class cSegmentPoint
         ' 6 pixels up and left.
         Dim PntRect As New Rectangle(DrawPos.X - mSize - 1, DrawPos.Y - mSize - 1, mSize * 2 + 2, mSize * 2 + 2)
         g.FillEllipse(MyBrush, PntRect)
+        MyBrush.Dispose()
     End Sub
     Public Sub DrawHightLight(ByVal g As Graphics, ByVal DrawPos As Point)
         Dim MyBrush As New SolidBrush(mColor)
@@ -189,6 +191,8 @@ Public Class cSegmentPoint
         MyPen = New Pen(Color.Red)
         MyPen.Width = 2
         g.DrawEllipse(MyPen, PntRect)
+        MyPen.Dispose()
+        MyBrush.Dispose()
     End Sub
 
     Public Sub ShowPopupMenu(ByVal AttachedControl As Control, ByVal Position As Point)
