@@ -79,6 +79,7 @@ Partial Public Class cSpline
 
             g.DrawLines(p, Pnts)
         End If
+        p.Dispose()
     End Sub
     Public Overrides Sub DrawHighlightCurve(ByVal g As System.Drawing.Graphics, ByVal sPntCoord As System.Drawing.Point, ByVal ePntCoord As System.Drawing.Point)
 
@@ -143,6 +144,7 @@ Partial Public Class cSpline
 
             g.DrawLines(p, Pnts)
         End If
+        p.Dispose()
     End Sub
     Public Overrides Function EvaluateCurve(Optional ByVal SamplingPnt As Integer = 100) As PointF()
         Dim prevPnt As cSegmentPoint
@@ -381,6 +383,7 @@ Partial Public Class cSpline
         MyBase.InitPopupMenu()
 
         'add separator
+        popseparator = New Windows.Forms.ToolStripSeparator()
         Me.mPopupMenu.Items.Add(popseparator)
 
         'Fresnel menu
