@@ -312,6 +312,9 @@ Partial Public Class ctrlDrawer
         ' There are three cases: no visible backdrop gives a blank canvas, a pending refresh
         ' rebuilds mBG first, and otherwise the cached mBG is reused. Drawing goes onto a clone,
         ' so mBG only ever holds the backdrop.
+        If mCanvas IsNot Nothing Then
+            mCanvas.Dispose()
+        End If
         If mBMLayer Is Nothing = True Or mShowBitmap = False Then
             mCanvas = New Bitmap(picCanvas.ClientSize.Width, picCanvas.ClientSize.Height, Imaging.PixelFormat.Format32bppArgb)
             g = Graphics.FromImage(mCanvas)
@@ -339,6 +342,7 @@ Partial Public Class ctrlDrawer
                 DrawStartPos = New Point(ZeroIniPos.X, 0)
                 DrawEndPos = New Point(ZeroIniPos.X, picCanvas.ClientSize.Height)
                 g.DrawLine(DrawPen, DrawStartPos, DrawEndPos)
+                DrawPen.Dispose()
             End If
             If ZeroIniPos.Y >= 0 AndAlso ZeroIniPos.Y < picCanvas.ClientSize.Height Then
                 'draw horizontal center line
@@ -348,6 +352,7 @@ Partial Public Class ctrlDrawer
                 DrawStartPos = New Point(0, ZeroIniPos.Y)
                 DrawEndPos = New Point(picCanvas.ClientSize.Width, ZeroIniPos.Y)
                 g.DrawLine(DrawPen, DrawStartPos, DrawEndPos)
+                DrawPen.Dispose()
             End If
             'draw the bitmap first because it is the lowerest object
             If mInterfaceMode = InterfaceModes.EditBitmap AndAlso mBMLayer IsNot Nothing Then
@@ -515,6 +520,7 @@ Partial Public Class ctrlDrawer
                         Catch ex As Exception
                             'just do not draw this ray
                         End Try
+                        DrawPen.Dispose()
                         'draw arrows
                         For i As Integer = 0 To UBound(draypath) - 1
                             DrawRayArrow(g, draypath(i), draypath(i + 1))
@@ -532,7 +538,9 @@ Partial Public Class ctrlDrawer
                     DrawRayArray(g, mRayFanArrayRefPos, mLastPos, mRayStartPos)
                 Else
                     Dim StartPos As Point = mRayStartPos
-                    g.DrawLine(New Pen(Color.Red), StartPos, mLastPos)
+                    Using RedPen As New Pen(Color.Red)
+                        g.DrawLine(RedPen, StartPos, mLastPos)
+                    End Using
                     mRefRayGenerated = True
                 End If
             End If
@@ -563,6 +571,7 @@ Partial Public Class ctrlDrawer
         attribute.SetColorKey(Color.Black, Color.Black)
         ' The 9 x 9 origin mark is offset by 4 so that its centre sits on the anchor.
         g.DrawImage(bm, New Rectangle(YAxisCenter.X - 4, YAxisCenter.Y - 4, 9, 9), 0, 0, 9, 9, GraphicsUnit.Pixel, attribute)
+        bm.Dispose()
         Dim NewZAxis As Bitmap
         Dim NewYAxis As Bitmap
         Dim TextFont As New Font("Arial", 19, FontStyle.Regular, GraphicsUnit.Pixel)
@@ -595,6 +604,7 @@ JMP1:
             g.Transform = New Drawing2D.Matrix()
             Dim Brush As New SolidBrush(Color.Yellow)
             g.DrawString(Mid(strText, 2), TextFont, Brush, XAxisCenter.X - 8, XAxisCenter.Y + 19)
+            Brush.Dispose()
         Else
             XAxisCenter = New Point(YAxisCenter.X, YAxisCenter.Y - 23)
             Dim Matrix As New Drawing2D.Matrix()
@@ -609,10 +619,12 @@ JMP1:
             g.Transform = New Drawing2D.Matrix()
             Dim Brush As New SolidBrush(Color.Yellow)
             g.DrawString(strText, TextFont, Brush, XAxisCenter.X - 8, XAxisCenter.Y - 38)
+            Brush.Dispose()
         End If
         g.Transform = New Drawing2D.Matrix()
         '#331061 Fix.
         Dim xyplane As struVector = struVector.Cross(mUp, mNorm)
+        strText = ""
         If IsParallel(xyplane, UnitX) = True Then strText = "X" : GoTo JMP2
         If IsAntiParallel(xyplane, UnitX) = True Then strText = "-X" : GoTo JMP2
         If IsParallel(xyplane, UnitY) = True Then strText = "Y" : GoTo JMP2
@@ -638,6 +650,7 @@ JMP2:
             g.Transform = New Drawing2D.Matrix()
             Dim Brush As New SolidBrush(Color.Yellow)
             g.DrawString(Mid(strText, 2), TextFont, Brush, XAxisCenter.X - 34, XAxisCenter.Y - 11)
+            Brush.Dispose()
         Else
             XAxisCenter = New Point(YAxisCenter.X + 22, YAxisCenter.Y)
             Dim Matrix As New Drawing2D.Matrix()
@@ -654,8 +667,13 @@ JMP2:
             g.Transform = New Drawing2D.Matrix()
             Dim Brush As New SolidBrush(Color.Yellow)
             g.DrawString(strText, TextFont, Brush, XAxisCenter.X + 18, XAxisCenter.Y - 11)
+            Brush.Dispose()
         End If
         g.Transform.Reset()
+        NewZAxis.Dispose()
+        NewYAxis.Dispose()
+        TextFont.Dispose()
+        attribute.Dispose()
 
     End Sub
 
@@ -664,11 +682,15 @@ JMP2:
     ''' the layer exists and is shown.
     ''' </summary>
     Private Sub RefreshBitmapLayer()
+        If mBG IsNot Nothing Then
+            mBG.Dispose()
+        End If
         mBG = New System.Drawing.Bitmap(picCanvas.ClientSize.Width, picCanvas.ClientSize.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Dim g As Graphics = Graphics.FromImage(mBG)
         If mShowBitmap = True AndAlso mBMLayer IsNot Nothing Then
             mBMLayer.DrawBitmap(g, ConvertRealPosToMousePos(mBMLayer.Origin))
         End If
+        g.Dispose()
     End Sub
 
 #End Region
