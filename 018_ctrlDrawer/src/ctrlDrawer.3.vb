@@ -180,6 +180,7 @@ Partial Public Class ctrlDrawer
                 mPen = New Pen(Color.Red)
                 mPen.DashStyle = Drawing2D.DashStyle.Dash
                 .DrawRectangle(mPen, mZoomingStartPos.X, mZoomingStartPos.Y, mLastPos.X - mZoomingStartPos.X, mLastPos.Y - mZoomingStartPos.Y)
+                mPen.Dispose()
             End With
         End If
 
@@ -216,6 +217,7 @@ Partial Public Class ctrlDrawer
         mDrawTransformMatrix1 = mDrawTransformMatrix.Clone
         mDrawTransformMatrix1.Invert()
         mDrawTransformMatrix1.TransformPoints(mPnts)
+        mDrawTransformMatrix1.Dispose()
 
         Return mPnts(0)
     End Function
@@ -501,6 +503,7 @@ Done:
 
                 TempSeg2.EndSegPnt = TempSeg5.EndSegPnt
 
+                RemoveVariable(TempSeg5)
                 RemoveSegment(TempSeg5)
                 ' A merged segment is always rebuilt as a cLine, so the curve type and control
                 ' points of the joined segments are not kept.
@@ -607,6 +610,7 @@ Done:
             ParentCurve.RemoveCtrlPnt(sender)
             ParentCurve.RemoveCtrlPnt(MirrorCtrlPnt)
             Me.picCanvas.Invalidate()
+            RaiseEvent ControlPointDeleted()
         Else
             MirrorCurve = GetMirrorCurve(ParentCurve)
 
@@ -621,11 +625,11 @@ Done:
                     ParentCurve.RemoveCtrlPnt(sender)
                     MirrorCurve.RemoveCtrlPnt(TempCtrlPnt)
                     Me.picCanvas.Invalidate()
+                    RaiseEvent ControlPointDeleted()
                     Exit Sub
                 End If
             Next
         End If
-        RaiseEvent ControlPointDeleted()
     End Sub
 
 End Class
