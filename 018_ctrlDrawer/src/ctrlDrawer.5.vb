@@ -173,8 +173,10 @@ continue_nextpool4:
                         Next
                     End If
                 Case Else
+                    ' AddVariable stores a curve's variable on its positive-side curve.
+                    Dim posObj As Object = If(GetPositiveSideObject(obj), obj)
                     For Each var As cVariableItem In Me.mVariablePool
-                        If var.VariableType = type AndAlso var.TargetObject Is obj Then Return var
+                        If var.VariableType = type AndAlso (var.TargetObject Is obj OrElse var.TargetObject Is posObj) Then Return var
                     Next
             End Select
         End If
@@ -243,7 +245,7 @@ ContinueNextSeg:
                     End If
                 End If
             ElseIf TypeOf obj Is cSegment Then
-                var.TargetObject = obj
+                var.TargetObject = If(GetPositiveSideObject(obj), obj)
             End If
 
             var.VariableType = type
@@ -487,7 +489,7 @@ ContinueNextSeg:
             RayDist = Nothing
             MinDistance = 10 ^ 20
 
-            MinIndex = 0
+            MinIndex = -1
             NoOfResult = 0
             For Each CurrentSeg In Me.mSeg
                 tr.TargetObject = CurrentSeg
@@ -512,7 +514,7 @@ ContinueNextSeg:
             Next
 
             '	if have inter-pnt => set the shortest raypnt => Ray_in
-            If NoOfResult > 0 Then
+            If NoOfResult > 0 AndAlso MinIndex >= 0 Then
                 ' Only the nearest hit goes on; the others are dropped.
                 CurrentRay = RayResult(MinIndex).Clone
 
