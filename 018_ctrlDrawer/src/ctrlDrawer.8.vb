@@ -323,8 +323,10 @@ Partial Public Class ctrlDrawer
                 Exit Sub
             End If
             For i = 0 To UBound(mRayFanEndPoint)
-                g.DrawLine(New Pen(mRayFanColor), OriginalPnt, mRayFanEndPoint(i))
-                DrawArrow(g, OriginalPnt, mRayFanEndPoint(i), New Pen(mRayFanColor), 5)
+                Using fanPen As New Pen(mRayFanColor)
+                    g.DrawLine(fanPen, OriginalPnt, mRayFanEndPoint(i))
+                    DrawArrow(g, OriginalPnt, mRayFanEndPoint(i), fanPen, 5)
+                End Using
             Next
         Catch ex As Exception
         End Try
@@ -339,8 +341,10 @@ Partial Public Class ctrlDrawer
                 Exit Sub
             End If
             For i = 0 To UBound(mRayArrayStartPoint)
-                g.DrawLine(New Pen(mRayArrayColor), mRayArrayStartPoint(i), mRayArrayEndPoint(i))
-                DrawArrow(g, mRayArrayStartPoint(i), mRayArrayEndPoint(i), New Pen(mRayArrayColor), 5)
+                Using arrayPen As New Pen(mRayArrayColor)
+                    g.DrawLine(arrayPen, mRayArrayStartPoint(i), mRayArrayEndPoint(i))
+                    DrawArrow(g, mRayArrayStartPoint(i), mRayArrayEndPoint(i), arrayPen, 5)
+                End Using
             Next
         Catch ex As Exception
         End Try
@@ -726,7 +730,7 @@ End Class
             Dim words() As String
 
             For lineID As Integer = 1 To UBound(lines)
-                words = lines(lineID).Split(":")
+                words = lines(lineID).Split(New Char() {":"c}, 2)
                 Select Case LCase(words(0))
                     Case "target"
                         ' The target is kept as its raw text, such as "3", "2/5" or "(segment)4".
