@@ -14,7 +14,7 @@ Public Class dlgLaunchSollaTor
                         chkBx = .Item(0, RwIdx)
                         ' Rows never clicked hold no value, which does not compare equal to True.
                         If chkBx.Value = True Then
-                            TPPath = .Item(3, RwIdx).Value.ToString
+                            TPPath = Convert.ToString(.Item(3, RwIdx).Value)
                             Exit For
                         End If
                     Next
@@ -164,13 +164,13 @@ Public Class dlgLaunchSollaTor
 
     Private Sub DataGridView1_CellMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DataGridView1.CellMouseClick
 
-        If e.ColumnIndex = 0 Then
+        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then
             Dim RwIdx As Integer
             Dim chkbx As DataGridViewCheckBoxCell
 
             For RwIdx = 0 To DataGridView1.RowCount - 1
                 chkbx = DataGridView1.Item(0, RwIdx)
-                ' A header click has row index -1, so every box is cleared.
+                ' A header click has row index -1 and is ignored, so one box always stays checked.
                 If RwIdx = e.RowIndex Then
                     chkbx.Value = True
                 Else
