@@ -34,7 +34,7 @@ Public Class clsSliceData
         Set(ByVal value As Collection)
             ' The stored collection holds whatever each item's Clone returns, not the caller's
             ' objects, and anything stored before is dropped.
-            mCtrlPnts.Clear()
+            mCtrlPnts = New Collection
             If value.Count = 0 Then Exit Property
 
             For i As Integer = 1 To value.Count
