@@ -139,8 +139,8 @@ Partial Public Class frmMain
             .SetRefPnt1Value(sliceData.RefPntValue1)
             .SetRefPnt2Value(sliceData.RefPntValue2)
             ' This exports Ex's current spline, so wbEx must already hold its data when A is
-            ' loaded. It runs only while the A tab is active.
-            If mEditingItem = PlotItems.wbA Then
+            ' loaded. It runs only when A is the curve being loaded.
+            If ItemID = PlotItems.wbA Then
                 'A的边界来自EX
                 Dim PValue() As Double = Nothing, WVValue() As Double = Nothing
                 wbEx.ExportSplinePntXYArray(PValue, WVValue, -1)
@@ -516,7 +516,7 @@ Partial Public Class frmMain
         ' Mid is 1-based, so it drops the "wb" prefix of the enum name: "wbEx" gives "Ex" and
         ' "wbS" gives "S". Deleting first keeps one mark per curve.
         CIEPlot.DeleteMarkPoint(Mid(ItemID.ToString, 3))
-        CIEPlot.AddMarkPoint(Mid(ItemID.ToString, 3), CInfo, GetEditingItemColor(-1))
+        CIEPlot.AddMarkPoint(Mid(ItemID.ToString, 3), CInfo, GetEditingItemColor(ItemID))
         Pnl = GetStatusPanel(ItemID)
         ' "0.###" keeps three decimals, so 0.3127 shows as "0.313".
         Pnl.Text = Pnl.Text & "xy=(" & Format(CInfo.CIExy.X, "0.###").Replace(",", ".") & "," & Format(CInfo.CIExy.Y, "0.###").Replace(",", ".") & ")  CCT=" & Format(clsColorInfo.GetCCTbyCIExy(CInfo.CIExy.X, CInfo.CIExy.Y), "0K")
@@ -534,7 +534,7 @@ Partial Public Class frmMain
 
             CInfo = New clsColorInfo(PValue, WVValue)
             CIEPlot.DeleteMarkPoint("A")
-            CIEPlot.AddMarkPoint("A", CInfo, GetEditingItemColor(-1))
+            CIEPlot.AddMarkPoint("A", CInfo, GetEditingItemColor(PlotItems.wbA))
             Pnl = GetStatusPanel(PlotItems.wbA)
             Pnl.Text = Pnl.Text & "xy=(" & Format(CInfo.CIExy.X, "0.###").Replace(",", ".") & "," & Format(CInfo.CIExy.Y, "0.###").Replace(",", ".") & ")  CCT=" & Format(clsColorInfo.GetCCTbyCIExy(CInfo.CIExy.X, CInfo.CIExy.Y), "0K")
 
