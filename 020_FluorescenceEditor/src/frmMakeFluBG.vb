@@ -208,7 +208,7 @@ Public Class frmMakeFluBG
 
 
     ''' <summary>
-    ''' Returns "" when the DDE link or launch fails with one of the two known messages, and Nothing
+    ''' Returns "" when the DDE link or launch fails, and Nothing
     ''' when the simulator is not found within the wait.
     ''' </summary>
     Private Function GetDatabaseFilePath() As String
@@ -228,6 +228,10 @@ Public Class frmMakeFluBG
                 SollaTor = Nothing
                 Return ""
             End If
+            '---------------------------------
+            MsgBox("Unable to connect to SollaTor: " & ex.Message, 0, "Error")
+            SollaTor = Nothing
+            Return ""
 
         End Try
 
