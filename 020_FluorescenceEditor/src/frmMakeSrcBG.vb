@@ -89,7 +89,7 @@ Public Class frmMakeSrcBG
         ' The combo text is checked, so a property name that does not exist in the catalog is
         ' rejected before anything is plotted.
         If TPDB.SrcPropertyExist(cbCatalog.Text, cbName.Text) Then
-            GenerateDataBitmap(cbCatalog.SelectedItem, cbName.SelectedItem)
+            GenerateDataBitmap(cbCatalog.Text, cbName.Text)
             ' Called only after GenerateDataBitmap has set the new picture on wbS.
             frmMain.AutoGenerateSrcBG()
             Me.Visible = False
@@ -123,7 +123,8 @@ Public Class frmMakeSrcBG
                 TP = Nothing
                 Return ""
             End If
-
+            TP = Nothing
+            Return ""
         End Try
 
         Dim st As Long = My.Computer.Clock.TickCount
