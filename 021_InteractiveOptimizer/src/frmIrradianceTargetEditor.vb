@@ -29,16 +29,20 @@ Public Class frmIrradianceTargetEditor
             pen = New Pen(Color.Red, 3)
             pen.DashStyle = Drawing2D.DashStyle.Dash
             e.Graphics.DrawLine(pen, 0, pnt.Y, picMap.ClientSize.Width, pnt.Y)
+            pen.Dispose()
             pen = New Pen(Color.Gray, 1)
             pen.DashStyle = Drawing2D.DashStyle.Dash
             e.Graphics.DrawLine(pen, pnt.X, 0, pnt.X, picMap.ClientSize.Height)
+            pen.Dispose()
         Else
             pen = New Pen(Color.Gray, 1)
             pen.DashStyle = Drawing2D.DashStyle.Dash
             e.Graphics.DrawLine(pen, 0, pnt.Y, picMap.ClientSize.Width, pnt.Y)
+            pen.Dispose()
             pen = New Pen(Color.Red, 3)
             pen.DashStyle = Drawing2D.DashStyle.Dash
             e.Graphics.DrawLine(pen, pnt.X, 0, pnt.X, picMap.ClientSize.Height)
+            pen.Dispose()
         End If
         If mMouseOnMark Then
             pen = New Pen(Color.Green, 3)
@@ -47,6 +51,7 @@ Public Class frmIrradianceTargetEditor
         End If
         ' The 12 px marker circle is centred on the cross point and drawn thicker while hovered.
         e.Graphics.DrawArc(pen, pnt.X - 6, pnt.Y - 6, 12, 12, 0, 360)
+        pen.Dispose()
     End Sub
 
     Private Sub rbHorizontal_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbHorizontal.CheckedChanged
