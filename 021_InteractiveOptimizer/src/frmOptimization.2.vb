@@ -259,21 +259,21 @@ Partial Public Class frmOptimization
         End If
         aID = CheckCIEuvmapList()
         If aID > -1 Then
-            Dim aStr As String = dgvOperand.Item(3, aID).Value.ToString
+            Dim aStr As String = Convert.ToString(dgvOperand.Item(3, aID).Value)
             MsgBox("Truecolor map needs to specify a target surface, " & aID.ToString & " row (" & aStr & ") is not found.", _
                MsgBoxStyle.OkOnly, "Error")
             Exit Sub
         End If
         aID = CheckCIExymapList()
         If aID > -1 Then
-            Dim aStr As String = dgvOperand.Item(3, aID).Value.ToString
+            Dim aStr As String = Convert.ToString(dgvOperand.Item(3, aID).Value)
             MsgBox("CIExy map needs to specify a target surface, " & aID & " row (" & aStr & ") is not found.", _
                MsgBoxStyle.OkOnly, "Error")
             Exit Sub
         End If
         aID = CheckCandelaList()
         If aID > -1 Then
-            Dim aStr As String = dgvOperand.Item(3, aID).Value.ToString
+            Dim aStr As String = Convert.ToString(dgvOperand.Item(3, aID).Value)
             MsgBox("The specified plane name " & aStr & " at row " & aID.ToString & " cannot be found.", _
               MsgBoxStyle.OkOnly, "Error")
             Exit Sub
@@ -334,13 +334,14 @@ Partial Public Class frmOptimization
 
         'Setting BMP file to be not use lock
         Try
-            ' The bitmap is read through a stream opened with FileShare.Delete and then cloned, so
+            ' The bitmap is read through a stream opened with FileShare.Delete and then copied, so
             ' the preview does not rely on the closed stream. Any failure leaves the preview
             ' empty.
-            Dim aFS As New FileStream(aSinglerunBMPFiles(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
-            Dim aBmp As Bitmap = CType(Bitmap.FromStream(aFS), Bitmap)
-            aFS.Close()
-            frmOptimizationLog.zpbPreview.Image = CType(aBmp.Clone, Image)
+            Using aFS As New FileStream(aSinglerunBMPFiles(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
+                Using aBmp As Bitmap = CType(Bitmap.FromStream(aFS), Bitmap)
+                    frmOptimizationLog.zpbPreview.Image = New Bitmap(aBmp)
+                End Using
+            End Using
         Catch ex As Exception
         End Try
 
@@ -559,7 +560,7 @@ Partial Public Class frmOptimization
         ' VarPool is 1-based and sits one above the grid index, so inserting below grid row m
         ' means grid index m+1 and VarPool position m+2. Hovering row 2 gives grid row 3 and pool
         ' position 4.
-        VarPool.Add(aVar2, Before:=mCurrentMouseOnRowID_variable + 2)
+        VarPool.Add(aVar2, After:=mCurrentMouseOnRowID_variable + 1)
 
         mCurrentMouseOnRowID_variable = -1
 
