@@ -610,11 +610,12 @@ Partial Public Class frmOptimization
                         Try
                             ' This reads from character 8 up to just before the "@". Example: with
                             ' "@" at position 10, characters 8 and 9 are read. A parse failure
-                            ' here is swallowed and Name stays "".
+                            ' here is rethrown, and CalErr turns it into the 1e20 penalty.
                             Dim seg As Integer = Integer.Parse(Mid(dgvObject.Item(6, idx - 1).Value.ToString, 8, idx2 - 8))
                             Name = frmEditor2.CtrlDrawer1.GenerateRevolveObjectInTP(objectNumber, seg, dgvObject.Item(2, idx - 1).Value.ToString)
 
                         Catch ex As Exception
+                            Throw
                         End Try
 
                         
