@@ -28,8 +28,9 @@ Partial Public Class frmOptimization
                     ob = Declarations.SchemeParser.Evaluate(str(i))
                 Catch ee
                     ' Mid is 1-based, and the loop stops before the last character. That character
-                    ' is appended after the loop.
+                    ' is appended after the loop, unless it was the closing "$" of a variable.
                     str(i) = str(i).Trim(" ")
+                    If str(i).Length = 0 Then Continue For
 
                     cmd = ""
                     Dim j As Integer = 1
@@ -38,7 +39,7 @@ Partial Public Class frmOptimization
                             Dim exp As String = ""
                             Dim k As Integer = j + 1
                             Dim found As Boolean = False
-                            While k < str(i).Length
+                            While k <= str(i).Length
                                 If Mid(str(i), k, 1) = "$" Then
                                     ' Example: for "$ab$" with j at the opening "$", exp is "ab"
                                     ' and the closing "$" is at j+3. Adding 1 here and 1 below
@@ -53,9 +54,9 @@ Partial Public Class frmOptimization
                                     Else
                                         cmd = cmd & ob.ToString
                                     End If
-                                    ' Setting k to the length ends the search at the first closing
+                                    ' Setting k past the length ends the search at the first closing
                                     ' "$".
-                                    k = str(i).Length
+                                    k = str(i).Length + 1
                                     found = True
                                     j = j + exp.Length + 1
                                 Else
@@ -63,7 +64,7 @@ Partial Public Class frmOptimization
                                 End If
                             End While
                             If Not found Then
-                                cmd = cmd & Mid(str(i), j)
+                                cmd = cmd & Mid(str(i), j, 1)
                                 j = j + 1
                             Else
                                 j = j + 1
@@ -73,7 +74,7 @@ Partial Public Class frmOptimization
                             j = j + 1
                         End If
                     End While
-                    cmd = cmd & Mid(str(i), str(i).Length, 1)
+                    If j = str(i).Length Then cmd = cmd & Mid(str(i), j, 1)
                     str(i) = cmd
                     ' A statement enclosed in double quotes is a scheme file path. The quotes are
                     ' stripped and the file is loaded instead of being sent as a command.
@@ -104,6 +105,7 @@ Partial Public Class frmOptimization
     Private Sub dgvOperand_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvOperand.CellClick
         ' Column 0 holds the operand type. Column 5 opens the target editor for that type, and
         ' column 4 opens the region selector.
+        If e.RowIndex < 0 Then Exit Sub
         If e.ColumnIndex = 5 Then '   handle targetform
             If dgvOperand.Item(0, e.RowIndex).Value = "Can Profile" Then
 
@@ -201,8 +203,8 @@ Partial Public Class frmOptimization
         Dim pnt As PointF() = frmCandelaTargetEditor.ControlPoint
         If pnt Is Nothing Then Exit Sub
         If frmCandelaTargetEditor.CtlChartClicker1.IsAllMirrorPnt Then
-            Dim angPnt(CInt((pnt.Length / 2) - 1)) As Double
-            Dim val(1, CInt((pnt.Length / 2) - 1)) As Double
+            Dim angPnt(((pnt.Length + 1) \ 2) - 1) As Double
+            Dim val(1, ((pnt.Length + 1) \ 2) - 1) As Double
             Dim ang(1) As Double
             Dim start As Double = Double.Parse(CStr(frmCandelaTargetEditor.InteractiveAngularSelector1.SelectedID))
             ' The mirrored plane lies 180 degrees from the selected one. Example: start 270 gives
