@@ -283,7 +283,7 @@ Partial Public Class frmOptimization
     ''' value, stored row by row. With 3 X values and 2 Y values, Z needs 6 numbers and Z(1,2) =
     ''' strz(1*3+2) = strz(5). Malformed framing or a wrong count returns early and leaves the ByRef
     ''' arguments as they were. In the count case, X and Y have already been replaced. A number that
-    ''' cannot be converted makes CDbl throw.
+    ''' cannot be converted makes Double.Parse throw.
     ''' </summary>
     Private Sub StringToArray(ByVal str As String, ByRef X() As Double, ByRef Y() As Double, ByRef Z(,) As Double)
         'Extract data file
@@ -310,7 +310,7 @@ Partial Public Class frmOptimization
                     length = strx.Length
                     ReDim X(strx.Length - 1)
                     For j = 0 To strx.Length - 1
-                        X(j) = CDbl(strx(j))
+                        X(j) = Double.Parse(strx(j), Globalization.CultureInfo.InvariantCulture)
                     Next
 
                     str1(1) = str1(1).Replace("(", "")
@@ -319,7 +319,7 @@ Partial Public Class frmOptimization
                     width = stry.Length
                     ReDim Y(stry.Length - 1)
                     For j = 0 To stry.Length - 1
-                        Y(j) = CDbl(stry(j))
+                        Y(j) = Double.Parse(stry(j), Globalization.CultureInfo.InvariantCulture)
                     Next
 
                     str1(2) = str1(2).Replace("(", "")
@@ -331,7 +331,7 @@ Partial Public Class frmOptimization
                         ReDim Z(width - 1, length - 1)
                         For i = 0 To width - 1
                             For j = 0 To length - 1
-                                Z(i, j) = CDbl(strz(i * length + j))
+                                Z(i, j) = Double.Parse(strz(i * length + j), Globalization.CultureInfo.InvariantCulture)
                             Next
                         Next
                     End If
@@ -377,7 +377,7 @@ Partial Public Class frmOptimization
                     length = strx.Length
                     ReDim X(strx.Length - 1)
                     For j = 0 To strx.Length - 1
-                        X(j) = CDbl(strx(j))
+                        X(j) = Double.Parse(strx(j), Globalization.CultureInfo.InvariantCulture)
                     Next
 
                     str1(4) = str1(4).Replace("(", "")
@@ -386,7 +386,7 @@ Partial Public Class frmOptimization
                     width = stry.Length
                     ReDim Y(stry.Length - 1)
                     For j = 0 To stry.Length - 1
-                        Y(j) = CDbl(stry(j))
+                        Y(j) = Double.Parse(stry(j), Globalization.CultureInfo.InvariantCulture)
                     Next
 
                 End If
@@ -396,8 +396,8 @@ Partial Public Class frmOptimization
     End Sub
 
     ''' <summary>
-    ''' Builds the format read by the five-field StringToArray. Numbers go through current-culture
-    ''' conversion, so a number's text must contain neither "," nor ":" for the string to parse
+    ''' Builds the format read by the five-field StringToArray. CenX and CenY go through
+    ''' current-culture conversion, so their text must not contain ":" for the string to parse
     ''' back.
     ''' </summary>
     Private Function ArrayToString(ByRef CenX As Double, ByRef CenY As Double, ByRef Direction As String, ByRef X() As Double, ByRef Y() As Double) As String
@@ -422,7 +422,7 @@ Partial Public Class frmOptimization
         Dim i As Integer
 
         For i = 0 To Arr.Length - 1
-            str = str & CStr(Arr(i)) & ","
+            str = str & Arr(i).ToString(Globalization.CultureInfo.InvariantCulture) & ","
         Next
         str = Mid(str, 1, Len(str) - 1)
         str = "(" & str & ")"
@@ -438,7 +438,7 @@ Partial Public Class frmOptimization
         ' from position i*length+j.
         For i = 0 To UBound(Arr, 1)
             For j = 0 To UBound(Arr, 2)
-                str = str & CStr(Arr(i, j)) & ","
+                str = str & Arr(i, j).ToString(Globalization.CultureInfo.InvariantCulture) & ","
             Next
         Next
 
