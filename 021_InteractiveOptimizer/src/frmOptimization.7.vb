@@ -14,7 +14,7 @@ Partial Public Class frmOptimization
                 mPopupMenuOperand.Items(0).Enabled = True
                 mPopupMenuOperand.Items(1).Enabled = True
                 mPopupMenuOperand.Items(2).Enabled = False
-                mPopupMenuOperand.Items(3).Enabled = True
+                mPopupMenuOperand.Items(3).Enabled = (dgvOperand.RowCount - 1 <> 0)
             ElseIf mCurrentMouseOnRowID = dgvOperand.RowCount - 1 Then
                 mPopupMenuOperand.Items(0).Enabled = True
                 mPopupMenuOperand.Items(1).Enabled = True
