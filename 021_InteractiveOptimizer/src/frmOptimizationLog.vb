@@ -74,8 +74,8 @@ Public Class frmOptimizationLog
         Dim varlist() As String = s.Split((","))
         Dim vlist(UBound(varlist)) As Double
         For i = 0 To UBound(varlist)
-            ' Each value passes through Single before being stored as Double.
-            vlist(i) = CType(varlist(i), Single)
+            ' Parsed as Double, so every logged decimal reaches the model.
+            vlist(i) = CType(varlist(i), Double)
         Next
 
         ' Yes rebuilds the model from the values, No only writes them into the editor, and Cancel
@@ -206,6 +206,7 @@ Public Class frmOptimizationLog
 
 
     Private Sub dgvLog_CellMouseDown(sender As Object, e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvLog.CellMouseDown
+        If e.Button = Windows.Forms.MouseButtons.Right AndAlso e.RowIndex >= 0 Then dgvLog.CurrentCell = dgvLog.Item(Math.Max(e.ColumnIndex, 0), e.RowIndex)
         If SingleRun = True Then
 
             If e.Button = Windows.Forms.MouseButtons.Left Then
@@ -240,9 +241,9 @@ Public Class frmOptimizationLog
 
                     ' A Bitmap built from a file path keeps that file locked until the bitmap is
                     ' disposed.
-                    Dim bmp As New Bitmap(fnm)
+                    Dim bmp As Bitmap = LoadBitmapCopy(fnm)
 
-                    zpbPreview.Image = bmp
+                    SetPreviewImage(bmp)
 
                     txtFileName.Text = fnm
                     zpbPreview.ZoomAll()
@@ -292,9 +293,11 @@ Public Class frmOptimizationLog
                 ' FileShare.Delete lets other processes delete or rename the file while it is open
                 ' here.
                 fs = New FileStream(flist(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
-                bmp = Image.FromStream(fs)
+                Using img As Image = Image.FromStream(fs)
+                    bmp = New Bitmap(img)
+                End Using
                 fs.Close()
-                zpbPreview.Image = bmp.Clone
+                SetPreviewImage(bmp)
                 txtID.Text = (e.RowIndex + 1)
                 txtPath.Text = Path.GetDirectoryName(flist(0))
                 txtFileName.Text = Path.GetFileName(flist(0))
@@ -362,10 +365,24 @@ Public Class frmOptimizationLog
         ' Value must stay within flist's range; SetFlist replaces flist without resetting
         ' TrackBar1.
         Dim s As String = flist(TrackBar1.Value)
-        Dim bmp As New Bitmap(s)
-        zpbPreview.Image = bmp
+        Dim bmp As Bitmap = LoadBitmapCopy(s)
+        SetPreviewImage(bmp)
         txtFileName.Text = Path.GetFileName(s)
         zpbPreview.ZoomAll()
+    End Sub
+
+    Private Function LoadBitmapCopy(fnm As String) As Bitmap
+        Using fs As New FileStream(fnm, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Using img As Image = Image.FromStream(fs)
+                Return New Bitmap(img)
+            End Using
+        End Using
+    End Function
+
+    Private Sub SetPreviewImage(bmp As Image)
+        Dim old As Image = zpbPreview.Image
+        zpbPreview.Image = bmp
+        If old IsNot Nothing AndAlso old IsNot bmp Then old.Dispose()
     End Sub
 
     ''' <summary>
@@ -412,7 +429,6 @@ Public Class frmOptimizationLog
     Sub LoadLogFile(fnm As String)
         Dim s As StreamReader
         s = New StreamReader(fnm, System.Text.Encoding.UTF8)
-        dgvLog.RowCount = 0
 
         Dim typeFound As Boolean
         Dim str As String = ""
@@ -434,6 +450,7 @@ Public Class frmOptimizationLog
 
         ' Skips the timestamp line written after the header.
         str = s.ReadLine
+        dgvLog.RowCount = 0
         ClearLog()
         ' These locals shadow the fields of the same names, so the fields keep the 1e20 and -1
         ' that ClearLog set and only the loop below uses these values.
@@ -443,9 +460,15 @@ Public Class frmOptimizationLog
         Do Until s.EndOfStream
             str = s.ReadLine
 
-            ' Any line containing "err=" or "opt=" starts a block; every other line after the
+            ' A repeated header starts a later log that replaces what was read so far. Any line
+            ' containing "err=" or "opt=" starts a block; every other line after the
             ' timestamp is read as a grid row.
-            If InStr(str, "err=") > 0 Then
+            If str = "[Optimization Log]" Then
+                str = s.ReadLine
+                ClearLog()
+                mMinErr = 1.0E+20
+                mMinRowID = -1
+            ElseIf InStr(str, "err=") > 0 Then
                 Dim strArr() = Split(str, "=")
                 Dim lenArr() = Split(strArr(1), ",")
                 ReDim ErrValue(Integer.Parse(lenArr(0)), Integer.Parse(lenArr(1)))
