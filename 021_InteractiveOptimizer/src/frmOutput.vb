@@ -93,6 +93,9 @@ Public Class frmOutput
                             SegmentID = Integer.Parse(Mid(dgvOutput.Item(6, i - 1).Value.ToString(), 8, pos - 8))
                             objname = frmEditor2.CtrlDrawer1.GenerateRevolveObjectInTP(objid, SegmentID, dgvOutput.Item(2, i - 1).Value.ToString())
                         Catch ex As Exception
+                            '//Invalid axis or failed generation then throw an error message
+                            MsgBox("Unable to create the revolved object, please check.", , "Error")
+                            Exit Sub
                         End Try
                 End Select
                 ' A material is applied only when both a catalog and a property are chosen;
@@ -244,7 +247,7 @@ Public Class frmOutput
             Dim cb As DataGridViewComboBoxCell
             Dim input As String()
             Dim i As Integer
-            matname = dgvOutput.CurrentCell.Value.ToString
+            matname = Convert.ToString(dgvOutput.Item(e.ColumnIndex, e.RowIndex).Value)
             '//Then try to populate a list of material property
             cb = dgvOutput.Item(4, e.RowIndex)
             ' "none" is treated the same as no catalog.
