@@ -906,6 +906,7 @@ SkipFacet:
                     frmEditor2.CtrlDrawer1.RemoveVariable(Me.EditingItem, VarID, dgvProperty.Item(0, i).Value)
                     frmEditor2.CtrlDrawer1.RemovePickup(Me.EditingItem, GetPickupTypeID(dgvProperty.Item(0, i).Value.ToString))
                     VariableList = frmEditor2.CtrlDrawer1.GetVariables(Me.EditingItem)  'Copy from ctrlDrawer1.Pickup to be display.
+                    PickupPool = frmEditor2.CtrlDrawer1.GetPickups
                     dgvProperty.Item(3, i).Value = 0.0
                     dgvProperty.Item(4, i).Value = 0.0
                     dgvProperty.Item(3, i).ReadOnly = True
