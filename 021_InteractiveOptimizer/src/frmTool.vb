@@ -35,6 +35,7 @@ Public Class frmTool
         If rbBitmap.Checked Then
             ' Bitmap mode hides rays but leaves the checkbox enabled.
             chkShowRays.Checked = False
+            chkShowRays.Enabled = True
             My.Forms.frmEditor2.CtrlDrawer1.InterfaceMode = ctrlDrawer.ctrlDrawer.InterfaceModes.EditBitmap
             My.Forms.frmEditor2.CtrlDrawer1.ReTrace()
         End If
@@ -52,9 +53,11 @@ Public Class frmTool
     End Sub
 
     Private Sub frmTool_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        ' Closing only minimizes the form, so this instance and its settings stay alive.
-        e.Cancel = True
-        Me.WindowState = FormWindowState.Minimized
+        ' Closing by the user only minimizes the form, so this instance and its settings stay alive.
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+            Me.WindowState = FormWindowState.Minimized
+        End If
     End Sub
 
    
