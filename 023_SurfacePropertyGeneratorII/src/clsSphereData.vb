@@ -128,7 +128,7 @@
         End If
 
         tmp = Me.Slice(1)
-        ' Only the first slice is checked for the three points the spline needs.
+        ' Every slice needs three points for the spline; the first is checked here, the rest below.
         If tmp.CtrlPntCollection.Count < 3 Then
             mCandela = Nothing
             Exit Sub
@@ -146,6 +146,10 @@
         GFactor = 1
         For i = 1 To mSliceData.Count
             tmp = Me.Slice(Azimuth(i - 1))
+            If tmp.CtrlPntCollection.Count < 3 Then
+                mCandela = Nothing
+                Exit Sub
+            End If
             Try
                 tmp.CalculateSpline(xs, ys, PntNum)
             Catch ex As Exception
