@@ -106,6 +106,7 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+        If mMdiClient IsNot Nothing Then mMdiClient.Invalidate()
     End Sub
 
     Private Sub Tool_File_New_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Tool_File_New.Click
