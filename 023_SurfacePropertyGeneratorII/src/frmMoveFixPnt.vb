@@ -2,8 +2,10 @@ Public Class frmMoveFixPnt
 
     Private Sub btnApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnApply.Click
 
-        ' CDbl throws on non-numeric text. Arguments go +90 first, then -90.
-        frmAngularEditor.AngEditor_FixedPntDataChanged(CDbl(txtValueAt90.Text), CDbl(txtValueAtN90.Text))
+        ' Empty or non-numeric text is not applied. Arguments go +90 first, then -90.
+        Dim valueAt90 As Double, valueAtN90 As Double
+        If Not Double.TryParse(txtValueAt90.Text, valueAt90) OrElse Not Double.TryParse(txtValueAtN90.Text, valueAtN90) Then Return
+        frmAngularEditor.AngEditor_FixedPntDataChanged(valueAt90, valueAtN90)
         Me.Hide()
     End Sub
 
