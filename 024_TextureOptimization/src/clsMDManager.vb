@@ -31,11 +31,11 @@ Public Class clsMDManager
     End Sub
 
     Public Sub AddFinishedThread()
-        mFinishedThreads = mFinishedThreads + 1
+        System.Threading.Interlocked.Increment(mFinishedThreads)
     End Sub
 
     Public Sub AddAbortedThread()
-        mAbortedThreads = mAbortedThreads + 1
+        System.Threading.Interlocked.Increment(mAbortedThreads)
     End Sub
 
     Public Sub Abort()
@@ -51,7 +51,7 @@ Public Class clsMDManager
 
         Do
             'Waiting for all sub threads finished their tasks
-            StopPolling = Declarations.Aborted
+            StopPolling = Declarations.Aborted OrElse mAborted
             If mFinishedThreads = mTotalThreads OrElse _
                mAbortedThreads = mTotalThreads OrElse StopPolling = True Then
                 Exit Do
