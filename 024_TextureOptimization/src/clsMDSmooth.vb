@@ -289,6 +289,7 @@ Imports Amib.Threading
         End Get
         Set(ByVal Value As clsDensityMap)
             mDensityMap = Value.Clone()
+            ReDim mDenCoei(mDensityMap.DensityMapDimX, mDensityMap.DensityMapDimY, 8)
         End Set
     End Property
 #End Region
@@ -328,6 +329,7 @@ Imports Amib.Threading
 
         mDensityMap = New clsDensityMap
         mDensityMap = mTexture.GetDensityMap(0)
+        ReDim mDenCoei(mDensityMap.DensityMapDimX, mDensityMap.DensityMapDimY, 8)
 
         Dim w As Int32
         ' Unlike MTStart, this width has a floor of 1000 and no upper cap: a 30 by 20 map gives
@@ -771,8 +773,8 @@ Imports Amib.Threading
 
         For tmp = 0 To 8
 
-            ' Row r, column tmp holds basis term r at sample point tmp; row 8 is the constant
-            ' term.
+            ' LUSolveLE reads Expression(column, row), so row tmp is the equation of sample
+            ' point tmp and column r holds its basis term r; column 8 is the constant term.
             GInvM.Expression(0, tmp) = Px(tmp)       '1 order
             GInvM.Expression(1, tmp) = Py(tmp)       '1 order
             GInvM.Expression(2, tmp) = GInvM.Expression(0, tmp) * GInvM.Expression(1, tmp)     '2 order
@@ -828,8 +830,8 @@ Imports Amib.Threading
         CellHeight = mDensityMap.MapHeight / (mDensityMap.DensityMapDimY + 1)
 
         Dim DX, DY As Double
-        DX = CellWidth / (Nc1 - 1)
-        DY = CellHeight / (Nc2 - 1)
+        DX = CellWidth / Nc1
+        DY = CellHeight / Nc2
 
         Dim x As Double    'Equivelent density
         x = 0
@@ -1493,34 +1495,34 @@ JumpPoint1:
                         Dim NewDir As struPoint
                         NewDir = Path + CntPos - NearestCrossPnt
                         NewDir.Normalize()
-                        RecommentPos = (Path.Length - distance) * NewDir
+                        RecommentPos = (Path.Length - mindistance) * NewDir
                         OriPos = NearestCrossPnt
                     ElseIf IsAtPoint(NearestCrossPnt, New struPoint(Xright, Yup)) = True Then
                         Dim NewDir As struPoint
                         NewDir = Path + CntPos - NearestCrossPnt
                         NewDir.Normalize()
-                        RecommentPos = (Path.Length - distance) * NewDir
+                        RecommentPos = (Path.Length - mindistance) * NewDir
                         OriPos = NearestCrossPnt
                     ElseIf IsAtPoint(NearestCrossPnt, New struPoint(Xright, Ydown)) = True Then
                         Dim NewDir As struPoint
                         NewDir = Path + CntPos - NearestCrossPnt
                         NewDir.Normalize()
-                        RecommentPos = (Path.Length - distance) * NewDir
+                        RecommentPos = (Path.Length - mindistance) * NewDir
                         OriPos = NearestCrossPnt
                     ElseIf IsAtPoint(NearestCrossPnt, New struPoint(Xleft, Ydown)) = True Then
                         Dim NewDir As struPoint
                         NewDir = Path + CntPos - NearestCrossPnt
                         NewDir.Normalize()
-                        RecommentPos = (Path.Length - distance) * NewDir
+                        RecommentPos = (Path.Length - mindistance) * NewDir
                         OriPos = NearestCrossPnt
 
                     Else
                         Dim LineDir As struPoint
                         If NearstCrossIndex = 0 Then
                             ' LineDir is the unit inward normal of the hit wall, running from the
-                            ' wall's midpoint to the centre. Adding twice that normal to Path and
-                            ' normalizing gives the new direction; only the direction of NewDir is
-                            ' kept, and its length is set through RecommentPos.
+                            ' wall's midpoint to the centre. Adding twice that normal to the
+                            ' normalized Path and normalizing gives the new direction; only the
+                            ' direction of NewDir is kept, and its length is set through RecommentPos.
                             LineDir = CntPos - New struPoint(Xleft, (Yup + Ydown) / 2)
                             LineDir.Normalize()
 
@@ -1528,10 +1530,10 @@ JumpPoint1:
                             Dim tPath = Path
                             tPath.Normalize()
                             Dim NewDir As struPoint
-                            NewDir = Path + 2 * LineDir
+                            NewDir = tPath + 2 * LineDir
                             NewDir.Normalize()
 
-                            RecommentPos = (Path.Length - distance) * NewDir
+                            RecommentPos = (Path.Length - mindistance) * NewDir
                             OriPos = NearestCrossPnt
                         ElseIf NearstCrossIndex = 2 Then
                             LineDir = CntPos - New struPoint(Xright, (Yup + Ydown) / 2)
@@ -1541,10 +1543,10 @@ JumpPoint1:
                             Dim tPath = Path
                             tPath.Normalize()
                             Dim NewDir As struPoint
-                            NewDir = Path + 2 * LineDir
+                            NewDir = tPath + 2 * LineDir
                             NewDir.Normalize()
 
-                            RecommentPos = (Path.Length - distance) * NewDir
+                            RecommentPos = (Path.Length - mindistance) * NewDir
                             OriPos = NearestCrossPnt
                         ElseIf NearstCrossIndex = 1 Then
                             LineDir = CntPos - New struPoint((Xright + Xleft) / 2, Yup)
@@ -1554,10 +1556,10 @@ JumpPoint1:
                             Dim tPath = Path
                             tPath.Normalize()
                             Dim NewDir As struPoint
-                            NewDir = Path + 2 * LineDir
+                            NewDir = tPath + 2 * LineDir
                             NewDir.Normalize()
 
-                            RecommentPos = (Path.Length - distance) * NewDir
+                            RecommentPos = (Path.Length - mindistance) * NewDir
                             OriPos = NearestCrossPnt
                         ElseIf NearstCrossIndex = 3 Then
                             LineDir = CntPos - New struPoint((Xright + Xleft) / 2, Ydown)
@@ -1567,10 +1569,10 @@ JumpPoint1:
                             Dim tPath = Path
                             tPath.Normalize()
                             Dim NewDir As struPoint
-                            NewDir = Path + 2 * LineDir
+                            NewDir = tPath + 2 * LineDir
                             NewDir.Normalize()
 
-                            RecommentPos = (Path.Length - distance) * NewDir
+                            RecommentPos = (Path.Length - mindistance) * NewDir
                             OriPos = NearestCrossPnt
                         End If
                     End If
