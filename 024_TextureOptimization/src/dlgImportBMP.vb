@@ -37,10 +37,21 @@ Public Class dlgImportBMP
             Exit Sub
         End If
 
-        Me.LoadedBitmap = New System.Drawing.Bitmap(Me.txtFileName.Text)
+        Dim NewBitmap As Bitmap
+        Try
+            NewBitmap = New System.Drawing.Bitmap(Me.txtFileName.Text)
+        Catch ex As Exception
+            MsgBox("The assigned file is not a valid image, please check it", MsgBoxStyle.OkOnly, "Error")
+            Exit Sub
+        End Try
+        Dim OldBitmap As Bitmap = Me.LoadedBitmap
+        Dim OldPreview As Image = Me.picPreview.Image
+        Me.LoadedBitmap = NewBitmap
         ' The preview gets its own copy, so LoadedBitmap is a separate object from the picture box
         ' image.
         Me.picPreview.Image = LoadedBitmap.Clone
+        If OldPreview IsNot Nothing Then OldPreview.Dispose()
+        If OldBitmap IsNot Nothing Then OldBitmap.Dispose()
 
         Dim FileInfo As String = ""
         Dim strReturn As String = vbCrLf
