@@ -214,9 +214,14 @@ Public Class frmMDI
         Try
             CheckExistResultantFiles()
         Catch ex As Exception
-            ' The Stop button was enabled above, so PerformClick works and runs the normal abort
-            ' path, including its confirmation.
-            ToolStripButton6.PerformClick()
+            ' Nothing has started yet, so the buttons are unlocked directly and the error is shown.
+            MsgBox(ex.Message, , "Texture Optimizer")
+            ToolStripButton5.Enabled = True
+            ToolStripButton6.Enabled = False
+            mnuSave.Enabled = True
+            mnuLoad.Enabled = True
+            frmStatus.Button1.Enabled = False
+            frmResultViewer.LoadLogFileToolStripMenuItem.Enabled = True
             Exit Sub
         End Try
         With frmResultViewer
@@ -311,9 +316,9 @@ Public Class frmMDI
                 End If
             Next
             hWnd = FindWindow(Nothing, Me.Text)
-            ' SetWindowLong replaces the whole extended style with the layered flag; the value
-            ' saved at load brings back the rest.
-            SetWindowLong(hWnd, GWL.GWL_EXSTYLE, WS_EX.WS_EX_LAYERED)
+            ' The layered flag is added to the current extended style; the value saved at load
+            ' restores the original style.
+            SetWindowLong(hWnd, GWL.GWL_EXSTYLE, GetWindowLong(hWnd, GWL.GWL_EXSTYLE) Or WS_EX.WS_EX_LAYERED)
             SetLayeredWindowAttributes(hWnd, RGB(255, 254, 253), 255, LWA.LWA_COLORKEY)
         Else
             For Each C In Me.Controls
