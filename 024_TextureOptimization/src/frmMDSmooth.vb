@@ -125,6 +125,10 @@ Public Class frmMDSmooth
     End Sub
 
     Private Sub ImportToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ImportToolStripMenuItem.Click
+        ' A running smooth is detected only by the button caption.
+        If btnStart.Text = "Stop" Then
+            Exit Sub
+        End If
         If MsgBox("When importing texture file, the density map in Texture Generator will be updated and X, Y reverses will be unchecked, but the texture size, cell number and origin position will be taken as reference in loading texture file.  Are you sure to proceed?", MsgBoxStyle.YesNo, "Caution") = MsgBoxResult.No Then
             Exit Sub
         End If
