@@ -283,16 +283,23 @@ Public Class frmResultViewer
                 UpdatedgvUniformity(arrNormalizedCurrentFlux)
             End If
         Else
-            Dim tmpFileName As String = arrSavedFileName(tbViewID.Value) & ".map"
-            Dim arrData(,) As Double
+            Dim tmpFileName As String = ""
+            If arrSavedFileName IsNot Nothing AndAlso arrSavedFileName(0) <> "" Then tmpFileName = arrSavedFileName(tbViewID.Value) & ".map"
+            ' If the stored path no longer exists, the same file name is tried in the loaded log's
+            ' folder. If neither exists, only the caption changes.
+            If tmpFileName <> "" AndAlso My.Computer.FileSystem.FileExists(tmpFileName) = False Then
+                tmpFileName = LoadedLogFileFolder & GetFileName(tmpFileName)
+            End If
+            Dim fileFound As Boolean = tmpFileName <> "" AndAlso My.Computer.FileSystem.FileExists(tmpFileName)
+            Dim arrData(,) As Double = Nothing
 
             If chkFlux.Checked = True Then
                 chkFlux.Text = "Flux"
-                arrData = LoadMapFromCalculatedMapFile(tmpFileName, "FluxMap")
+                If fileFound Then arrData = LoadMapFromCalculatedMapFile(tmpFileName, "FluxMap")
                 UpdatedgvFlux(arrData)
             Else
                 chkFlux.Text = "Uniformity"
-                arrData = LoadMapFromCalculatedMapFile(tmpFileName, "UniformityMap")
+                If fileFound Then arrData = LoadMapFromCalculatedMapFile(tmpFileName, "UniformityMap")
                 UpdatedgvUniformity(arrData)
             End If
 
