@@ -186,90 +186,92 @@ Partial Public Class frmTexture
         Dim DenValue(,) As Double
         Dim i As Integer, j As Integer, n As Integer, m As Integer
 
-        ReDim DenValue(0, 0)
-        strline = streadfile.ReadLine()
-        'check the head
-        If Not Mid$(LCase$(strline), 1, 16) = "density map file" Then
-            Return -1
-        End If
-
-        ' Keys are matched as case-insensitive substrings in this order, and the first match wins.
-        ' A new key containing the text of an earlier one (for example "height") would be routed
-        ' to that branch.
-        Do Until streadfile.EndOfStream
-            strline = streadfile.ReadLine
-            If InStr(LCase$(strline), "density map size") Then
-                ' Only the text between the first and second ':' is kept.
-                linestr = Split(strline, ":")
-                ' Saved files write "a x b", so both boxes receive the numbers with the
-                ' surrounding spaces.
-                valuestr = Split(linestr(1), "x")
-                txtSizeX.Text = valuestr(0)
-                txtSizeY.Text = valuestr(1)
-            ElseIf InStr(LCase$(strline), "cell number") Then
-                linestr = Split(strline, ":")
-                valuestr = Split(linestr(1), "x")
-                txtCellX.Text = valuestr(0)
-                txtCellY.Text = valuestr(1)
-                ' Applying here resizes the grid, and the later value and step lines are sized
-                ' from txtCellX and txtCellY. So "Cell Number" must come before them in the file.
-                btnApply.PerformClick()
-            ElseIf InStr(LCase$(strline), "radius") Then
-                linestr = Split(strline, ":")
-                txtR.Text = linestr(1)
-            ElseIf InStr(LCase$(strline), "height") Then
-                linestr = Split(strline, ":")
-                txtH.Text = linestr(1)
-            ElseIf InStr(LCase$(strline), "distribution type") Then
-                linestr = Split(strline, ":")
-                ' The stored indices are SelectedIndex values from SaveDensityFile, so they must
-                ' match the order of the combo box items.
-                cboDistType.SelectedIndex = CInt(linestr(1))
-            ElseIf InStr(LCase$(strline), "dither flag") Then
-                linestr = Split(strline, ":")
-                cboDither.SelectedIndex = CInt(linestr(1))
-            ElseIf InStr(LCase$(strline), "smoothing") Then
-                linestr = Split(strline, ":")
-                cboSmooth.SelectedIndex = CInt(linestr(1))
-            ElseIf InStr(LCase$(strline), "density map value") Then
-                ' The value rows follow this key line directly: txtCellY lines of at least
-                ' txtCellX tab-separated numbers. The trailing tab written on save leaves an empty
-                ' last field that is not read.
-                For j = 1 To CInt(txtCellY.Text)
-                    strline = streadfile.ReadLine()
-                    linestr = Split(strline, vbTab)
-                    For i = 1 To CInt(txtCellX.Text)
-                        dgvDensityMap(i - 1, j - 1) = CDbl(linestr(i - 1))
-                    Next i
-                Next j
-
-            ElseIf InStr(LCase$(strline), "densitycellstepx") Then
-                ' Everything after the first ':' is kept here, and the tab-separated list must
-                ' hold at least txtCellX widths.
-                n = InStr(strline, ":")
-                strline = Mid(strline, n + 1)
-                linestr = Split(strline, vbTab)
-                ReDim dencellwidth(CInt(txtCellX.Text) - 1)
-                For n = 0 To UBound(dencellwidth)
-                    dencellwidth(n) = CDbl(linestr(n))
-                    ' The header shows up to four decimals, and the array keeps the full value.
-                    dgvDensityMap.SetColumnHeaderString(n, Format(dencellwidth(n), "0.####"))
-                Next
-                dgvDensityMap.SetCellDrawnWidth(dencellwidth)
-            ElseIf InStr(LCase$(strline), "densitycellstepy") Then
-                m = InStr(strline, ":")
-                strline = Mid(strline, m + 1)
-                linestr = Split(strline, vbTab)
-                ReDim dencellheight(CInt(txtCellY.Text) - 1)
-                For m = 0 To UBound(dencellheight)
-                    dencellheight(m) = CDbl(linestr(m))
-                    dgvDensityMap.SetRowHeaderString(m, Format(dencellheight(m), "0.####"))
-                Next
-                dgvDensityMap.SetCellDrawnHeight(dencellheight)
+        Try
+            ReDim DenValue(0, 0)
+            strline = streadfile.ReadLine()
+            'check the head
+            If Not Mid$(LCase$(strline), 1, 16) = "density map file" Then
+                Return -1
             End If
-        Loop
 
-        streadfile.Close()
+            ' Keys are matched as case-insensitive substrings in this order, and the first match wins.
+            ' A new key containing the text of an earlier one (for example "height") would be routed
+            ' to that branch.
+            Do Until streadfile.EndOfStream
+                strline = streadfile.ReadLine
+                If InStr(LCase$(strline), "density map size") Then
+                    ' Only the text between the first and second ':' is kept.
+                    linestr = Split(strline, ":")
+                    ' Saved files write "a x b", so both boxes receive the numbers with the
+                    ' surrounding spaces.
+                    valuestr = Split(linestr(1), "x")
+                    txtSizeX.Text = valuestr(0)
+                    txtSizeY.Text = valuestr(1)
+                ElseIf InStr(LCase$(strline), "cell number") Then
+                    linestr = Split(strline, ":")
+                    valuestr = Split(linestr(1), "x")
+                    txtCellX.Text = valuestr(0)
+                    txtCellY.Text = valuestr(1)
+                    ' Applying here resizes the grid, and the later value and step lines are sized
+                    ' from txtCellX and txtCellY. So "Cell Number" must come before them in the file.
+                    btnApply.PerformClick()
+                ElseIf InStr(LCase$(strline), "radius") Then
+                    linestr = Split(strline, ":")
+                    txtR.Text = linestr(1)
+                ElseIf InStr(LCase$(strline), "height") Then
+                    linestr = Split(strline, ":")
+                    txtH.Text = linestr(1)
+                ElseIf InStr(LCase$(strline), "distribution type") Then
+                    linestr = Split(strline, ":")
+                    ' The stored indices are SelectedIndex values from SaveDensityFile, so they must
+                    ' match the order of the combo box items.
+                    cboDistType.SelectedIndex = CInt(linestr(1))
+                ElseIf InStr(LCase$(strline), "dither flag") Then
+                    linestr = Split(strline, ":")
+                    cboDither.SelectedIndex = CInt(linestr(1))
+                ElseIf InStr(LCase$(strline), "smoothing") Then
+                    linestr = Split(strline, ":")
+                    cboSmooth.SelectedIndex = CInt(linestr(1))
+                ElseIf InStr(LCase$(strline), "density map value") Then
+                    ' The value rows follow this key line directly: txtCellY lines of at least
+                    ' txtCellX tab-separated numbers. The trailing tab written on save leaves an empty
+                    ' last field that is not read.
+                    For j = 1 To CInt(txtCellY.Text)
+                        strline = streadfile.ReadLine()
+                        linestr = Split(strline, vbTab)
+                        For i = 1 To CInt(txtCellX.Text)
+                            dgvDensityMap(i - 1, j - 1) = CDbl(linestr(i - 1))
+                        Next i
+                    Next j
+
+                ElseIf InStr(LCase$(strline), "densitycellstepx") Then
+                    ' Everything after the first ':' is kept here, and the tab-separated list must
+                    ' hold at least txtCellX widths.
+                    n = InStr(strline, ":")
+                    strline = Mid(strline, n + 1)
+                    linestr = Split(strline, vbTab)
+                    ReDim dencellwidth(CInt(txtCellX.Text) - 1)
+                    For n = 0 To UBound(dencellwidth)
+                        dencellwidth(n) = CDbl(linestr(n))
+                        ' The header shows up to four decimals, and the array keeps the full value.
+                        dgvDensityMap.SetColumnHeaderString(n, Format(dencellwidth(n), "0.####"))
+                    Next
+                    dgvDensityMap.SetCellDrawnWidth(dencellwidth)
+                ElseIf InStr(LCase$(strline), "densitycellstepy") Then
+                    m = InStr(strline, ":")
+                    strline = Mid(strline, m + 1)
+                    linestr = Split(strline, vbTab)
+                    ReDim dencellheight(CInt(txtCellY.Text) - 1)
+                    For m = 0 To UBound(dencellheight)
+                        dencellheight(m) = CDbl(linestr(m))
+                        dgvDensityMap.SetRowHeaderString(m, Format(dencellheight(m), "0.####"))
+                    Next
+                    dgvDensityMap.SetCellDrawnHeight(dencellheight)
+                End If
+            Loop
+        Finally
+            streadfile.Close()
+        End Try
 
         dgvDensityMap.Refresh()
         Return 0
