@@ -265,7 +265,7 @@ Partial Public Class frmTexture
             Next
 
         Catch excp As Exception
-
+            MsgBox(excp.Message, MsgBoxStyle.OkOnly, "Error")
         End Try
     End Sub
 
@@ -379,7 +379,7 @@ Partial Public Class frmTexture
             End If
 
         Catch excp As Exception
-
+            MsgBox(excp.Message, MsgBoxStyle.OkOnly, "Error")
         End Try
     End Sub
 
