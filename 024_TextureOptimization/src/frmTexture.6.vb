@@ -67,10 +67,13 @@ Partial Public Class frmTexture
                 DM.DistributionType = DistributionTypes.StaggerGrid
             Case "fixedposition"
                 DM.DistributionType = DistributionTypes.FixedPosition
-                ' These CDbl calls are outside any Try, so bad unit text throws out of this method
-                ' rather than returning Nothing.
-                DM.FP_UnitX = CDbl(txtUnitX.Text)
-                DM.FP_UnitY = CDbl(txtUnitY.Text)
+                ' Bad unit text returns Nothing, as the other numeric boxes do.
+                Try
+                    DM.FP_UnitX = CDbl(txtUnitX.Text)
+                    DM.FP_UnitY = CDbl(txtUnitY.Text)
+                Catch
+                    Return Nothing
+                End Try
                 ' FP_VarID is 0 for radius, 1 for height and 2 for radius=height. Any other text
                 ' leaves FP_VarID unset here.
                 vstr = LCase(cboVar.Text)
@@ -168,7 +171,7 @@ Partial Public Class frmTexture
     ''' <summary>
     ''' Turns a tilt angle in degrees into an up vector whose y part is 1 or -1 and whose x part is
     ''' a tangent. For example, 45 gives (-1, 1) and -45 gives (1, 1). The vector is not normalized.
-    ''' An angle of -180 or beyond plus or minus 180 matches no branch and leaves UpVect at its
+    ''' An angle beyond plus or minus 180 matches no branch and leaves UpVect at its
     ''' default value.
     ''' </summary>
     Private Sub UpdateCtrl2DCSByValue(ByVal CenterPos As struPoint, ByVal Deg As Double)
@@ -177,7 +180,7 @@ Partial Public Class frmTexture
             UpVect = New struPoint(0, 1)
         ElseIf Deg = -90 Then
             UpVect = New struPoint(1, 0)
-        ElseIf Deg = 180 Then
+        ElseIf Deg = 180 Or Deg = -180 Then
             UpVect = New struPoint(0, -1)
         ElseIf Deg = 90 Then
             UpVect = New struPoint(-1, 0)
