@@ -663,6 +663,7 @@ ontinue3:
     End Sub
 
     Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
+        If DGV_ABg.RowCount = 0 Then Exit Sub
         ' Export writes to a fixed file in gWorkingPath, replaces it each time, and passes that
         ' path to ExportSrcFile.
         Dim tempSaveFile As String = gWorkingPath & "\tempProp.txt"
@@ -741,6 +742,7 @@ ontinue3:
     ''' same path to ExportSrcFile.
     ''' </summary>
     Private Sub ToolStripButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton2.Click
+        If DGV_ABg.RowCount = 0 Then Exit Sub
         Call DataValueCheck()
         If mDataRangeChk = False Then
             MsgBox("Please Check for the data value! (must range between 0 ~ 1) ", MsgBoxStyle.OkOnly, "Warning")

@@ -11,6 +11,7 @@ Partial Public Class Dialog_SaveFile_Table
     End Sub
 
     Private Sub ToolStripButtonSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonSave.Click
+        If DGV_Table.RowCount = 0 Then Exit Sub
 
         DataValueCheck()
         ' The range check runs first. mDataRangeChk is set by DataValueCheck and read straight
@@ -96,6 +97,7 @@ Partial Public Class Dialog_SaveFile_Table
     ''' light source file to the same path.
     ''' </summary>
     Private Sub ToolStripButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton1.Click
+        If DGV_Table.RowCount = 0 Then Exit Sub
 
         ' The file name is fixed, so each run writes over the previous temporary file. The same
         ' path is given to both exports.
@@ -168,6 +170,7 @@ Partial Public Class Dialog_SaveFile_Table
     ''' export to the chosen file.
     ''' </summary>
     Private Sub ToolStripButton2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton2.Click
+        If DGV_Table.RowCount = 0 Then Exit Sub
 
         DataValueCheck()
         If mDataRangeChk = False Then
