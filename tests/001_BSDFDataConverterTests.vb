@@ -480,6 +480,49 @@ Public Class BSDFConverterExportTests
         Assert.Contains(BSDFRig.Messages, Function(m) m.Contains("Negative Solved Absorptance"))
         Assert.False(IO.File.Exists(out))
     End Sub
+
+    <Fact>
+    Public Sub RenormalisedAbgExportScalesBTDFLikeTheOtherTerms()
+        BSDFConverterImportTests.LoadLtw({0, 0})
+        EditWavelengthList("Weight", "5")
+        Dim btdfA, abso As Double
+        Dim out = Export(App.Forms.frmMain.TableToolStripMenuItem, Sub(f)
+                                                                        Dim d As Dialog_SaveFile_ABg = f
+                                                                        d.DGV_ABg.ClearSelection()
+                                                                        d.DGV_ABg("Export BTDF", 0).Selected = True
+                                                                        d.txt_ScaleSet.Text = "0.1"
+                                                                        d.btn_SetTo.PerformClick()
+                                                                        SolveForAbsorptance(d)
+                                                                        d.ToolStripButtonSave.PerformClick()
+                                                                        btdfA = CDbl(d.DGV_ABg("BTDF A", 0).Value)
+                                                                        abso = CDbl(d.DGV_ABg("Absorptance", 0).Value)
+                                                                        d.Btn_Back.PerformClick()
+                                                                    End Sub)
+        ' The weighted BRDF exceeds 1, so every term is divided by the same total, BTDF A too.
+        Dim row = IO.File.ReadAllLines(out).First(Function(l) l.StartsWith("300" & vbTab)).Split(vbTab(0))
+        Dim inv = Globalization.CultureInfo.InvariantCulture
+        Assert.Equal(abso / btdfA, Double.Parse(row(4), inv) / Double.Parse(row(17), inv), 4)
+    End Sub
+
+    <Fact>
+    Public Sub SavingAfterFileCloseStopsQuietly()
+        BSDFConverterImportTests.LoadLtw({0, 0})
+        BSDFRig.Run(Sub() App.Forms.frmMain.CloseToolStripMenuItem.PerformClick())
+        Dim errors As New List(Of Exception)
+        Dim save = Sub(btn As ToolStripButton, back As Button)
+                       Try
+                           btn.PerformClick()
+                       Catch ex As Exception
+                           errors.Add(ex)
+                       Finally
+                           back.PerformClick()
+                       End Try
+                   End Sub
+        Dim out1 = Export(App.Forms.frmMain.TableToolStripMenuItem, Sub(f) save(CType(f, Dialog_SaveFile_ABg).ToolStripButtonSave, CType(f, Dialog_SaveFile_ABg).Btn_Back))
+        Dim out2 = Export(App.Forms.frmMain.TableToolStripMenuItem1, Sub(f) save(CType(f, Dialog_SaveFile_Table).ToolStripButtonSave, CType(f, Dialog_SaveFile_Table).Btn_Back))
+        Assert.Empty(errors)
+        Assert.False(IO.File.Exists(out1) OrElse IO.File.Exists(out2))
+    End Sub
 End Class
 
 Public Class BSDFConverterSettingsTests
@@ -619,5 +662,19 @@ Public Class BSDFConverterPidcTests
         Assert.Equal(New PointF(30, 304), pts.First(Function(p) p.X = 30))
         ' The normal is the mean of the four reflection and one transmission samples there.
         Assert.Equal(1.2F, pts.First(Function(p) p.X = 0).Y, 4)
+    End Sub
+
+    <Fact>
+    Public Sub PidcSamplesAtAzimuthZeroFillTheZeroSlice()
+        Dim refl = From z In {0.0, 30, 60, 90} From a In {0.0, 90, 180, 270} Select New Double() {z, a, If(z = 0, 1, 10 * z + a / 90)}
+        Dim path = IO.Path.Combine(BSDFRig.Dir(), "pidc0.xlsx")
+        WriteXlsx(path, New List(Of KeyValuePair(Of String, List(Of Tuple(Of Integer, Integer, Object)))) From {
+            New KeyValuePair(Of String, List(Of Tuple(Of Integer, Integer, Object)))("M_R_P0_L30_L", Sheet(refl)),
+            New KeyValuePair(Of String, List(Of Tuple(Of Integer, Integer, Object)))("M_T_P0_L30_L", Sheet({New Double() {0, 0, 2}}))})
+        BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, path, 8)
+        Assert.Empty(BSDFRig.Messages)
+        ' Azimuth 0 mirrors to 360 deg, the column of 0 deg: the right half of slice 0.
+        Dim pts = gData_Origin.SphereData(30, 0).Slice(0.0).CtrlPntCollection.Cast(Of PointF).ToList()
+        Assert.Equal(New PointF(30, 300), pts.First(Function(p) p.X = 30))
     End Sub
 End Class
