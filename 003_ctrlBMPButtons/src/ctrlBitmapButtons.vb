@@ -97,38 +97,38 @@ Public Class ctrlBitmapButtons
     Public Sub SetLayerDisabledBitmap(ByVal LayerName As String, ByVal BM As Bitmap)
         Dim ID As Integer = GetLayerID(LayerName)
         If ID = -1 Then Exit Sub
-        mLayer(ID).DisabledBitmap = BM.Clone
+        mLayer(ID).DisabledBitmap = BM
     End Sub
 
     Public Sub SetLayerOnBitmapLow(ByVal LayerName As String, ByVal BM As Bitmap)
         Dim ID As Integer = GetLayerID(LayerName)
         If ID = -1 Then Exit Sub
-        mLayer(ID).OnBitmapLow = BM.Clone
+        mLayer(ID).OnBitmapLow = BM
     End Sub
 
     Public Sub SetLayerOnBitmapHigh(ByVal LayerName As String, ByVal BM As Bitmap)
         Dim ID As Integer = GetLayerID(LayerName)
         If ID = -1 Then Exit Sub
-        mLayer(ID).OnBitmapHigh = BM.Clone
+        mLayer(ID).OnBitmapHigh = BM
 
     End Sub
 
     Public Sub SetLayerOffBitmapLow(ByVal LayerName As String, ByVal BM As Bitmap)
         Dim ID As Integer = GetLayerID(LayerName)
         If ID = -1 Then Exit Sub
-        mLayer(ID).OffBitmapLow = BM.Clone
+        mLayer(ID).OffBitmapLow = BM
     End Sub
 
     Public Sub SetLayerOffBitmapHigh(ByVal LayerName As String, ByVal BM As Bitmap)
         Dim ID As Integer = GetLayerID(LayerName)
         If ID = -1 Then Exit Sub
-        mLayer(ID).OffBitmapHigh = BM.Clone
+        mLayer(ID).OffBitmapHigh = BM
     End Sub
 
     Public Sub SetLayerControlMask(ByVal LayerName As String, ByVal BM As Bitmap)
         Dim ID As Integer = GetLayerID(LayerName)
         If ID = -1 Then Exit Sub
-        mLayer(ID).ControlMask = BM.Clone
+        mLayer(ID).ControlMask = BM
     End Sub
 
     Public Sub SetLayerEnabled(ByVal LayerName As String)
