@@ -13,7 +13,7 @@ Partial Public Class clsTextureMap
     ''' value1 and value2 are the current step and total. The type is "progress" during work and
     ''' "progress-done" once at the end.
     ''' </summary>
-    Public Event PostMessage(ByVal msg As String, ByVal type As String, ByVal value1 As Integer, ByVal value2 As Integer)
+    <NonSerialized()> Public Event PostMessage(ByVal msg As String, ByVal type As String, ByVal value1 As Integer, ByVal value2 As Integer)
 
     Public Enum DitherTypes As Integer
         ByDistance = 0
@@ -90,7 +90,12 @@ Partial Public Class clsTextureMap
         Dim memStream As New MemoryStream()
         binaryFormatter.Serialize(memStream, Me)
         memStream.Position = 0
-        Return CType(binaryFormatter.Deserialize(memStream), clsTextureMap)
+        ' Event handlers are not serialized, so the copy's patterns are tied to the copy here.
+        Dim copy As clsTextureMap = CType(binaryFormatter.Deserialize(memStream), clsTextureMap)
+        For Each p As clsDotPattern In copy.mPatterns
+            AddHandler p.PatternProgressUpdate, AddressOf copy.RaisePatternUpdateEvent
+        Next
+        Return copy
 
     End Function
 #Region "Add/Remove Density Maps"
