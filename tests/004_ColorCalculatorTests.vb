@@ -135,4 +135,12 @@ Public Class ColorCalculatorTests
     PixelAt(c, New Point(0, 0))
     c.ShowAnimatedColor = False
   End Sub
+
+  <Fact>
+  Public Sub ColourRibbonHoldsTheRequestedNumberOfColours()
+    Dim r(), g(), b() As Integer
+    clsColorInfo.GenerateColorRibbon(0.2, 0.2, 0.2, 0.6, 5, r, g, b)
+    Assert.Equal(5, r.Length)
+    Assert.Equal(5, b.Length)
+  End Sub
 End Class

@@ -172,4 +172,21 @@ Public Class TextureGeneratorTests
     m.CurrentDotID = 5
     Assert.Equal(12.0, m.GetCurrentDot().X)
   End Sub
+
+  <Fact>
+  Public Sub ADotWiderThanTheBoxIsNotFullyInside()
+    ' Footprint radius 0.3 around (5, 5); the box is only 0.2 wide.
+    Dim d As New clsDot(clsShapeInfo.ShapeTypes.Sphere, 5, 5, 0.5, 0.1)
+    Assert.False(d.IsFullyInsideBox(4.9, 4.9, 5.1, 5.1))
+    Assert.True(d.IsFullyInsideBox(4, 4, 6, 6))
+    Assert.True(d.IsPartiallyInsideBox(5.2, 5.2, 6, 6))
+  End Sub
+
+  <Fact>
+  Public Sub APatternClonesWhileAListenerFollowsTheProgress()
+    Dim tm = Generate(Uniform(clsDensityMap.DistributionTypes.Grid))
+    Dim messages As Integer = 0
+    AddHandler tm.PostMessage, Sub(m, t, a, b) messages += 1
+    Assert.Equal(Dots(tm, 1, 1).Length, tm.GetPattern(0).Clone().GetDotMap(1, 1).GetTotalDotNum())
+  End Sub
 End Class

@@ -166,4 +166,15 @@ Public Class Chart2DTests
     Assert.True(copy.Spline_Check)
     Assert.Equal(4, copy.DataPntNum)
   End Sub
+
+  <Fact>
+  Public Sub LinearTicksEndOnTheRangeAndTakeLargeStarts()
+    Dim gen = GetType(Chart2D).Assembly.GetType("ControL_GraphChart2D.Module1").GetMethod("GenerateLinearTick")
+    Dim t As Object = gen.Invoke(Nothing, New Object() {10, 0.0, 1.0})
+    Assert.Equal(11, t.TickValue.Length)
+    Assert.Equal(1.0, t.ValueEnd, 9)
+    ' A timestamp-like start beyond the Integer range with a range of a few units.
+    t = gen.Invoke(Nothing, New Object() {5, 3000000000.0, 3000000005.0})
+    Assert.Equal(New Double() {3000000000.0, 3000000001.0, 3000000002.0, 3000000003.0, 3000000004.0, 3000000005.0}, t.TickValue)
+  End Sub
 End Class

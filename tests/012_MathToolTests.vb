@@ -65,6 +65,24 @@ Public Class MathToolMatrixTests
         p(0) = 1
         Assert.Equal(1.0, (r * p)(1))
     End Sub
+
+    <Fact>
+    Public Sub NonSquareProducts()
+        ' m is 3 rows by 2 columns, [1 2; 3 4; 5 6]; Expression is (column, row).
+        Dim m As New clsMatrix2D(1, 2)
+        For i = 0 To 1 : For j = 0 To 2 : m(i, j) = 2 * j + i + 1 : Next : Next
+        Dim c As New clsMatrix2D(0, 1)
+        c(0, 0) = 1 : c(0, 1) = 1
+        Dim p = m * c
+        Assert.Equal(0, p.Dimension1)
+        Assert.Equal(2, p.Dimension2)
+        Assert.Equal(11.0, p(0, 2))
+        Dim v As New clsMatrix1D(2)
+        v(0) = 1 : v(1) = 1 : v(2) = 1
+        Dim q = v * m
+        Assert.Equal(1, q.Dimension)
+        Assert.Equal(12.0, q(1))
+    End Sub
 End Class
 
 Public Class MathToolOptimiserTests
@@ -82,6 +100,16 @@ Public Class MathToolOptimiserTests
         Assert.Equal(clsSimplexAlgo.OptimResults.FindBestSolution, Result)
         Assert.Equal(1.5, s.BestSoFarVarList(0), 2)
         Assert.Equal(-2.0, s.BestSoFarVarList(1), 2)
+    End Sub
+
+    <Fact>
+    Public Sub SimplexAbortedFromAHandlerReportsUserAborted()
+        Dim s As New clsSimplexAlgo({3.0, 3.0}, Function(v) (v(0) - 1) ^ 2 + (v(1) + 2) ^ 2)
+        s.SetVarCharLength(1.0)
+        AddHandler s.OptimizationDone, Sub(r) Result = r
+        AddHandler s.TryNewVarList, Sub(a) If a = clsSimplexAlgo.ActionTypes.Reflection Then s.Abort()
+        s.Start()
+        Assert.Equal(clsSimplexAlgo.OptimResults.UserAborted, Result)
     End Sub
 
     <Fact>
@@ -151,6 +179,10 @@ Public Class MathToolDistributionTests
         Dim t(,) As Double = {{1 / Math.PI, 1 / Math.PI}, {1 / Math.PI, 1 / Math.PI}}
         d.SetData(clsBSDFDistribute.CreationModes.ThetaPhi, {0.0, 90.0}, {0.0, 360.0}, t, 31, 91, 20, 36)
         Assert.Equal(1.0, d.IntegratedVal, 2)
+        Assert.Equal(1 / Math.PI, d.BSDFTable(0, 0), 4)
+        ' three phi samples are read as a symmetric table
+        t = New Double(,) {{1 / Math.PI, 1 / Math.PI, 1 / Math.PI}, {1 / Math.PI, 1 / Math.PI, 1 / Math.PI}}
+        d.SetData(clsBSDFDistribute.CreationModes.ThetaPhi, {0.0, 90.0}, {0.0, 180.0, 360.0}, t, 31, 91, 20, 36)
         Assert.Equal(1 / Math.PI, d.BSDFTable(0, 0), 4)
     End Sub
 End Class

@@ -40,4 +40,11 @@ Public Class SpectrumDisplayTests
     c.ClearData()
     Assert.Null(c.GetAllData())
   End Sub
+
+  <Fact>
+  Public Sub AnEmptyArrayAddsNothing()
+    Dim c As New ctrlSpectrumDisplay.ctrlSpectrumDisplay
+    c.AddData(New PointF() {})
+    Assert.Null(c.GetAllData())
+  End Sub
 End Class

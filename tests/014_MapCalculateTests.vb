@@ -87,4 +87,11 @@ Public Class MapCalculateTests
       Next
     Next
   End Sub
+
+  <Fact>
+  Public Sub AProfileWithoutSamplesClones()
+    Dim p(1) As Profile
+    p(0).X = 2
+    Assert.Equal(2.0, p(0).Clone().X)
+  End Sub
 End Class

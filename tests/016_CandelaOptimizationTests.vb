@@ -73,4 +73,15 @@ Public Class CandelaOptimizationTests
       Assert.True(c.GetErrorValue(mode) > 0.000000001, mode.ToString())
     Next
   End Sub
+
+  <Fact>
+  Public Sub ASingleSliceErrorLeavesTheStoredTablesAsImported()
+    Dim f = PolarFile("Polar Candela Distribution")
+    Dim c As New clsCandelaOptimization.clsCandelaOptimization
+    c.ImportTPCandelaFile(f, 19, 6)
+    IO.File.Delete(f)
+    c.Set_ThetaPhiTable_Target(Thetas, {0.0, 90}, Target({0.0, 90}), 19, 6)
+    Assert.Equal(0.0, c.GetErrorValue(ErrorTypes.Normalized_MaxValue_SingleSlice_Difference), 6)
+    Assert.Equal(Lobe(40), c.Get_DataPntValue_Origin(40, 180), 6)
+  End Sub
 End Class

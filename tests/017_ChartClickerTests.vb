@@ -154,4 +154,12 @@ Public Class ChartClickerTests
       f.Close()
     End Try
   End Sub
+
+  <Fact>
+  Public Sub WithoutARestrictionTheTopLeftPixelIsAllowed()
+    Dim ci As New clsLinearCoordinateInfo
+    Using pb As New PictureBox With {.Size = New Size(500, 300)}
+      Assert.False(ci.InForbidenarea(pb, New Point(0, 0), 0))
+    End Using
+  End Sub
 End Class

@@ -99,6 +99,18 @@ Public Class TPBasicClassTests
     End Sub
 
     <Fact>
+    Public Sub LaunchDialogKeepsItsRowWhenTheSelectHeaderIsClicked()
+        Dim dlg As New dlgLaunchSollaTor
+        dlg.Show()
+        Dim grid As DataGridView = dlg.Controls.Find("DataGridView1", True)(0)
+        Dim click As New DataGridViewCellMouseEventArgs(0, -1, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        ' Mono's grid raises no CellMouseClick for header cells, so the dialog's handler is called.
+        GetType(dlgLaunchSollaTor).GetMethod("DataGridView1_CellMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlg, New Object() {grid, click})
+        dlg.AcceptButton.PerformClick()
+        Assert.Equal(TPBasicClassHostFixture.Exe, dlg.TPPath)
+    End Sub
+
+    <Fact>
     Public Sub Kill_ThenLaunchFromInstallInfo_AndLaunchDialogListsIt()
         Dim ids() As Integer = clsTPBasicClass.clsTPBasicClass.GetTPProcessID()
         If ids.Length <> 1 OrElse ids(0) <> F.Host.Id Then Return ' another host runs here: leave it alone
