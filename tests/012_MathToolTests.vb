@@ -132,6 +132,15 @@ Public Class MathToolOptimiserTests
         Call New clsPolynomial(2, i2).FindRoots(r2, False)
         Assert.Equal(1.0, Math.Abs(r2(0).Image), 6)
     End Sub
+
+    <Fact>
+    Public Sub UnpolishedPolynomialRootsAreAccurate()
+        Dim c() As struComplex = {New struComplex(-6, 0), New struComplex(11, 0), New struComplex(-6, 0), New struComplex(1, 0)}
+        Dim roots(2) As struComplex
+        Call New clsPolynomial(3, c).FindRoots(roots, False)
+        Dim re = roots.Select(Function(r) r.Real).OrderBy(Function(r) r).ToArray()
+        For k = 0 To 2 : Assert.Equal(k + 1.0, re(k), 12) : Next
+    End Sub
 End Class
 
 Public Class MathToolDistributionTests
