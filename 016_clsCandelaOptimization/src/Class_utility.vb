@@ -112,7 +112,7 @@ Module Module1
     ''' </summary>
     ''' <param name="FilePath">Path of the data file</param>
     Function GetFileFormat(ByVal FilePath As String) As DataFormats
-        Dim fReader As New IO.StreamReader(FilePath)
+        Using fReader As New IO.StreamReader(FilePath)
         Dim Line As String
         Dim LineSplit() As String
 
@@ -147,7 +147,7 @@ Module Module1
                 End Try
             End If
         Loop
-        fReader.Close()
+        End Using
 
         ' Falls back to Polar_CandelaDistribution when no marker line matches, so callers cannot
         ' tell an unknown file from this format.
@@ -227,7 +227,7 @@ Module Module1
 
     Sub GetWholeDataAndVerticalAngles(ByVal FilePath As String, ByVal NumberOfHorizontal As Integer, ByRef HorizontalAngleList() As Double,
                                       ByRef VerticalAng() As Double, ByRef CandelaData(,) As Double)
-        Dim fReader As New IO.StreamReader(FilePath)
+        Using fReader As New IO.StreamReader(FilePath)
         Dim Line As String
         Dim LineSplit() As String
         Dim Readable As Boolean
@@ -241,7 +241,7 @@ Module Module1
         Line = fReader.ReadLine
         ' Lines up to and including the one containing this phrase, in any case, are header. The
         ' file must contain the phrase.
-        Do Until InStr(LCase(Line), "data generated at")
+        Do Until InStr(LCase(Line), "data generated at") OrElse Line Is Nothing
             Line = fReader.ReadLine
         Loop
 
@@ -319,6 +319,7 @@ Module Module1
             Next
         Next
 
+        End Using
     End Sub
 
     ''' <summary>
