@@ -84,4 +84,18 @@ Public Class CandelaOptimizationTests
     Assert.Equal(0.0, c.GetErrorValue(ErrorTypes.Normalized_MaxValue_SingleSlice_Difference), 6)
     Assert.Equal(Lobe(40), c.Get_DataPntValue_Origin(40, 180), 6)
   End Sub
+
+  <Fact>
+  Public Sub AFileEndingBeforeItsDataDoesNotHangTheImport()
+    Dim polar = {"SollaTor", "Polar Candela Distribution", "Data generated at 12:00"}
+    Dim rectangular = {"SollaTor", "Rectangular Candela Distribution", "0 45 90", "0 1 1 1"}
+    For Each lines In {polar, rectangular}
+      Dim f = IO.Path.GetTempFileName()
+      IO.File.WriteAllLines(f, lines)
+      Dim c As New clsCandelaOptimization.clsCandelaOptimization
+      Dim t = Threading.Tasks.Task.Run(Sub() c.ImportTPCandelaFile(f, 19, 6))
+      Assert.Equal(0, Threading.Tasks.Task.WaitAny({t}, 20000))
+      IO.File.Delete(f)
+    Next
+  End Sub
 End Class
