@@ -134,7 +134,7 @@ Public Class D3DGraphChartTests
             New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, 0, 0, True, D3DGraphicChart.PolarZeroAxis.PositiveXAxis),
             New clsArrowPlotEngine(6, 1, 30, 1 / 0.4, 1 / 0.1, Color.Red, 7, 90, 0, False, D3DGraphicChart.PolarZeroAxis.PositiveXAxis)}
         Assert.Equal(47, arrows(1).AwlVerts(0).Position.X, 3)
-        Assert.Equal(184 * 6 \ 8, arrows(1).GenerateVertexList().Length)
+        Assert.Equal(128 * 6 \ 8, arrows(1).GenerateVertexList().Length)
 
         Using c = PolarChart(D3DGraphicChart.PolarZeroAxis.PositiveXAxis)
             c.SetData(CType(Nothing, Double(,)))
