@@ -230,4 +230,63 @@ Public Class D3DGraphChartTests
             Assert.Equal(0.75, bars(4).Lowvalue, 6)
         End Using
     End Sub
+
+    ''' <summary>Nearest hit of a ray straight at the engine's scene.</summary>
+    Private Shared Function EngineHit(ByVal eng As c3DGraphicEngine, ByVal origin As Vector3, ByVal dir As Vector3, Optional ByRef norm As Vector3 = Nothing) As Vector3
+        Dim name As String = Nothing, pos As Vector3
+        Assert.True(eng.FindNearestIntersection(origin, dir, name, pos, norm))
+        Return pos
+    End Function
+
+    <Fact>
+    Public Sub ATetrahedronIsClosedOnAllFourSides()
+        Using p As New Panel With {.Size = New Size(300, 300)}
+            Dim eng As New c3DGraphicEngine(p)
+            eng.AddNewTetrahedron("T", Matrix.Identity, New Vector3(0, 0, 0), New Vector3(1, 0, 0), New Vector3(0, 1, 0), New Vector3(0, 0, 1), Color.Green)
+            ' From -Y the ray meets the side in the plane y = 0 first, not the slanted one behind it.
+            Assert.Equal(0, EngineHit(eng, New Vector3(0.2, -10, 0.2), New Vector3(0, 1, 0)).Y, 3)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AGeometryInTheSlotOfARemovedSphereStaysWhereItWasGiven()
+        Using p As New Panel With {.Size = New Size(300, 300)}
+            Dim eng As New c3DGraphicEngine(p)
+            eng.AddNewSphere("S", New Vector3(50, 0, 0), 1, Color.Red)
+            eng.RemoveGeometry("S")
+            Dim tri(2) As Direct3D.CustomVertex.PositionNormalColored
+            tri(1).Position = New Vector3(1, 0, 0)
+            tri(2).Position = New Vector3(0, 1, 0)
+            eng.AddNewGeometry("T", Direct3D.PrimitiveType.TriangleList, 1, tri, Direct3D.VertexFormats.PositionNormal Or Direct3D.VertexFormats.Diffuse)
+            Assert.Equal(0.2, EngineHit(eng, New Vector3(0.2, 0.2, 10), New Vector3(0, 0, -1)).X, 3)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PointingAtASphereInTheSlotOfALargeTriangleListFindsNoControl()
+        Using p As New Panel With {.Size = New Size(300, 300)}
+            Dim eng As New c3DGraphicEngine(p)
+            ' Past 31998 vertices the list is held in two meshes.
+            Dim big(32000) As Direct3D.CustomVertex.PositionNormalColored
+            eng.AddNewGeometry("Big", Direct3D.PrimitiveType.TriangleList, big.Length \ 3, big, Direct3D.VertexFormats.PositionNormal Or Direct3D.VertexFormats.Diffuse)
+            eng.RemoveGeometry("Big")
+            eng.AddNewSphere("S", New Vector3(0, 0, 0), 1, Color.Red)
+            Assert.Equal(-1, eng.IsOnObject(New Point(150, 150)))
+            ' The -1 for no control unprojects to nothing.
+            eng.AddNewInteractiveSphere("B", New Vector3(0, 0, 0), 1, Color.Red, Color.Yellow, c3DGraphicEngine.cInteractiveSphere.MoveModes.Free)
+            Assert.True(eng.Unproject(New Vector3(150, 150, 0), -1) = New Vector3())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheFaceNormalOfATurnedBoxTurnsWithIt()
+        Using p As New Panel With {.Size = New Size(300, 300)}
+            Dim eng As New c3DGraphicEngine(p)
+            eng.AddNewBox("B", Matrix.RotationZ(CSng(Math.PI / 6)), 2, 2, 2, Color.Red)
+            Dim norm As Vector3
+            Dim hit As Vector3 = EngineHit(eng, New Vector3(10, 0.3, 0), New Vector3(-1, 0, 0), norm)
+            ' The side hit lies one unit out from the centre along its own normal.
+            Assert.Equal(1, Math.Abs(Vector3.Dot(hit, norm)), 3)
+        End Using
+    End Sub
 End Class
