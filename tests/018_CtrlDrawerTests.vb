@@ -269,6 +269,52 @@ Public Class CtrlDrawerTests
     End Sub
 
     <Fact>
+    Public Sub VariableOnTheNegativeSideCurve_IsFoundAndRemoved()
+        Dim left As cSegment = Nothing
+        For Each s As cSegment In D.Segment
+            If s.StartSegPnt.Position.X < 0 AndAlso s.EndSegPnt.Position.X < 0 Then left = s
+        Next
+        D.SegmentChangeType(left, "Sphere")
+        For Each s As cSegment In D.Segment
+            If s.StartSegPnt.Position.X < 0 AndAlso s.EndSegPnt.Position.X < 0 Then left = s
+        Next
+        D.AddVariable(left, cVariableItem.VariableItem.SphereRadius, 8, 20)
+        Assert.Equal(1, D.GetVariables(left).Length)
+        D.RemoveVariable(left, cVariableItem.VariableItem.SphereRadius)
+        Assert.Equal(0, D.GetVariables().Count)
+    End Sub
+
+    <Fact>
+    Public Sub SavedVariable_KeepsAColonInItsDescription()
+        D.AddVariable(PointAt(7.5F, 7.5F), cVariableItem.VariableItem.PosY, 5, 9, "Top: height")
+        Dim f As String = Path.GetTempFileName()
+        Try
+            D.SaveFile(f)
+            D.LoadFile(f)
+            Assert.Equal("Top: height", CType(D.GetVariables()(1), cVariableItem).Description)
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RayText_WithALabelButNoValue_IsRejected()
+        Assert.Null(c2DRay.StringToObject("[cRay]" & vbCrLf & "Origin" & vbCrLf))
+    End Sub
+
+    <Fact>
+    Public Sub Trace_HitsALineDrawnInHundredsOfUnits()
+        Dim line As New cLine(New Drawing2D.Matrix())
+        line.StartSegPnt = New cSegmentPoint(0) With {.Position = New PointF(100, 100)}
+        line.EndSegPnt = New cSegmentPoint(1) With {.Position = New PointF(500, 200)}
+        For Each x As Single In {120, 130, 140, 220, 400}
+            Dim tr As New c2DRaytrace(line, New c2DRay With {.Origin = New struPoint(x, 600), .Direction = New struPoint(0, -1)})
+            Assert.NotEqual(c2DRaytrace.TraceResults.NoIntersection, tr.Trace())
+            Assert.Equal(100 + (x - 100) / 4, tr.OutgoingRay.Origin.Y, 2)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub RadialSymmetryExport_BuildsTheNamedSolidInTheHost()
         TopSegment().Name = "TopFace"
         Assert.Equal("Lens18", D.GenerateObjectInTP(0, "Lens18", 0))
