@@ -66,9 +66,9 @@ Imports MathTool.clsFitting
         Set(ByVal value As Collection)
             Dim i As Integer
             Dim pnt As ctlChartClicker.ctlChartClicker.clsDataPnt
-            ' Cleared first, so assigning an empty collection leaves the slice with no control
-            ' points.
-            mCtrlPnts.Clear()
+            ' A new collection, so assigning the slice's own collection back keeps its points, and
+            ' an empty one leaves the slice with no control points.
+            mCtrlPnts = New Collection
             If value.Count = 0 Then Exit Property
             For i = 1 To value.Count
                 pnt = value.Item(i)
