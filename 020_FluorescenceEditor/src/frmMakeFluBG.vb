@@ -179,7 +179,7 @@ Public Class frmMakeFluBG
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
         If TPDB.FluoPropertyExist(cbCatalog.Text, cbName.Text) = True Then
-            GenerateDataBitmap(cbCatalog.SelectedItem, cbName.SelectedItem)
+            GenerateDataBitmap(cbCatalog.Text, cbName.Text)
             ' Runs after all three origin pictures are set, since it uses them.
             frmMain.AutoGenerateFluoBG()
             Me.Visible = False
