@@ -338,8 +338,9 @@ Partial Public Class frmMain
             ResiduePlotCal.SolveMode = clsResiduePlotUpdater.SolveModes.Thickness
         End If
         ResiduePlotCal.tr = txtResidueFlux.Text / 100
-        ResiduePlotCal.Concentration = txtConcentration.Text
-        ResiduePlotCal.Thickness = txtThickness.Text
+        ' A cleared or non-numeric box keeps the value last applied.
+        If IsNumeric(txtConcentration.Text) Then ResiduePlotCal.Concentration = txtConcentration.Text
+        If IsNumeric(txtThickness.Text) Then ResiduePlotCal.Thickness = txtThickness.Text
 
 
         If chkUserDefinedEx.Checked Then
@@ -612,11 +613,14 @@ Partial Public Class frmMain
         Else
             ResiduePlotCal.ExEquation = ""
         End If
-        ResiduePlotCal.tr = txtResidueFlux.Text / 100
-        tbAbRatio.Value = Math.Max(0, Math.Min(100, CDbl(txtResidueFlux.Text)))
+        ' A cleared or non-numeric box keeps the value last applied.
+        If IsNumeric(txtResidueFlux.Text) Then
+            ResiduePlotCal.tr = txtResidueFlux.Text / 100
+            tbAbRatio.Value = Math.Max(0, Math.Min(100, CDbl(txtResidueFlux.Text)))
+        End If
         lblARatio.Text = tbAbRatio.Value & "%"
-        ResiduePlotCal.Concentration = txtConcentration.Text
-        ResiduePlotCal.Thickness = txtThickness.Text
+        If IsNumeric(txtConcentration.Text) Then ResiduePlotCal.Concentration = txtConcentration.Text
+        If IsNumeric(txtThickness.Text) Then ResiduePlotCal.Thickness = txtThickness.Text
 
         UpdateResiduePlot_new()
 
