@@ -180,6 +180,11 @@ Public Class FluorescenceEditorTests
         Assert.Equal(100, F.tbAbRatio.Value)
         FluoWait(Function() F.txtResidueFlux.Text <> "150")
         Assert.Equal(100 * 10 ^ -0.1, CDbl(F.txtResidueFlux.Text), 2)
+        ' The flux being solved for may be left empty.
+        F.txtResidueFlux.Text = ""
+        F.btnSolve.PerformClick()
+        FluoWait(Function() F.txtResidueFlux.Text <> "")
+        Assert.Equal(100 * 10 ^ -0.1, CDbl(F.txtResidueFlux.Text), 2)
         ' With a user extinction of 0 in y nothing is absorbed.
         Assert.True(F.IsValidEq(F.txtExEq.Text))
         F.chkUserDefinedEx.Checked = True
@@ -232,6 +237,10 @@ Public Class FluorescenceEditorTests
         FluoCurve(F.wbS, 0.4, 0, 0.5, 0.3, 0.7, 0)
         F.LoadFile(fn)
         Assert.Equal(ex, F.wbEx.GetCtrlPnt())
+        ' A is bounded below by the reopened Ex, not by the Ex it replaced.
+        Dim exX() As Double = Nothing, exY() As Double = Nothing
+        F.wbEx.ExportSplinePntXYArray(exX, exY, -1)
+        Assert.Equal(exY, F.wbA.GetBoundaryYMin())
         Assert.Equal(em, F.wbEm.GetCtrlPnt())
         Assert.Equal(s, F.wbS.GetCtrlPnt())
         FluoXy(FluoColor(F.wbS), F.ToolStripStatusLabel4.Text)
