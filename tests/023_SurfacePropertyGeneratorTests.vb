@@ -80,6 +80,21 @@ Public Class SurfacePropertyGeneratorTests
     End Sub
 
     <Fact>
+    Public Sub AzimuthLeftWithoutPointsGivesNoCandela()
+        NewDesign()
+        AddProfile()
+        With SSPG.Forms.frmAngSelector
+            .txtNewAngle.Text = "60"
+            .btnAdd.PerformClick()
+            ' Azimuth 60 is being edited; its points are all cleared, azimuth 0 keeps its profile.
+            SSPG.Forms.frmAngularEditor.AngEditor.ClearCtrlPnt()
+            Assert.Equal(0, GlobalVariables.gData.Slice(60.0).CtrlPntCollection.Count)
+            Assert.Null(GlobalVariables.gData.Candela)
+            .btnDelete.PerformClick()
+        End With
+    End Sub
+
+    <Fact>
     Public Sub SpectrumGivesColourAndCri()
         NewDesign()
         With SSPG.Forms.frmWavelengthList
