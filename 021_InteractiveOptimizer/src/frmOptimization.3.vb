@@ -31,7 +31,7 @@ Partial Public Class frmOptimization
 
         RowID = CheckCIEuvmapList()
         If RowID > -1 Then
-            Dim CIEuvname As String = dgvOperand.Item(3, RowID).Value.ToString
+            Dim CIEuvname As String = Convert.ToString(dgvOperand.Item(3, RowID).Value)
             MsgBox("Truecolor map needs to specify a target surface, " & RowID.ToString & " row (" & CIEuvname & ") is not found.", MsgBoxStyle.OkOnly, "Error")
             btnStart.Text = "Start"
             Exit Sub
@@ -40,7 +40,7 @@ Partial Public Class frmOptimization
 
         RowID = CheckCIExymapList()
         If RowID > -1 Then
-            Dim Ciexyname As String = dgvOperand.Item(3, RowID).Value.ToString
+            Dim Ciexyname As String = Convert.ToString(dgvOperand.Item(3, RowID).Value)
             MsgBox("CIExy map needs to specify a target surface, " & RowID.ToString & " row (" & Ciexyname & ") is not found.", MsgBoxStyle.OkOnly, "Error")
             btnStart.Text = "Start"
             Exit Sub
