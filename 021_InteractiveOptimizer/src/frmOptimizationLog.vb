@@ -345,9 +345,11 @@ Public Class frmOptimizationLog
             Dim fs As FileStream
             Dim bmp As Bitmap
             fs = New FileStream(flist(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
-            bmp = Image.FromStream(fs)
+            Using img As Image = Image.FromStream(fs)
+                bmp = New Bitmap(img)
+            End Using
             fs.Close()
-            zpbPreview.Image = bmp.Clone
+            SetPreviewImage(bmp)
             txtID.Text = (e.RowIndex + 1)
             txtPath.Text = Path.GetDirectoryName(flist(0))
             txtFileName.Text = Path.GetFileName(flist(0))
