@@ -51,7 +51,7 @@ Public Class frmLocationEditor
         Dim v() As String = SelectedRegion.Split(","c)
         If v.Length <> 4 Then Exit Sub
         For i As Integer = 0 To 3
-            txtEdge(i).Text = v(i)
+            txtEdge(i).Text = CStr(Val(v(i)))
         Next
     End Sub
 
@@ -67,7 +67,7 @@ Public Class frmLocationEditor
                 MsgBox("Enter four numbers between 0 and 1.", MsgBoxStyle.OkOnly, "Error")
                 Exit Sub
             End If
-            v(i) = CDbl(txtEdge(i).Text).ToString
+            v(i) = CDbl(txtEdge(i).Text).ToString(Globalization.CultureInfo.InvariantCulture)
         Next
         SelectedRegion = String.Join(",", v)
         Close()

@@ -139,14 +139,14 @@ Partial Public Class frmOptimization
                     tmp = tmp.Replace(")", "")
                     Dim str() As String = tmp.Split(",")
                     If str.Length <> 2 Then Exit Sub
-                    frmCIESelector.UpdateCIEValue(New PointF(Single.Parse(str(0)), Single.Parse(str(1))))
+                    frmCIESelector.UpdateCIEValue(New PointF(Single.Parse(str(0), Globalization.CultureInfo.InvariantCulture), Single.Parse(str(1), Globalization.CultureInfo.InvariantCulture)))
                 End If
                 frmCIESelector.ShowDialog()
                 ' SelectedCIEPos is a PointF, so comparing it with Nothing compares it with (0,0).
                 ' A pick at exactly the origin leaves the cell unchanged.
                 If frmCIESelector.SelectedCIEPos <> Nothing Then
                     With frmCIESelector.SelectedCIEPos
-                        dgvOperand.CurrentCell.Value = "(" + .X.ToString + "," + .Y.ToString + ")"
+                        dgvOperand.CurrentCell.Value = "(" + .X.ToString(Globalization.CultureInfo.InvariantCulture) + "," + .Y.ToString(Globalization.CultureInfo.InvariantCulture) + ")"
                     End With
                 End If
             ElseIf dgvOperand.Item(0, e.RowIndex).Value = "CIEu'v'" Then
@@ -157,12 +157,12 @@ Partial Public Class frmOptimization
                     tmp = tmp.Replace(")", "")
                     Dim str() As String = tmp.Split(",")
                     If str.Length <> 2 Then Exit Sub
-                    frmCIESelector.UpdateCIEValue(New PointF(Single.Parse(str(0)), Single.Parse(str(1))))
+                    frmCIESelector.UpdateCIEValue(New PointF(Single.Parse(str(0), Globalization.CultureInfo.InvariantCulture), Single.Parse(str(1), Globalization.CultureInfo.InvariantCulture)))
                 End If
                 frmCIESelector.ShowDialog()
                 If frmCIESelector.SelectedCIEPos <> Nothing Then
                     With frmCIESelector.SelectedCIEPos
-                        dgvOperand.CurrentCell.Value = "(" + .X.ToString + "," + .Y.ToString + ")"
+                        dgvOperand.CurrentCell.Value = "(" + .X.ToString(Globalization.CultureInfo.InvariantCulture) + "," + .Y.ToString(Globalization.CultureInfo.InvariantCulture) + ")"
                     End With
                 End If
             End If

@@ -159,7 +159,7 @@ Partial Public Class frmOptimization
         If region = "" Then
             map.StartCal()
         Else
-            Dim v() As String = region.Split(","c)
+            Dim v() As Double = Array.ConvertAll(region.Split(","c), Function(x) Double.Parse(x, Globalization.CultureInfo.InvariantCulture))
             Dim pts(3) As MathTool.struPoint
             pts(0).SetVec(CDbl(v(0)) * map.MapWidth, CDbl(v(1)) * map.MapHeight)
             pts(1).SetVec(CDbl(v(2)) * map.MapWidth, CDbl(v(1)) * map.MapHeight)
@@ -179,7 +179,7 @@ Partial Public Class frmOptimization
     ''' </summary>
     Private Function ColourError(ByVal RowID As Integer, ByVal colour As MathTool.struPoint) As Double
         Dim t() As String = CStr(dgvOperand.Item(5, RowID).Value).Replace("(", "").Replace(")", "").Split(","c)
-        Return OperandWeight(RowID) * ((colour.X - CDbl(t(0))) ^ 2 + (colour.Y - CDbl(t(1))) ^ 2)
+        Return OperandWeight(RowID) * ((colour.X - Double.Parse(t(0), Globalization.CultureInfo.InvariantCulture)) ^ 2 + (colour.Y - Double.Parse(t(1), Globalization.CultureInfo.InvariantCulture)) ^ 2)
     End Function
 
     ''' <summary>
