@@ -122,7 +122,8 @@ Public Class frmOutput
     End Function
 
     Private Sub frmOutput_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        'Cancel the closing but hide it instead
+        'Cancel the user's closing but hide it instead
+        If e.CloseReason <> CloseReason.UserClosing Then Exit Sub
         e.Cancel = True
         ' Hiding keeps this instance, its rows and the column widths for the next time it is
         ' shown.

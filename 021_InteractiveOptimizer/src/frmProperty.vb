@@ -25,7 +25,7 @@ Public Class frmProperty
     ''' and its stored column widths, alive for reuse.
     ''' </summary>
     Private Sub frmProperty_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If e.CloseReason <> CloseReason.MdiFormClosing Then
+        If e.CloseReason = CloseReason.UserClosing Then
             e.Cancel = True
             Me.WindowState = FormWindowState.Minimized
         End If
