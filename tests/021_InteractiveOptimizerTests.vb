@@ -332,6 +332,18 @@ Public Class InteractiveOptimizerTests
     End Sub
 
     <Fact>
+    Public Sub CandelaTarget_MirroredThreePointCurve_GivesBothHalfPlanes()
+        Opt.Show()
+        AddOperand("Can Profile", "", "")
+        Dim ed As frmCandelaTargetEditor = MyProject.Forms.frmCandelaTargetEditor
+        ed.CtlChartClicker1.MirrorInput = True
+        ed.InteractiveAngularSelector1.SelectedID = 90
+        ed.ControlPoint = {New PointF(-90, 0), New PointF(0, 1), New PointF(90, 0)}
+        Invoke(Opt, "ConvertCandelaTargetToString")
+        Assert.Equal("{(0,90):(90,270):(1,0,1,0)}", CStr(Opt.dgvOperand.Item(5, 0).Value))
+    End Sub
+
+    <Fact>
     Public Sub RegionAndSchemeDialogs_HandBackWhatWasEntered()
         Dim loc As frmLocationEditor = MyProject.Forms.frmLocationEditor
         loc.SelectedRegion = "0.1,0.2,0.3,0.4"
@@ -403,6 +415,32 @@ Public Class InteractiveOptimizerTests
         Assert.Equal(Color.Red, lg.dgvLog.Item(0, 1).Style.BackColor)
         Assert.Equal(0.5, ErrValue(1, 1))
         Assert.Equal(2, OptOperationType(1))
+    End Sub
+
+    <Fact>
+    Public Sub Log_SavedTwiceToOneFile_LoadsOneLog()
+        Dim lg As frmOptimizationLog = MyProject.Forms.frmOptimizationLog
+        lg.Show()
+        lg.ClearLog()
+        ErrValue = New Double(,) {{2.5, 0.5}, {2.5, 0.5}}
+        OptOperationType = {1, 2}
+        lg.AddLog(2.5, {1, 2})
+        lg.AddLog(0.5, {1.5, 2})
+        Dim f As String = Path.Combine(Fx.Dir, "twice.log")
+        lg.SaveLogFile(f, False)
+        lg.SaveLogFile(f)
+        lg.LoadLogFile(f)
+        Assert.Equal(2, lg.dgvLog.RowCount)
+        Assert.Equal(Color.Red, lg.dgvLog.Item(0, 1).Style.BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub Scheme_VariableThatEndsALine_IsSentOnceAsItsValue()
+        Opt.Show()
+        AddUserVariable("w")
+        SetField(Opt, "mVariables", New Double() {2.5})
+        Invoke(Opt, "ExecuteScheme", "(define k (car '(" & vbLf & "$var(""w"")$" & vbLf & ")))")
+        Assert.Equal("2.5", New clsTPBasicClass.clsTPBasicClass(True, True).SendCommand("k"))
     End Sub
 
     <Fact>
