@@ -187,6 +187,18 @@ Public Class TextureOptimizationDensityTests
         TextureRig.F.frmTexture.chk3D.Checked = False
         Assert.True(TextureRig.F.frmTexture.dgvDensityMap.Visible)
     End Sub
+
+    <Fact>
+    Public Sub TiltOfMinus180TurnsTheFrameUpsideDown()
+        TextureRig.Grid(4, 4, 2, 2)
+        With TextureRig.F.frmTexture
+            .txtOrigin.Text = "(0, 0)"
+            .txtTiltAng.Text = "0"
+            .txtTiltAng.Text = "-180"
+            Assert.Equal(0.0, .Ctrl2DCS1.UpVector.X, 9)
+            Assert.Equal(-1.0, .Ctrl2DCS1.UpVector.Y, 9)
+        End With
+    End Sub
 End Class
 
 Public Class TextureOptimizationTextureFileTests
@@ -338,6 +350,18 @@ Public Class TextureOptimizationTargetTests
         Assert.Equal(4.0, TextureRig.F.frmTarget.dgvTarget(2, 1), 6)
         Assert.Equal(0.0, TextureRig.F.frmTarget.dgvTarget(0, 1), 6)
     End Sub
+
+    <Fact>
+    Public Sub ImportBmpRefusesAFileThatIsNoImage()
+        Dim fn As String = Path.Combine(TextureRig.Dir(), "text.bmp")
+        File.WriteAllText(fn, "not an image")
+        Using dlg As New dlgImportBMP
+            dlg.txtFileName.Text = fn
+            TextureRig.Run(Sub() TextureRig.Invoke(dlg, "btnLoad_Click", dlg, EventArgs.Empty))
+            Assert.Null(dlg.LoadedBitmap)
+            Assert.Single(TextureRig.Messages)
+        End Using
+    End Sub
 End Class
 
 Public Class TextureOptimizationMDSmoothTests
@@ -398,5 +422,28 @@ Public Class TextureOptimizationMDSmoothTests
         Assert.True(MinGap() > before, MinGap() & " <= " & before)
         Assert.Equal("Done", TextureRig.F.frmMDSmooth.ToolStripStatusLabel1.Text)
         Assert.Equal(5, IteCnt)
+    End Sub
+
+    <Fact>
+    Public Sub InnerSmoothFitsAnAssignedLargerMapAndKeepsTheCellMean()
+        TextureRig.Grid(2, 2, 2, 2)
+        With TextureRig.F.frmTexture
+            .cboDistType.SelectedIndex = 0
+            .cboShapeType.SelectedIndex = 0
+            .txtR.Text = "0.02" : .txtH.Text = "0.01"
+        End With
+        Dim sm As New clsMDSmooth(TextureRig.F.frmTexture.BuildDensityMapClass())
+        ' A density rising by 0.1 per column: the middle cell's fitted function is linear
+        ' across the cell, so its mean is the cell's own 0.2.
+        TextureRig.Grid(3, 3, 3, 3)
+        For i As Integer = 0 To 2
+            For j As Integer = 0 To 2
+                TextureRig.F.frmTexture.dgvDensityMap(i, j) = 0.1 * (i + 1)
+            Next
+        Next
+        sm.DensityMap = TextureRig.F.frmTexture.BuildDensityMapClass()
+        sm.InnerSmooth = True
+        TextureRig.Invoke(sm, "CalculateDensityFunction")
+        Assert.Equal(0.2, CDbl(TextureRig.Invoke(sm, "EquivelentDensity", 1, 1)), 6)
     End Sub
 End Class

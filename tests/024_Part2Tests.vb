@@ -153,6 +153,31 @@ Public Class TextureOptimizationRunTests
         Assert.False(OptimizationIsRunning)
         Assert.True(TextureRig.F.frmMDI.ToolStripButton5.Enabled)
     End Sub
+
+    <Fact>
+    Public Sub DecliningToOverwriteResults_LeavesStartAvailable()
+        File.WriteAllText(Path.Combine(Dir, "res", "Run.Log"), "")
+        ' Every question is answered No, the notice with OK.
+        Dim answers As New Timer With {.Interval = 50}
+        AddHandler answers.Tick, Sub()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                         If Not f.Visible OrElse Not f.Modal Then Continue For
+                                         Dim b = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = "No")
+                                         If b Is Nothing Then b = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text = "OK")
+                                         If b IsNot Nothing Then b.PerformClick() Else f.Close()
+                                     Next
+                                 End Sub
+        answers.Start()
+        Try
+            TextureRig.Invoke(TextureRig.F.frmMDI, "ToolStripButton5_Click", TextureRig.F.frmMDI, EventArgs.Empty)
+        Finally
+            answers.Stop()
+        End Try
+        Assert.False(OptimizationIsRunning)
+        Assert.True(TextureRig.F.frmMDI.ToolStripButton5.Enabled)
+        Assert.False(TextureRig.F.frmMDI.ToolStripButton6.Enabled)
+        Assert.True(TextureRig.F.frmMDI.mnuLoad.Enabled)
+    End Sub
 End Class
 
 Public Class TextureOptimizationViewerTests
@@ -167,5 +192,20 @@ Public Class TextureOptimizationViewerTests
         menu.Items(2).PerformClick()
         Assert.Equal("ID" & vbTab & "X" & vbTab & "Y" & vbLf & "1" & vbTab & "0" & vbTab & "0.5" & vbLf & "2" & vbTab & "1" & vbTab & "0.25" & vbLf, Clipboard.GetText())
         TextureRig.F.frmResultViewer.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub FluxToggleInViewerModeBeforeAnyRunOrLog()
+        arrSavedFileName = Nothing
+        With TextureRig.F.frmResultViewer
+            .rbViewer.Checked = True
+            Try
+                .chkFlux.Checked = Not .chkFlux.Checked
+                .chkFlux.Checked = Not .chkFlux.Checked
+                Assert.Equal(If(.chkFlux.Checked, "Flux", "Uniformity"), .chkFlux.Text)
+            Finally
+                .rbAutoUpdater.Checked = True
+            End Try
+        End With
     End Sub
 End Class
