@@ -146,21 +146,21 @@ Imports System.Windows.Forms
     End Property
     Public ReadOnly Property AveragedTrueColor() As System.Drawing.Color
         Get
-            ' Compares against the numeric MapTypes value. Any other map type gives black.
-            If mLoadedMapType = 2 Then Return mTrueColorAverageColor
+            ' Any other map type gives black.
+            If mLoadedMapType = MapTypes.TrueColor Then Return mTrueColorAverageColor
             Return System.Drawing.Color.FromArgb(0, 0, 0)
         End Get
     End Property
     Public ReadOnly Property AveragedCIExy() As MathTool.struPoint
         Get
-            If mLoadedMapType = 3 Then Return mCIExyAverageColor
+            If mLoadedMapType = MapTypes.CIExy Then Return mCIExyAverageColor
             Dim tmpCIExy As New MathTool.struPoint(0.0R, 0.0R)
             Return tmpCIExy
         End Get
     End Property
     Public ReadOnly Property AveragedCIEuv() As MathTool.struPoint
         Get
-            If mLoadedMapType = 4 Then Return mCIEuvAverageColor
+            If mLoadedMapType = MapTypes.CIEuv Then Return mCIEuvAverageColor
             Dim tmpCIEuv As New MathTool.struPoint(0.0R, 0.0R)
             Return tmpCIEuv
         End Get
@@ -789,49 +789,49 @@ Imports System.Windows.Forms
 
     Public Function GetRelativeXYIrradianceData(ByVal Xpos As Double, ByVal Ypos As Double) As Double
         ' Xpos and Ypos are relative to the top-left corner and must lie in [0, MapWidth) and [0,
-        ' MapHeight). Map types other than 1 and 2 return 0.
+        ' MapHeight). Map types other than IrradianceMap and TrueColor return 0.
         Dim tmpID As Int32 = Fix(Xpos / (screenLengthX / GridSize))
         Dim tmpJD As Int32 = Fix(Ypos / (screenWidthY / GridSize))
         Select Case mLoadedMapType
-            Case 1 ''Irradiance
+            Case MapTypes.IrradianceMap
                 Return dataMatrix(tmpID, tmpJD)
-            Case 2
+            Case MapTypes.TrueColor
                 Throw New Exception("No data")
         End Select
     End Function
 
     Public Function GetRelativeXYColor(ByVal Xpos As Double, ByVal Ypos As Double) As System.Drawing.Color
-        ' Map types other than 2 return an empty Color.
+        ' Map types other than TrueColor return an empty Color.
         Dim tmpID As Int32 = Fix(Xpos / (screenLengthX / GridSize))
         Dim tmpJD As Int32 = Fix(Ypos / (screenWidthY / GridSize))
         Select Case mLoadedMapType
-            Case 2
+            Case MapTypes.TrueColor
                 Return mColor(tmpID, tmpJD)
         End Select
     End Function
 
     Public Function GetRelativeXYCIExyData(ByVal Xpos As Double, ByVal Ypos As Double) As MathTool.struPoint
-        ' Map types other than 2 and 3 return a default struPoint.
+        ' Map types other than TrueColor and CIExy return a default struPoint.
         Dim tmpID As Int32 = Fix(Xpos / (screenLengthX / GridSize))
         Dim tmpJD As Int32 = Fix(Ypos / (screenWidthY / GridSize))
         Select Case mLoadedMapType
-            Case 3
+            Case MapTypes.CIExy
                 Dim tmpxy As New MathTool.struPoint(mCIEx(tmpID, tmpJD), mCIEy(tmpID, tmpJD))
                 Return tmpxy
-            Case 2
+            Case MapTypes.TrueColor
                 Throw New Exception("No data")
         End Select
     End Function
 
     Public Function GetRelativeXYCIEuvData(ByVal Xpos As Double, ByVal Ypos As Double) As MathTool.struPoint
-        ' Map types other than 2 and 4 return a default struPoint.
+        ' Map types other than TrueColor and CIEuv return a default struPoint.
         Dim tmpID As Int32 = Fix(Xpos / (screenLengthX / GridSize))
         Dim tmpJD As Int32 = Fix(Ypos / (screenWidthY / GridSize))
         Select Case mLoadedMapType
-            Case 4
+            Case MapTypes.CIEuv
                 Dim tmpuv As New MathTool.struPoint(mCIEu(tmpID, tmpJD), mCIEv(tmpID, tmpJD))
                 Return tmpuv
-            Case 2
+            Case MapTypes.TrueColor
                 Throw New Exception("No data")
         End Select
     End Function
