@@ -116,15 +116,15 @@ Partial Public Class frmTexture
 
         ' An orientation of -1 reverses the axis and 1 keeps it.
         If chkYReverse.Checked Then
-            DM.YAxisOrientation = -1
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Upward
         Else
-            DM.YAxisOrientation = 1
+            DM.YAxisOrientation = clsDensityMap.Ydirection.Downward
         End If
 
         If chkXReverse.Checked Then
-            DM.XAxisOrientation = -1
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Leftward
         Else
-            DM.XAxisOrientation = 1
+            DM.XAxisOrientation = clsDensityMap.Xdirection.Rightward
         End If
 
         ' The origin corner comes from the last character of the checked radio button's name, so
