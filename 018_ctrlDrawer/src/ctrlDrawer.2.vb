@@ -576,7 +576,6 @@ Partial Public Class ctrlDrawer
         Dim NewYAxis As Bitmap
         Dim TextFont As New Font("Arial", 19, FontStyle.Regular, GraphicsUnit.Pixel)
         Dim strText As String = ""
-        '#331061 Fix.
         If IsParallel(mUp, UnitX) = True Then strText = "X" : GoTo JMP1
         If IsAntiParallel(mUp, UnitX) = True Then strText = "-X" : GoTo JMP1
         If IsParallel(mUp, UnitY) = True Then strText = "Y" : GoTo JMP1
@@ -584,7 +583,6 @@ Partial Public Class ctrlDrawer
         If IsParallel(mUp, UnitZ) = True Then strText = "Z" : GoTo JMP1
         If IsAntiParallel(mUp, UnitZ) = True Then strText = "-Z" : GoTo JMP1
 JMP1:
-        '#331061 Fix.
         If Len(strText) = 2 Then
             XAxisCenter = New Point(YAxisCenter.X, YAxisCenter.Y + 23)
             Dim Matrix As New Drawing2D.Matrix()
@@ -622,7 +620,6 @@ JMP1:
             Brush.Dispose()
         End If
         g.Transform = New Drawing2D.Matrix()
-        '#331061 Fix.
         Dim xyplane As struVector = struVector.Cross(mUp, mNorm)
         strText = ""
         If IsParallel(xyplane, UnitX) = True Then strText = "X" : GoTo JMP2
@@ -632,7 +629,6 @@ JMP1:
         If IsParallel(xyplane, UnitZ) = True Then strText = "Z" : GoTo JMP2
         If IsAntiParallel(xyplane, UnitZ) = True Then strText = "-Z" : GoTo JMP2
 JMP2:
-        '#331061 Fix.
         If Len(strText) = 2 Then
             XAxisCenter = New Point(YAxisCenter.X - 23, YAxisCenter.Y)
             Dim Matrix As New Drawing2D.Matrix()
