@@ -111,9 +111,9 @@ Partial Public Class clsCandelaPlotEngine
                     ' (253, 2, 0).
                     m = ((Value_R - mMinRInArray) / (mMaxRInArray - mMinRInArray)) * (255 * 2 - 1)
                     If m >= 256 Then
-                        Color1 = New Microsoft.DirectX.Direct3D.ColorValue(CInt(m - 256), CInt(255 - (m - 256)), 0)
+                        Color1 = New Microsoft.DirectX.Direct3D.ColorValue(m - 256, 255 - (m - 256), 0)
                     Else
-                        Color1 = New Microsoft.DirectX.Direct3D.ColorValue(CInt(0), CInt(m), CInt(256 - m))
+                        Color1 = New Microsoft.DirectX.Direct3D.ColorValue(0, m, 256 - m)
                     End If
                 End If
         End Select

@@ -123,7 +123,7 @@ Module Module1
         t = Math.Abs(dlyExpMin.c)
         If t >= 8.0# Then
             dlyExpStep.order = dlyExpMin.order + 1
-            dlyExpStep.c = Math.Sign(dlyExpMin.c) * CInt(1)
+            dlyExpStep.c = Math.Sign(dlyExpMin.c)
         ElseIf t >= 7.5 Then
             dlyExpStep.order = dlyExpMin.order
             dlyExpStep.c = CSng((Math.Sign(dlyExpMin.c) * 7.5))

@@ -467,7 +467,7 @@ Public Class clsParser
       Do While Not IsDelim(CChar(Mid(mexp, mexpidx + 1, 1)))
         ' "e" takes the next character with it so an exponent sign stays in the number, as in
         ' "1e-5"; a letter after it, or "e" as the last character, is a syntax error.
-        If CStr(LCase(Mid(mexp, mexpidx + 1, 1))) = "e" Then
+        If LCase(Mid(mexp, mexpidx + 1, 1)) = "e" Then
           If mexpidx + 1 < mexp.Length Then
             If Not Char.IsLetter(CChar(Mid(mexp, mexpidx + 2, 1))) Then
               mtoken += Mid(mexp, mexpidx + 1, 2)

@@ -125,7 +125,7 @@ Partial Public Class cSphere
         NewCtrlPnt.ScalingFactor = CType(GetCtrlPnt()(1), cSegmentPoint).ScalingFactor
         ' The new control point sits at the chord midpoint. For example, ends (0,0) and (10,4)
         ' give (5,2). Its menu is cleared so it cannot be deleted.
-        NewCtrlPnt.Position = New PointF(CType(Curve1.StartSegPnt.Position.X + Curve1.EndSegPnt.Position.X, Single) / 2.0, CType(Curve1.StartSegPnt.Position.Y + Curve1.EndSegPnt.Position.Y, Single) / 2.0)
+        NewCtrlPnt.Position = New PointF((Curve1.StartSegPnt.Position.X + Curve1.EndSegPnt.Position.X) / 2.0, (Curve1.StartSegPnt.Position.Y + Curve1.EndSegPnt.Position.Y) / 2.0)
         NewCtrlPnt.Size = 4
         NewCtrlPnt.DrawColor = Color.Gray
         NewCtrlPnt.ObjectID = Curve1.ObjectID
@@ -138,7 +138,7 @@ Partial Public Class cSphere
         NewCtrlPnt.Parent = Curve2
         NewCtrlPnt.MovingMode = cSegmentPoint.MovingModes.Yonly
         NewCtrlPnt.ScalingFactor = CType(GetCtrlPnt()(1), cSegmentPoint).ScalingFactor
-        NewCtrlPnt.Position = New PointF(CType(Curve2.StartSegPnt.Position.X + Curve2.EndSegPnt.Position.X, Single) / 2.0, CType(Curve2.StartSegPnt.Position.Y + Curve2.EndSegPnt.Position.Y, Single) / 2.0)
+        NewCtrlPnt.Position = New PointF((Curve2.StartSegPnt.Position.X + Curve2.EndSegPnt.Position.X) / 2.0, (Curve2.StartSegPnt.Position.Y + Curve2.EndSegPnt.Position.Y) / 2.0)
         NewCtrlPnt.Size = 4
         NewCtrlPnt.DrawColor = Color.Gray
         NewCtrlPnt.ObjectID = Curve2.ObjectID

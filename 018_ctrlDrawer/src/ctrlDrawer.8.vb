@@ -271,7 +271,7 @@ Partial Public Class ctrlDrawer
             Dim seg As cSegment = CType(segpnt.Parent, cSegment)
             If MirrorCheck Then
                 'Try double-adding mirrorpoints of control points
-                Dim MirrorPnt As cSegmentPoint = GetMirrorPnt(CType(segpnt, cSegmentPoint))
+                Dim MirrorPnt As cSegmentPoint = GetMirrorPnt(segpnt)
                 If MirrorPnt IsNot Nothing Then
                     segpnt.Position = newpos
                     MirrorPnt.Position = New PointF(segpnt.Position.X * -1, segpnt.Position.Y)
