@@ -12,22 +12,22 @@ Public Class clsSurfaceScatterData
         Dim IncAngle() As Double
         Dim Cnt1 As Integer = -1
         For iSph As Integer = 1 To mSphereData.Count
-            Dim Blip As clsSphereData = CType(mSphereData.Item(iSph), clsSphereData)
+            Dim sphere As clsSphereData = CType(mSphereData.Item(iSph), clsSphereData)
             If Cnt1 = -1 Then
                 Cnt1 += 1
                 ReDim IncAngle(Cnt1)
-                IncAngle(Cnt1) = Blip.IncidentAngle_Inc
+                IncAngle(Cnt1) = sphere.IncidentAngle_Inc
             Else
                 Dim FlagExist As Boolean = False
                 For cnt As Integer = 0 To Cnt1
                     ' Matching uses a tolerance rather than equality, so 30.0 and 30.0004 collapse
                     ' into one entry.
-                    If Math.Abs(Blip.IncidentAngle_Inc - IncAngle(cnt)) < 0.001 Then FlagExist = True
+                    If Math.Abs(sphere.IncidentAngle_Inc - IncAngle(cnt)) < 0.001 Then FlagExist = True
                 Next
                 If FlagExist = False Then
                     Cnt1 += 1
                     ReDim Preserve IncAngle(Cnt1)
-                    IncAngle(Cnt1) = Blip.IncidentAngle_Inc
+                    IncAngle(Cnt1) = sphere.IncidentAngle_Inc
                 End If
             End If
         Next
@@ -42,23 +42,23 @@ Public Class clsSurfaceScatterData
         Dim AziAngle() As Double
         Dim Cnt1 As Integer = -1
         For iSph As Integer = 1 To mSphereData.Count
-            Dim blip As clsSphereData = CType(mSphereData.Item(iSph), clsSphereData)
+            Dim sphere As clsSphereData = CType(mSphereData.Item(iSph), clsSphereData)
             ' Only spheres whose incident angle is within 0.001 of IncAngle contribute. Their
             ' azimuths are deduplicated with the same tolerance.
-            If -0.001 < blip.IncidentAngle_Inc - IncAngle AndAlso blip.IncidentAngle_Inc - IncAngle < 0.001 Then
+            If -0.001 < sphere.IncidentAngle_Inc - IncAngle AndAlso sphere.IncidentAngle_Inc - IncAngle < 0.001 Then
                 If Cnt1 = -1 Then
                     Cnt1 += 1
                     ReDim AziAngle(Cnt1)
-                    AziAngle(Cnt1) = blip.AzimuthAngle_Inc
+                    AziAngle(Cnt1) = sphere.AzimuthAngle_Inc
                 Else
                     Dim FlagExist As Boolean = False
                     For cnt As Integer = 0 To Cnt1
-                        If Math.Abs(blip.AzimuthAngle_Inc - AziAngle(cnt)) < 0.001 Then FlagExist = True
+                        If Math.Abs(sphere.AzimuthAngle_Inc - AziAngle(cnt)) < 0.001 Then FlagExist = True
                     Next
                     If FlagExist = False Then
                         Cnt1 += 1
                         ReDim Preserve AziAngle(Cnt1)
-                        AziAngle(Cnt1) = blip.AzimuthAngle_Inc
+                        AziAngle(Cnt1) = sphere.AzimuthAngle_Inc
                     End If
                 End If
             End If
@@ -87,8 +87,8 @@ Public Class clsSurfaceScatterData
         ' SliceID is a 1-based position, as Collection uses. Positions shift when AddSphere
         ' replaces an entry or RemoveSphere drops one.
         If SliceID <= mSphereData.Count Then
-            Dim blip As clsSphereData = mSphereData.Item(SliceID)
-            Return blip
+            Dim sphere As clsSphereData = mSphereData.Item(SliceID)
+            Return sphere
         Else
             Return Nothing
         End If

@@ -150,7 +150,7 @@ Partial Public Class cSphere
         Dim i As Integer
         Dim dTemp As Double
         Dim localY(UBound(localX)) As Double
-        Dim CNvn As Drawing2D.Matrix = GetGlobaltoLocalConversionMatrix()
+        Dim lcCnvtMatrix As Drawing2D.Matrix = GetGlobaltoLocalConversionMatrix()
         Dim ptf() As PointF = Nothing
         Dim a0 As Integer
         Dim b0, b1 As Double
@@ -159,7 +159,7 @@ Partial Public Class cSphere
         If mControlPntCollection.Count = 0 Then
             ReDim ptf(0)
             ptf(0) = msPnt.Position
-            CNvn.TransformPoints(ptf)
+            lcCnvtMatrix.TransformPoints(ptf)
             For i = 0 To UBound(localX)
                 localY(i) = ptf(0).Y
             Next
@@ -174,7 +174,7 @@ Partial Public Class cSphere
         ptf(1) = ctrlPnt.Position
         ptf(2) = mCenter
 
-        CNvn.TransformPoints(ptf)
+        lcCnvtMatrix.TransformPoints(ptf)
         ' Start and control point at nearly the same local Y are treated as flat.
         If dist(ptf(0).Y, ptf(1).Y) < 0.000001 Then 'flat
             For i = 0 To UBound(localX)

@@ -294,7 +294,7 @@ Partial Public Class frmOptimization
    Private Sub dgvObject_CellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvObject.CellValueChanged
       If mManualUpdate = False Then Exit Sub
       Dim coll As Collection = frmEditor2.CtrlDrawer1.ObjectInfo
-      Dim ooo As cObjectInfo
+      Dim objInfo As cObjectInfo
       Dim found As Boolean = False
       ' Row 0 is not an object. Only its column 7 is used, and it is kept in PreScheme.
       If e.RowIndex = 0 And e.ColumnIndex = 7 Then
@@ -303,38 +303,38 @@ Partial Public Class frmOptimization
       ElseIf e.RowIndex = 0 Then
          Exit Sub
       End If
-      For Each ooo In coll
+      For Each objInfo In coll
          ' Rows are matched to objects by the ID in column 1. A row with no matching object
          ' changes nothing.
-         If ooo.ID = CInt(dgvObject.Item(1, e.RowIndex).Value) Then
+         If objInfo.ID = CInt(dgvObject.Item(1, e.RowIndex).Value) Then
             Select Case e.ColumnIndex
                Case 0 'Need create
-                  ooo.NeedCreate = CType(dgvObject.Item(0, e.RowIndex).Value, Boolean)
+                  objInfo.NeedCreate = CType(dgvObject.Item(0, e.RowIndex).Value, Boolean)
                Case 2
-                  ooo.Name = CStr(dgvObject.Item(2, e.RowIndex).Value)
+                  objInfo.Name = CStr(dgvObject.Item(2, e.RowIndex).Value)
                Case 3 ' material catalog
-                  ooo.MaterialCatalog = dgvObject.Item(3, e.RowIndex).Value.ToString
+                  objInfo.MaterialCatalog = dgvObject.Item(3, e.RowIndex).Value.ToString
                   Dim tpdb As New cTPSQLDB.cTPSQLDB(TPDBPath)
-                  Dim ddd() As String
+                  Dim materialProps() As String
                   Dim dgvc As DataGridViewComboBoxCell = CType(dgvObject.Item(4, e.RowIndex), DataGridViewComboBoxCell)
-                  If ooo.MaterialCatalog = "" Or LCase(ooo.MaterialCatalog) = "none" Then
+                  If objInfo.MaterialCatalog = "" Or LCase(objInfo.MaterialCatalog) = "none" Then
                      ' Clearing the value re-enters this handler for column 4, which sets
                      ' MaterialProperty to Nothing.
                      dgvc.Value = Nothing
                      dgvc.Items.Clear()
                      Exit Sub
                   End If
-                  ddd = tpdb.GetMaterialProperties(ooo.MaterialCatalog)
+                  materialProps = tpdb.GetMaterialProperties(objInfo.MaterialCatalog)
                   Dim iii As Integer
                   dgvc.Value = Nothing
                   dgvc.Items.Clear()
-                  If ddd IsNot Nothing Then
-                     For iii = 0 To ddd.Length - 1
-                        dgvc.Items.Add(ddd(iii))
+                  If materialProps IsNot Nothing Then
+                     For iii = 0 To materialProps.Length - 1
+                        dgvc.Items.Add(materialProps(iii))
                      Next
                   End If
                Case 4 ' material property
-                  ooo.MaterialProperty = CType(dgvObject.Item(4, e.RowIndex).Value, String)
+                  objInfo.MaterialProperty = CType(dgvObject.Item(4, e.RowIndex).Value, String)
 
                Case 5 'type
                   Dim tempdgvc As DataGridViewComboBoxCell = CType(dgvObject.Item(5, e.RowIndex), DataGridViewComboBoxCell)
@@ -342,7 +342,7 @@ Partial Public Class frmOptimization
                      ' Updates are off while column 6 is rebuilt, so seeding it with the stored
                      ' value does not write back.
                      mManualUpdate = False
-                     ooo.ObjectType = ObjectTypes.Extrusion
+                     objInfo.ObjectType = ObjectTypes.Extrusion
                      ' The header is shared by all rows and shows the label for the type chosen
                      ' last.
                      dgvObject.Columns(6).HeaderText = "Length"
@@ -354,11 +354,11 @@ Partial Public Class frmOptimization
                      End If
                      dgvObject.Item(6, e.RowIndex) = New DataGridViewTextBoxCell
                      dgvObject.Item(6, e.RowIndex).ReadOnly = False
-                     dgvObject.Item(6, e.RowIndex).Value = ooo.ExtendLength.ToString
+                     dgvObject.Item(6, e.RowIndex).Value = objInfo.ExtendLength.ToString
                      mManualUpdate = True
                   ElseIf tempdgvc.Value = "Biaxial" Then
                      mManualUpdate = False
-                     ooo.ObjectType = ObjectTypes.Biaxial
+                     objInfo.ObjectType = ObjectTypes.Biaxial
                      dgvObject.Columns(6).HeaderText = "Linked object"
                      dgvObject.Item(6, e.RowIndex) = New DataGridViewComboBoxCell
                      dgvObject.Item(6, e.RowIndex).ReadOnly = False
@@ -371,9 +371,9 @@ Partial Public Class frmOptimization
                      Next
                      If tempdgvc.Items.Count > 0 Then
                         ' -1 means no linked object is stored.
-                        If ooo.LinkedObjectID <> -1 Then
+                        If objInfo.LinkedObjectID <> -1 Then
                            For ci As Integer = 0 To tempdgvc.Items.Count - 1
-                              If tempdgvc.Items(ci).ToString = "Object " & ooo.LinkedObjectID Then
+                              If tempdgvc.Items(ci).ToString = "Object " & objInfo.LinkedObjectID Then
                                  tempdgvc.Value = tempdgvc.Items(ci)
                                  ' Updates must be turned back on before this early exit.
                                  mManualUpdate = True
@@ -388,32 +388,32 @@ Partial Public Class frmOptimization
                      mManualUpdate = True
                   ElseIf tempdgvc.Value = "RadialSymmetry" Then
                      mManualUpdate = False
-                     ooo.ObjectType = ObjectTypes.RadialSymmetry
+                     objInfo.ObjectType = ObjectTypes.RadialSymmetry
                      dgvObject.Columns(6).HeaderText = "Steps"
                      If TypeOf dgvObject.Item(6, e.RowIndex) Is DataGridViewComboBoxCell Then
                         tempdgvc = CType(dgvObject.Item(6, e.RowIndex), DataGridViewComboBoxCell)
                         tempdgvc.Value = Nothing
                      End If
                      dgvObject.Item(6, e.RowIndex) = New DataGridViewTextBoxCell
-                     dgvObject.Item(6, e.RowIndex).Value = ooo.RevolveSteps.ToString
+                     dgvObject.Item(6, e.RowIndex).Value = objInfo.RevolveSteps.ToString
                      mManualUpdate = True
 
                   ElseIf tempdgvc.Value = "Revolve" Then
                      mManualUpdate = False
-                     ooo.ObjectType = ObjectTypes.Revolve
+                     objInfo.ObjectType = ObjectTypes.Revolve
                      dgvObject.Columns(6).HeaderText = "Revolving axis"
                      dgvObject.Item(6, e.RowIndex) = New DataGridViewComboBoxCell
                      dgvObject.Item(6, e.RowIndex).ReadOnly = False
                      tempdgvc = CType(dgvObject.Item(6, e.RowIndex), DataGridViewComboBoxCell)
                      For Each oo As cSegment In frmEditor2.CtrlDrawer1.Segment
                         ' Only straight-line segments of this object are offered as an axis.
-                        If oo.ObjectID = ooo.ID AndAlso TypeOf oo Is cLine Then
+                        If oo.ObjectID = objInfo.ID AndAlso TypeOf oo Is cLine Then
                            tempdgvc.Items.Add("Segment " & oo.ID.ToString & " @ Object " & oo.ObjectID.ToString)
                         End If
                      Next
                      If tempdgvc.Items.Count > 0 Then
                         ' -1 means no axis segment is stored.
-                        If ooo.RevolveSegmentID <> -1 Then
+                        If objInfo.RevolveSegmentID <> -1 Then
                            For sid As Integer = 0 To tempdgvc.Items.Count - 1
                               Dim atposition As Integer = InStr(tempdgvc.Items(sid).ToString, "@")
                               If atposition > 0 Then
@@ -422,7 +422,7 @@ Partial Public Class frmOptimization
                                     ' up to the "@". For example "Segment 5 @ Object 3" gives
                                     ' Mid(s, 8, 3) = " 5 ", and CInt gives 5.
                                     Dim xx As Integer = CInt(Mid(tempdgvc.Items(sid).ToString, 8, atposition - 8))
-                                    If xx = ooo.RevolveSegmentID Then
+                                    If xx = objInfo.RevolveSegmentID Then
                                        tempdgvc.Value = tempdgvc.Items(sid)
                                        mManualUpdate = True
                                        Exit Sub
@@ -440,15 +440,15 @@ Partial Public Class frmOptimization
                   End If
 
                Case 6
-                  Select Case ooo.ObjectType
+                  Select Case objInfo.ObjectType
                      Case ObjectTypes.Biaxial
                         Dim tempstr As String = dgvObject.Item(6, e.RowIndex).Value.ToString
                         ' "Object " is 7 characters, so "Object 12" gives " 12". Integer.Parse
                         ' accepts the leading space by default.
                         Dim linkedobjid As Integer = Integer.Parse(Mid(tempstr, 7))
-                        ooo.LinkedObjectID = linkedobjid
+                        objInfo.LinkedObjectID = linkedobjid
                      Case ObjectTypes.Extrusion
-                        ooo.ExtendLength = CDbl(dgvObject.Item(6, e.RowIndex).Value)
+                        objInfo.ExtendLength = CDbl(dgvObject.Item(6, e.RowIndex).Value)
                      Case ObjectTypes.Revolve
                         Dim tempstr As String = dgvObject.Item(6, e.RowIndex).Value.ToString
                         Dim linkedsegmentid As Integer = -1
@@ -456,7 +456,7 @@ Partial Public Class frmOptimization
                         If atposition > 0 Then
                            Try
                               linkedsegmentid = CInt(Mid(tempstr, 8, atposition - 8))
-                              ooo.RevolveSegmentID = linkedsegmentid
+                              objInfo.RevolveSegmentID = linkedsegmentid
                            Catch ex As Exception
                               ' On a parse failure RevolveSegmentID keeps its old value.
                               linkedsegmentid = -1
@@ -471,12 +471,12 @@ Partial Public Class frmOptimization
                         Catch ex As Exception
                            _steps = 0
                         End Try
-                        ooo.RevolveSteps = _steps
+                        objInfo.RevolveSteps = _steps
 
                   End Select
 
                Case 7 'schmetic editor
-                  ooo.AfterScheme = CStr(dgvObject.Item(7, e.RowIndex).Value)
+                  objInfo.AfterScheme = CStr(dgvObject.Item(7, e.RowIndex).Value)
             End Select
             Exit For
 
