@@ -169,7 +169,7 @@ Public Class Chart2DTests
 
   <Fact>
   Public Sub LinearTicksEndOnTheRangeAndTakeLargeStarts()
-    Dim gen = GetType(Chart2D).Assembly.GetType("ControL_GraphChart2D.Module1").GetMethod("GenerateLinearTick")
+    Dim gen = GetType(Chart2D).Assembly.GetType("ControL_GraphChart2D.ChartTools").GetMethod("GenerateLinearTick")
     Dim t As Object = gen.Invoke(Nothing, New Object() {10, 0.0, 1.0})
     Assert.Equal(11, t.TickValue.Length)
     Assert.Equal(1.0, t.ValueEnd, 9)

@@ -1,7 +1,7 @@
 Imports System.Drawing.Drawing2D
 
 ''' <summary>
-''' 2-D XY chart: named curves (cls_Curve) on linear or log axes with ticks from Module1, legend,
+''' 2-D XY chart: named curves (cls_Curve) on linear or log axes with ticks from ChartTools, legend,
 ''' drawing objects (clsDrawingObject), zoom rectangle, and mouse events in data coordinates.
 ''' </summary>
 Public Class Chart2D

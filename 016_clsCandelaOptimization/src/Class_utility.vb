@@ -19,7 +19,7 @@ Public Enum ErrorTypes
     Normalized_MaxValue_SingleSlice_PearsonCorrelation
 End Enum
 
-Module Module1
+Module Utility
 
     Function GetMaxValueOfMatrix2D(ByVal Matrix(,) As Double)
         ' An empty matrix returns -1.0E+20.

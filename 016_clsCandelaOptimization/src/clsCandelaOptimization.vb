@@ -7,7 +7,7 @@ Public Class clsCandelaOptimization
 
     '=================================================================
     '=================================================================
-    '1. User specified data reading format --> Use sub and function "Module1.GetFileFormat(FileName)" to get the proper format,
+    '1. User specified data reading format --> Use sub and function "Utility.GetFileFormat(FileName)" to get the proper format,
     '   then use the sub "ImportTPCandelaFile(DataFormats, FilePath)" to import data. After import action, the "Read" data should be converted to TP data.
     '2. When User provide the target theta-phi table or integral value, just use the proper sub or function to set
     '3. The interface class standard (20130819)

@@ -1,6 +1,6 @@
 Option Explicit On
 Option Strict On
-Module Module1
+Module ChartTools
 
     ''' <summary>
     ''' TickValue holds Vmin, then the step multiples strictly between Vmin and Vmax, then Vmax.
