@@ -125,7 +125,7 @@ Partial Public Class cSphere
         NewCtrlPnt.ScalingFactor = CType(GetCtrlPnt()(1), cSegmentPoint).ScalingFactor
         ' The new control point sits at the chord midpoint. For example, ends (0,0) and (10,4)
         ' give (5,2). Its menu is cleared so it cannot be deleted.
-        NewCtrlPnt.Position = New PointF(CType(Curve1.StartSegPnt.Position.X + Curve1.EndSegPnt.Position.X, Single) / 2.0, CType(Curve1.StartSegPnt.Position.Y + Curve1.EndSegPnt.Position.Y, Single) / 2.0)
+        NewCtrlPnt.Position = New PointF((Curve1.StartSegPnt.Position.X + Curve1.EndSegPnt.Position.X) / 2.0, (Curve1.StartSegPnt.Position.Y + Curve1.EndSegPnt.Position.Y) / 2.0)
         NewCtrlPnt.Size = 4
         NewCtrlPnt.DrawColor = Color.Gray
         NewCtrlPnt.ObjectID = Curve1.ObjectID
@@ -138,7 +138,7 @@ Partial Public Class cSphere
         NewCtrlPnt.Parent = Curve2
         NewCtrlPnt.MovingMode = cSegmentPoint.MovingModes.Yonly
         NewCtrlPnt.ScalingFactor = CType(GetCtrlPnt()(1), cSegmentPoint).ScalingFactor
-        NewCtrlPnt.Position = New PointF(CType(Curve2.StartSegPnt.Position.X + Curve2.EndSegPnt.Position.X, Single) / 2.0, CType(Curve2.StartSegPnt.Position.Y + Curve2.EndSegPnt.Position.Y, Single) / 2.0)
+        NewCtrlPnt.Position = New PointF((Curve2.StartSegPnt.Position.X + Curve2.EndSegPnt.Position.X) / 2.0, (Curve2.StartSegPnt.Position.Y + Curve2.EndSegPnt.Position.Y) / 2.0)
         NewCtrlPnt.Size = 4
         NewCtrlPnt.DrawColor = Color.Gray
         NewCtrlPnt.ObjectID = Curve2.ObjectID
@@ -150,7 +150,7 @@ Partial Public Class cSphere
         Dim i As Integer
         Dim dTemp As Double
         Dim localY(UBound(localX)) As Double
-        Dim CNvn As Drawing2D.Matrix = GetGlobaltoLocalConversionMatrix()
+        Dim lcCnvtMatrix As Drawing2D.Matrix = GetGlobaltoLocalConversionMatrix()
         Dim ptf() As PointF = Nothing
         Dim a0 As Integer
         Dim b0, b1 As Double
@@ -159,7 +159,7 @@ Partial Public Class cSphere
         If mControlPntCollection.Count = 0 Then
             ReDim ptf(0)
             ptf(0) = msPnt.Position
-            CNvn.TransformPoints(ptf)
+            lcCnvtMatrix.TransformPoints(ptf)
             For i = 0 To UBound(localX)
                 localY(i) = ptf(0).Y
             Next
@@ -174,7 +174,7 @@ Partial Public Class cSphere
         ptf(1) = ctrlPnt.Position
         ptf(2) = mCenter
 
-        CNvn.TransformPoints(ptf)
+        lcCnvtMatrix.TransformPoints(ptf)
         ' Start and control point at nearly the same local Y are treated as flat.
         If dist(ptf(0).Y, ptf(1).Y) < 0.000001 Then 'flat
             For i = 0 To UBound(localX)

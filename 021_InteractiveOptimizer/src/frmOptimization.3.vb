@@ -31,7 +31,7 @@ Partial Public Class frmOptimization
 
         RowID = CheckCIEuvmapList()
         If RowID > -1 Then
-            Dim CIEuvname As String = dgvOperand.Item(3, RowID).Value.ToString
+            Dim CIEuvname As String = Convert.ToString(dgvOperand.Item(3, RowID).Value)
             MsgBox("Truecolor map needs to specify a target surface, " & RowID.ToString & " row (" & CIEuvname & ") is not found.", MsgBoxStyle.OkOnly, "Error")
             btnStart.Text = "Start"
             Exit Sub
@@ -40,7 +40,7 @@ Partial Public Class frmOptimization
 
         RowID = CheckCIExymapList()
         If RowID > -1 Then
-            Dim Ciexyname As String = dgvOperand.Item(3, RowID).Value.ToString
+            Dim Ciexyname As String = Convert.ToString(dgvOperand.Item(3, RowID).Value)
             MsgBox("CIExy map needs to specify a target surface, " & RowID.ToString & " row (" & Ciexyname & ") is not found.", MsgBoxStyle.OkOnly, "Error")
             btnStart.Text = "Start"
             Exit Sub
@@ -610,11 +610,12 @@ Partial Public Class frmOptimization
                         Try
                             ' This reads from character 8 up to just before the "@". Example: with
                             ' "@" at position 10, characters 8 and 9 are read. A parse failure
-                            ' here is swallowed and Name stays "".
+                            ' here is rethrown, and CalErr turns it into the 1e20 penalty.
                             Dim seg As Integer = Integer.Parse(Mid(dgvObject.Item(6, idx - 1).Value.ToString, 8, idx2 - 8))
                             Name = frmEditor2.CtrlDrawer1.GenerateRevolveObjectInTP(objectNumber, seg, dgvObject.Item(2, idx - 1).Value.ToString)
 
                         Catch ex As Exception
+                            Throw
                         End Try
 
                         

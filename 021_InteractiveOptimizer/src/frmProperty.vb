@@ -25,7 +25,7 @@ Public Class frmProperty
     ''' and its stored column widths, alive for reuse.
     ''' </summary>
     Private Sub frmProperty_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If e.CloseReason <> CloseReason.MdiFormClosing Then
+        If e.CloseReason = CloseReason.UserClosing Then
             e.Cancel = True
             Me.WindowState = FormWindowState.Minimized
         End If
@@ -906,6 +906,7 @@ SkipFacet:
                     frmEditor2.CtrlDrawer1.RemoveVariable(Me.EditingItem, VarID, dgvProperty.Item(0, i).Value)
                     frmEditor2.CtrlDrawer1.RemovePickup(Me.EditingItem, GetPickupTypeID(dgvProperty.Item(0, i).Value.ToString))
                     VariableList = frmEditor2.CtrlDrawer1.GetVariables(Me.EditingItem)  'Copy from ctrlDrawer1.Pickup to be display.
+                    PickupPool = frmEditor2.CtrlDrawer1.GetPickups
                     dgvProperty.Item(3, i).Value = 0.0
                     dgvProperty.Item(4, i).Value = 0.0
                     dgvProperty.Item(3, i).ReadOnly = True

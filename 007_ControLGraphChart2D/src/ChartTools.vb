@@ -1,6 +1,6 @@
 Option Explicit On
 Option Strict On
-Module Module1
+Module ChartTools
 
     ''' <summary>
     ''' TickValue holds Vmin, then the step multiples strictly between Vmin and Vmax, then Vmax.
@@ -123,7 +123,7 @@ Module Module1
         t = Math.Abs(dlyExpMin.c)
         If t >= 8.0# Then
             dlyExpStep.order = dlyExpMin.order + 1
-            dlyExpStep.c = Math.Sign(dlyExpMin.c) * CInt(1)
+            dlyExpStep.c = Math.Sign(dlyExpMin.c)
         ElseIf t >= 7.5 Then
             dlyExpStep.order = dlyExpMin.order
             dlyExpStep.c = CSng((Math.Sign(dlyExpMin.c) * 7.5))
@@ -148,12 +148,15 @@ Module Module1
         dblVtick(0) = Vmin
         intCnt1 = 1
         Dim dblTmpVal As Double
+        Dim dblStepK As Double
         ' The loop moves to the first multiple above Vmin, so ValueStart is the largest multiple
         ' not above Vmin. Example: Vmin 3, Vmax 47 and step 10 give ValueStart 0, ticks 3, 10, 20,
         ' 30, 40, 47 and ValueEnd 50.
-        dblTmpVal = CInt(Vmin / (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))) * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
+        dblStepK = Math.Round(Vmin / (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)))
+        dblTmpVal = dblStepK * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
         While dblTmpVal <= Vmin
-            dblTmpVal = dblTmpVal + dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
+            dblStepK = dblStepK + 1
+            dblTmpVal = dblStepK * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
         End While
         GenerateLinearTick.ValueStart = dblTmpVal - dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
         ' Vmax is appended after the loop, so the strict < keeps it from being added twice.
@@ -161,7 +164,8 @@ Module Module1
             ReDim Preserve dblVtick(intCnt1)
             dblVtick(intCnt1) = dblTmpVal
             intCnt1 = intCnt1 + 1
-            dblTmpVal = dblTmpVal + dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
+            dblStepK = dblStepK + 1
+            dblTmpVal = dblStepK * (dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order))
         End While
         GenerateLinearTick.ValueEnd = dblTmpVal
         GenerateLinearTick.ValueStep = dlyExpStep.c * Math.Pow(10.0#, dlyExpStep.order)
