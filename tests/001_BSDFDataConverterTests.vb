@@ -412,9 +412,9 @@ Public Class BSDFConverterExportTests
         Assert.Equal("SAVE-DATA", lines.Last())
         Dim row = lines.First(Function(l) l.StartsWith("300" & vbTab & "0.55" & vbTab & "0" & vbTab)).Split(vbTab(0))
         Dim s = gData_Drawn.SphereData(0, 0)
-        Assert.Equal(s.Value_A, Double.Parse(row(12), Globalization.CultureInfo.InvariantCulture), 4)
-        Assert.Equal(s.Value_g, Double.Parse(row(15), Globalization.CultureInfo.InvariantCulture), 4)
-        Assert.Equal(1 - Double.Parse(s.IntegrateValue_Expect_ABg.ToString()), Double.Parse(row(4), Globalization.CultureInfo.InvariantCulture), 4)
+        Assert.Equal(s.Value_A, Double.Parse(row(12), Globalization.CultureInfo.InvariantCulture), 0.0001)
+        Assert.Equal(s.Value_g, Double.Parse(row(15), Globalization.CultureInfo.InvariantCulture), 0.0001)
+        Assert.Equal(1 - Double.Parse(s.IntegrateValue_Expect_ABg.ToString()), Double.Parse(row(4), Globalization.CultureInfo.InvariantCulture), 0.0001)
         Assert.Equal(2, lines.Count(Function(l) l.StartsWith("300" & vbTab)))
     End Sub
 
