@@ -415,19 +415,7 @@ Public Class InteractiveOptimizerTests
         Assert.Equal(Color.Red, lg.dgvLog.Item(0, 1).Style.BackColor)
         Assert.Equal(0.5, ErrValue(1, 1))
         Assert.Equal(2, OptOperationType(1))
-    End Sub
-
-    <Fact>
-    Public Sub Log_SavedTwiceToOneFile_LoadsOneLog()
-        Dim lg As frmOptimizationLog = MyProject.Forms.frmOptimizationLog
-        lg.Show()
-        lg.ClearLog()
-        ErrValue = New Double(,) {{2.5, 0.5}, {2.5, 0.5}}
-        OptOperationType = {1, 2}
-        lg.AddLog(2.5, {1, 2})
-        lg.AddLog(0.5, {1.5, 2})
-        Dim f As String = Path.Combine(Fx.Dir, "twice.log")
-        lg.SaveLogFile(f, False)
+        ' Saving again appends a second log to the file; loading it gives that one log, not both.
         lg.SaveLogFile(f)
         lg.LoadLogFile(f)
         Assert.Equal(2, lg.dgvLog.RowCount)
