@@ -337,11 +337,7 @@ Partial Public Class frmOptimization
             ' The bitmap is read through a stream opened with FileShare.Delete and then copied, so
             ' the preview does not rely on the closed stream. Any failure leaves the preview
             ' empty.
-            Using aFS As New FileStream(aSinglerunBMPFiles(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
-                Using aBmp As Bitmap = CType(Bitmap.FromStream(aFS), Bitmap)
-                    frmOptimizationLog.zpbPreview.Image = New Bitmap(aBmp)
-                End Using
-            End Using
+            frmOptimizationLog.zpbPreview.Image = frmOptimizationLog.LoadBitmapCopy(aSinglerunBMPFiles(0))
         Catch ex As Exception
         End Try
 

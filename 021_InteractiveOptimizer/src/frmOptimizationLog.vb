@@ -288,16 +288,7 @@ Public Class frmOptimizationLog
                 ' Setting Value can raise ValueChanged, which loads flist(Value) as well.
                 TrackBar1.Value = 0
 
-                Dim fs As FileStream
-                Dim bmp As Bitmap
-                ' FileShare.Delete lets other processes delete or rename the file while it is open
-                ' here.
-                fs = New FileStream(flist(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
-                Using img As Image = Image.FromStream(fs)
-                    bmp = New Bitmap(img)
-                End Using
-                fs.Close()
-                SetPreviewImage(bmp)
+                SetPreviewImage(LoadBitmapCopy(flist(0)))
                 txtID.Text = (e.RowIndex + 1)
                 txtPath.Text = Path.GetDirectoryName(flist(0))
                 txtFileName.Text = Path.GetFileName(flist(0))
@@ -342,14 +333,7 @@ Public Class frmOptimizationLog
             TrackBar1.Minimum = 0
             TrackBar1.Value = 0
 
-            Dim fs As FileStream
-            Dim bmp As Bitmap
-            fs = New FileStream(flist(0), FileMode.Open, FileAccess.Read, FileShare.Delete)
-            Using img As Image = Image.FromStream(fs)
-                bmp = New Bitmap(img)
-            End Using
-            fs.Close()
-            SetPreviewImage(bmp)
+            SetPreviewImage(LoadBitmapCopy(flist(0)))
             txtID.Text = (e.RowIndex + 1)
             txtPath.Text = Path.GetDirectoryName(flist(0))
             txtFileName.Text = Path.GetFileName(flist(0))
@@ -373,8 +357,12 @@ Public Class frmOptimizationLog
         zpbPreview.ZoomAll()
     End Sub
 
-    Private Function LoadBitmapCopy(fnm As String) As Bitmap
-        Using fs As New FileStream(fnm, FileMode.Open, FileAccess.Read, FileShare.Read)
+    ''' <summary>
+    ''' A copy of the bitmap in fnm, so the file is not kept locked. FileShare.Delete lets other
+    ''' processes delete or rename the file while it is open here.
+    ''' </summary>
+    Friend Function LoadBitmapCopy(fnm As String) As Bitmap
+        Using fs As New FileStream(fnm, FileMode.Open, FileAccess.Read, FileShare.Delete)
             Using img As Image = Image.FromStream(fs)
                 Return New Bitmap(img)
             End Using
