@@ -112,6 +112,8 @@ Public Class TextureGeneratorTests
     Dim tm = Generate(Uniform(clsDensityMap.DistributionTypes.Grid))
     Dim file = IO.Path.GetTempFileName()
     Dim messages As New List(Of String)
+    ' A dot of a shape the file has no code for is left out, and the cells saved after it still load.
+    Dots(tm, 1, 0)(0).Shape = CType(0, clsShapeInfo.ShapeTypes)
     tm.ExportSollaTorTextureFile(file)
     Dim back As New clsTextureMap
     AddHandler back.PostMessage, Sub(msg, type, v1, v2) messages.Add(msg & ":" & type)

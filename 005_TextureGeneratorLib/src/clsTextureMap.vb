@@ -351,7 +351,7 @@ Partial Public Class clsTextureMap
 
                                 Dim type As Integer
                                 ' Only spheres and thin cones have a type code in the file, 3 and
-                                ' 2.
+                                ' 2. Other dots are left out, as a blank line would end the import.
                                 Select Case d.ShapeInfo.ShapeType
                                     Case clsShapeInfo.ShapeTypes.Sphere
                                         type = 3
@@ -374,7 +374,7 @@ Partial Public Class clsTextureMap
 
                                 End Select
 
-                                wr.WriteLine(strTrace)
+                                If strTrace <> "" Then wr.WriteLine(strTrace)
 
                             End If
                         Next
