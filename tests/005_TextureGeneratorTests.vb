@@ -154,12 +154,17 @@ Public Class TextureGeneratorTests
   End Sub
 
   <Fact>
-  Public Sub EffectiveDensityOfAUniformMapIsUniform()
+  Public Sub EffectiveDensityKeepsTheCellValues()
     Dim map = Uniform(clsDensityMap.DistributionTypes.Grid)
     map.UsingEffectiveDensityValue = True
     For Each c In {New Point(0, 0), New Point(0, 1), New Point(1, 0), New Point(1, 1)}
       Assert.Equal(0.3, map.GetSingleDensity(c.X, c.Y), 6)
     Next
+    ' At a cell's centre the fitted field gives the cell's own value, on reversed axes too.
+    Dim ramp = MakeMap(clsDensityMap.DistributionTypes.Grid, New Double(,) {{0.1, 0.2}, {0.3, 0.4}})
+    ramp.XAxisOrientation = clsDensityMap.Xdirection.Leftward : ramp.YAxisOrientation = clsDensityMap.Ydirection.Upward
+    ramp.UsingEffectiveDensityValue = True
+    Assert.Equal(0.2, ramp.GetXYDensity(-5, -15), 6)
   End Sub
 
   <Fact>

@@ -381,16 +381,17 @@ Public Class clsDensityMap
             For i = 0 To Xid - 1
                 SumWidth += mCellWidth(i)
             Next
-            ' This finds the cell center, measured from the signed origin. The fitted polynomial
-            ' uses offsets from the cell center, so dx and dy must be measured from there.
+            ' This finds the cell center, measured from the signed origin along the axis direction,
+            ' as GetCellIDbyPosition does. The fitted polynomial uses offsets from the cell center,
+            ' so dx and dy must be measured from there.
             SumWidth += 0.5 * mCellWidth(Xid)
-            Xorigin = (mXDirection * mOriginX) + SumWidth
+            Xorigin = mXDirection * (mOriginX + SumWidth)
             SumHeight = 0
             For j = 0 To YId - 1
                 SumHeight += mCellHeight(j)
             Next
             SumHeight += 0.5 * mCellHeight(YId)
-            yOrigin = (mYDirection * mOriginY) + SumHeight
+            yOrigin = mYDirection * (mOriginY + SumHeight)
             dx = Xpos - Xorigin
             dy = Ypos - yOrigin
             '-----pass the coefficients to the density function
