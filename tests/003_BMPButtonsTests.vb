@@ -45,8 +45,11 @@ Public Class BMPButtonsTests
     Dim clicked As New List(Of String)
     AddHandler c.ClickOnLayer, Sub(n) clicked.Add(n)
     Dim at = New MouseEventArgs(MouseButtons.Left, 1, 20, 20, 0)
+    Dim before = CType(GetType(ctrlBitmapButtons).GetField("mBG", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(c), Bitmap)
 
     Fire(c, "OnMouseMove", at)
+    ' The background the hover replaced has been released.
+    Assert.Throws(Of ArgumentException)(Function() before.Width)
     Assert.Equal(Color.Yellow.ToArgb(), PixelAt(c, 20, 20))
     Fire(c, "OnMouseClick", at)
     Assert.True(c.GetLayerStatus("a"))

@@ -240,6 +240,7 @@ Public Class ctrlBitmapButtons
         If mLayer Is Nothing Then Exit Sub
 
         ' The background is sized to the control and rebuilt whole on every state or hover change.
+        If mBG IsNot Nothing Then mBG.Dispose()
         mBG = New Bitmap(Width, Height)
         Dim BM As Bitmap
         Dim g As Graphics
@@ -291,6 +292,7 @@ Public Class ctrlBitmapButtons
                 imgAttr.SetColorKey(mColorKey, mColorKey)
                 ' Both position and size are scaled, and then rounded to whole pixels.
                 g.DrawImage(BM, New Rectangle(New Point(ImX + mLayer(n).Location.X * ScaleX, ImY + mLayer(n).Location.Y * ScaleY), New Size(BM.Size.Width * ScaleX, BM.Size.Height * ScaleY)), 0, 0, BM.Width, BM.Height, GraphicsUnit.Pixel, imgAttr)
+                imgAttr.Dispose()
 
             End With
         Next
@@ -422,6 +424,9 @@ Public Class ctrlBitmapButtons
         imgAttr.SetColorKey(mColorKey, mColorKey)
         g.DrawImage(mBG, New Rectangle(0, 0, mBG.Width, mBG.Height), 0, 0, mBG.Width, mBG.Height, GraphicsUnit.Pixel, imgAttr)
         gg.DrawImage(bg, 0, 0)
+        imgAttr.Dispose()
+        g.Dispose()
+        bg.Dispose()
     End Sub
 
     Private Sub ctrlBitmapButtons_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
