@@ -57,5 +57,14 @@ Public Class AngularCompassTests
       Assert.NotEqual(c.BackColor.ToArgb(), bmp.GetPixel(110, 160).ToArgb())
       Assert.Equal(c.BackColor.ToArgb(), bmp.GetPixel(150, 150).ToArgb())
     End Using
+    ' A click off the lines selects the last hovered line, which follows a delete or a clear.
+    Dim offLine = New MouseEventArgs(MouseButtons.Left, 1, 150, 150, 0)
+    Fire(c, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 110, 160, 0))
+    c.DeleteAngle(180)
+    Fire(c, "OnMouseClick", offLine)
+    Assert.Equal("90", c.GetSelectAngle())
+    c.ClearAngles()
+    Fire(c, "OnMouseClick", offLine)
+    Assert.Equal("0", c.GetSelectAngle())
   End Sub
 End Class

@@ -101,6 +101,7 @@ Public Class InteractiveAngularSelector
                         ReDim Preserve mAngle(mAngle.Length - 2)
                     End If
                     If i <= mSelectedID Then mSelectedID -= 1
+                    If i <= mMouseOnID Then mMouseOnID -= 1
                     DrawCompass()
                     Me.Refresh()
 
@@ -126,6 +127,7 @@ Public Class InteractiveAngularSelector
         ReDim mAngle(0)
         mAngle(0) = 0
         mSelectedID = 0
+        mMouseOnID = 0
         DrawCompass()
         Me.Refresh()
     End Sub
