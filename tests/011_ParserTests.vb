@@ -16,6 +16,7 @@ Public Class ParserTests
     Assert.Equal("Unbalanced Parenthesis", Assert.ThrowsAny(Of Exception)(Function() p.Evaluate("(1+2")).Message)
     Assert.Equal("Undefined Variable", Assert.ThrowsAny(Of Exception)(Function() p.Evaluate("b+1")).Message)
     Assert.Equal("Divided By Zero", Assert.ThrowsAny(Of Exception)(Function() p.Evaluate("1/0")).Message)
+    Assert.Equal("Unbalanced Parenthesis", Assert.ThrowsAny(Of Exception)(Function() p.Evaluate("max(1,2")).Message)
   End Sub
 
   <Fact>

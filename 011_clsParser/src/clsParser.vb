@@ -252,6 +252,8 @@ Public Class clsParser
         ' Commas are not delimiters for GetToken, so arguments are split here on raw text. Only
         ' commas outside nested brackets separate: "max(min(1,2),3)" gives "min(1,2)" and "3".
         While Not (c = ")" And pcnt = 0)
+          ' Mid past the end gives "", so a missing closing bracket ends the scan here.
+          If c = "" Then Throw New Exception("Unbalanced Parenthesis")
           If c = "," And pcnt = 0 Then
             args_idx += 1
             ReDim Preserve args(args_idx)
