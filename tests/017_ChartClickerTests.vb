@@ -162,4 +162,14 @@ Public Class ChartClickerTests
       Assert.False(ci.InForbidenarea(pb, New Point(0, 0), 0))
     End Using
   End Sub
+
+  <Fact>
+  Public Sub PolarLogScaleValueZeroHasNoPixel()
+    Dim ci As New clsPolarCoordinateInfo With {.OriginalImageWidth = 500, .OriginalImageHeight = 300, .YLogScale = True,
+      .OriginPoint = New PointF(250, 250), .RefPoint1 = New PointF(250, 50), .RefPoint2 = New PointF(350, 250),
+      .RefInput1 = New PointF(0, 10), .RefInput2 = New PointF(90, 1)}
+    Using pb As New PictureBox With {.Size = New Size(500, 300)}
+      Assert.Equal(New Point(0, 0), ci.ConvertXYToPBPos(pb, New PointF(0, 0)))
+    End Using
+  End Sub
 End Class

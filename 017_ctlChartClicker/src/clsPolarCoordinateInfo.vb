@@ -217,7 +217,8 @@ Public Class clsPolarCoordinateInfo
         End If
         TmpImgAR = (TargetPic.Width / TargetPic.Height)
 
-        If Double.IsNegativeInfinity(imgPnt.X) = True Or Double.IsNegativeInfinity(imgPnt.Y) = True Then
+        ' A log-scale value of 0 puts the point at an infinite radius, so X or Y is infinite or NaN.
+        If Double.IsInfinity(imgPnt.X) Or Double.IsInfinity(imgPnt.Y) Or Double.IsNaN(imgPnt.X) Or Double.IsNaN(imgPnt.Y) Then
             Return New Point(0, 0)
         End If
 
