@@ -317,6 +317,11 @@ Public Class TextureOptimizationTargetTests
             .btnFill.PerformClick()
             Assert.Equal(1.0, .dgvWeight(1, 1), 9)
             Assert.Equal(0.25, .dgvWeight(2, 2), 9)
+            ' Clear on the weight tab clears the selected weight cells.
+            .dgvWeight.ClearSelection()
+            .dgvWeight.Rows(2).Cells(2).Selected = True
+            .btnClear.PerformClick()
+            Assert.Equal(0.0, .dgvWeight(2, 2))
             .TabControl1.SelectedIndex = 2
             .ctrlUnused.SetArrayData(New Integer(,) {{1, 1, 1}, {1, 1, 1}, {1, 1, 1}})
             .btnReset.PerformClick()

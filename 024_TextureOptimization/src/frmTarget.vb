@@ -8,11 +8,21 @@ Public Class frmTarget
     End Sub
 
     Private Sub btnClear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClear.Click
-        Dim pt() As Point = dgvTarget.GetSelectedCellIndex
+        If TabControl1.SelectedIndex = 2 Then Return
+
+        Dim dgv As ctrlGrid.ctrlGridView
+
+        If TabControl1.SelectedIndex = 0 Then
+            dgv = dgvTarget
+        Else
+            dgv = dgvWeight
+        End If
+
+        Dim pt() As Point = dgv.GetSelectedCellIndex
 
         For i As Integer = 0 To UBound(pt)
 
-            dgvTarget.Expression(pt(i).X, pt(i).Y) = 0
+            dgv.Expression(pt(i).X, pt(i).Y) = 0
 
         Next
 
