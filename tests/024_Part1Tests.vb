@@ -62,6 +62,15 @@ Public Class TextureOptimizationEditorTests
             Assert.Equal(2.0, TextureRig.F.frmTarget.dgvTarget.GetCellDrawnWidth()(0))
             TextureRig.EditHeader(TextureRig.F.frmTexture.dgvDensityMap, -1, 1, "4")
             Assert.Equal("2", .GetRowHeaderString(0))
+            ' An empty size box leaves the grid as it is, and the origin, Gaussian fill and header
+            ' edit that read it do nothing.
+            TextureRig.F.frmTexture.txtSizeX.Text = ""
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal("2", .GetColumnHeaderString(0))
+            TextureRig.F.frmTexture.rbOrigin0.Checked = True
+            TextureRig.F.frmTexture.rbGaussian.Checked = True
+            TextureRig.F.frmTexture.btnFill.PerformClick()
+            TextureRig.EditHeader(TextureRig.F.frmTexture.dgvDensityMap, 1, -1, "3")
         End With
     End Sub
 End Class
@@ -185,6 +194,10 @@ Public Class TextureOptimizationDensityTests
         Assert.True(TextureRig.F.frmTexture.D3DMap.Visible)
         Assert.False(TextureRig.F.frmTexture.dgvDensityMap.Visible)
         TextureRig.F.frmTexture.chk3D.Checked = False
+        Assert.True(TextureRig.F.frmTexture.dgvDensityMap.Visible)
+        ' With no size the tick is undone and the grid stays.
+        TextureRig.F.frmTexture.txtSizeX.Text = ""
+        TextureRig.F.frmTexture.chk3D.Checked = True
         Assert.True(TextureRig.F.frmTexture.dgvDensityMap.Visible)
     End Sub
 

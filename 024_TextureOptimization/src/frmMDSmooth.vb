@@ -142,8 +142,13 @@ Public Class frmMDSmooth
 
         Dim origx As Double
         Dim origy As Double
-        Dim sizex As Double = frmTexture.txtSizeX.Text
-        Dim sizey As Double = frmTexture.txtSizeY.Text
+        Dim sizex, sizey As Double
+        Try
+            sizex = frmTexture.txtSizeX.Text
+            sizey = frmTexture.txtSizeY.Text
+        Catch ex As Exception
+            Exit Sub
+        End Try
         For Each ctl As Control In frmTexture.GroupBox5.Controls
             If TypeOf ctl Is RadioButton Then
                 Dim rb1 As RadioButton = ctl

@@ -22,8 +22,12 @@ Partial Public Class frmTexture
         dgvDensityMap.RowCount = newCellnumY
         dgvDensityMap.CellWidth = 60
         Dim sizex, sizey As Double
-        sizex = txtSizeX.Text
-        sizey = txtSizeY.Text
+        Try
+            sizex = txtSizeX.Text
+            sizey = txtSizeY.Text
+        Catch ex As Exception
+            Exit Sub
+        End Try
 
         Dim lenx, leny, tmplen As Double
         Dim i, j As Int32

@@ -494,10 +494,14 @@ Partial Public Class frmTexture
             dencellwidth = dgvDensityMap.GetCellDrawnWidth()
             dencellheight = dgvDensityMap.GetCellDrawnHeight
 
-            Sizex = CDbl(Me.txtSizeX.Text)
-            SizeY = CDbl(Me.txtSizeY.Text)
-            Corner = CDbl(Me.txtCornerValue.Text)
-            CenterV = CDbl(Me.txtCenterValue.Text)
+            Try
+                Sizex = CDbl(Me.txtSizeX.Text)
+                SizeY = CDbl(Me.txtSizeY.Text)
+                Corner = CDbl(Me.txtCornerValue.Text)
+                CenterV = CDbl(Me.txtCenterValue.Text)
+            Catch ex As Exception
+                Exit Sub
+            End Try
             Lx = Sizex / 2
             Ly = SizeY / 2
             ' SigmaG is chosen so that the falloff reaches Corner at distance

@@ -55,12 +55,18 @@ Partial Public Class frmTexture
                 ReDim MapDrawZ(dgvDensityMap.ColumnCount - 1, dgvDensityMap.RowCount - 1)
 
                 'Calculate the MapDrawXY: the unit of MapDraw is m at the begining.
-                MapDrawShift = -0.5 * CDbl(txtSizeX.Text)
-                MapDrawShift2 = -0.5 * CDbl(txtSizeY.Text)
-                ' The longer side is scaled to 10 units so the map fits the view at any size. Size
-                ' X 20 and size Y 5 give a scale of 0.5, so X spans -5 to 5 and Y spans -1.25 to
-                ' 1.25.
-                MapDrawScale = 10 / CDbl(Math.Max(CDbl(txtSizeX.Text), CDbl(txtSizeY.Text)))
+                Try
+                    MapDrawShift = -0.5 * CDbl(txtSizeX.Text)
+                    MapDrawShift2 = -0.5 * CDbl(txtSizeY.Text)
+                    ' The longer side is scaled to 10 units so the map fits the view at any size.
+                    ' Size X 20 and size Y 5 give a scale of 0.5, so X spans -5 to 5 and Y spans
+                    ' -1.25 to 1.25.
+                    MapDrawScale = 10 / CDbl(Math.Max(CDbl(txtSizeX.Text), CDbl(txtSizeY.Text)))
+                Catch ex As Exception
+                    ' Non-numeric size text unticks the box, which shows the grid again.
+                    chk3D.Checked = False
+                    Exit Sub
+                End Try
 
                 dencellwidth = dgvDensityMap.GetCellDrawnWidth
                 dencellheight = dgvDensityMap.GetCellDrawnHeight
@@ -392,27 +398,31 @@ Partial Public Class frmTexture
         Dim NC As Integer = dgvDensityMap.ColumnCount
         Dim DensityCellColWidth(NC - 1) As Double
         Dim TotalWidth As Double = 0
-        If ColID = dgvDensityMap.ColumnCount - 1 Then
-            For j As Integer = 1 To NC - 1
-                DensityCellColWidth(j) = CDbl(dgvDensityMap.GetColumnHeaderString(j))
-                TotalWidth += DensityCellColWidth(j)
-            Next
-            ' With size 10 and three columns, setting columns 0 and 1 to 3 and 4 leaves 3 for
-            ' column 2.
-            DensityCellColWidth(0) = CDbl(txtSizeX.Text) - TotalWidth
-            dgvDensityMap.SetColumnHeaderString(0, Format(DensityCellColWidth(0), "0.####"))
-            ' The header has already been written with the unclamped remainder, so it can show a
-            ' negative width while the drawn width becomes 0.
-            If DensityCellColWidth(0) < 0 Then DensityCellColWidth(0) = 0  'Set the min value. The negative value is possible since there is only approximate result.
-        Else
-            For j As Integer = 0 To NC - 2
-                DensityCellColWidth(j) = CDbl(dgvDensityMap.GetColumnHeaderString(j))
-                TotalWidth += DensityCellColWidth(j)
-            Next
-            DensityCellColWidth(NC - 1) = CDbl(txtSizeX.Text) - TotalWidth
-            dgvDensityMap.SetColumnHeaderString(NC - 1, Format(DensityCellColWidth(NC - 1), "0.####"))
-            If DensityCellColWidth(NC - 1) < 0 Then DensityCellColWidth(NC - 1) = 0  'Set the min value. The negative value is possible since there is only approximate result.
-        End If
+        Try
+            If ColID = dgvDensityMap.ColumnCount - 1 Then
+                For j As Integer = 1 To NC - 1
+                    DensityCellColWidth(j) = CDbl(dgvDensityMap.GetColumnHeaderString(j))
+                    TotalWidth += DensityCellColWidth(j)
+                Next
+                ' With size 10 and three columns, setting columns 0 and 1 to 3 and 4 leaves 3 for
+                ' column 2.
+                DensityCellColWidth(0) = CDbl(txtSizeX.Text) - TotalWidth
+                dgvDensityMap.SetColumnHeaderString(0, Format(DensityCellColWidth(0), "0.####"))
+                ' The header has already been written with the unclamped remainder, so it can show a
+                ' negative width while the drawn width becomes 0.
+                If DensityCellColWidth(0) < 0 Then DensityCellColWidth(0) = 0  'Set the min value. The negative value is possible since there is only approximate result.
+            Else
+                For j As Integer = 0 To NC - 2
+                    DensityCellColWidth(j) = CDbl(dgvDensityMap.GetColumnHeaderString(j))
+                    TotalWidth += DensityCellColWidth(j)
+                Next
+                DensityCellColWidth(NC - 1) = CDbl(txtSizeX.Text) - TotalWidth
+                dgvDensityMap.SetColumnHeaderString(NC - 1, Format(DensityCellColWidth(NC - 1), "0.####"))
+                If DensityCellColWidth(NC - 1) < 0 Then DensityCellColWidth(NC - 1) = 0  'Set the min value. The negative value is possible since there is only approximate result.
+            End If
+        Catch ex As Exception
+            Exit Sub
+        End Try
 
         dgvDensityMap.SetCellDrawnWidth(DensityCellColWidth)
         dgvDensityMap.Refresh()
@@ -485,23 +495,27 @@ Partial Public Class frmTexture
         Dim NR As Integer = dgvDensityMap.RowCount
         Dim DensityCellRowHeight(NR - 1) As Double
         Dim TotalHeight As Double = 0
-        If RowID = dgvDensityMap.RowCount - 1 Then
-            For j As Integer = 1 To NR - 1
-                DensityCellRowHeight(j) = CDbl(dgvDensityMap.GetRowHeaderString(j))
-                TotalHeight += DensityCellRowHeight(j)
-            Next
-            DensityCellRowHeight(0) = CDbl(txtSizeY.Text) - TotalHeight
-            dgvDensityMap.SetRowHeaderString(0, Format(DensityCellRowHeight(0), "0.####"))
-            If DensityCellRowHeight(0) < 0 Then DensityCellRowHeight(0) = 0  'Set the min value. The negative value is possible since there is only approximate result.
-        Else
-            For j As Integer = 0 To NR - 2
-                DensityCellRowHeight(j) = CDbl(dgvDensityMap.GetRowHeaderString(j))
-                TotalHeight += DensityCellRowHeight(j)
-            Next
-            DensityCellRowHeight(NR - 1) = CDbl(txtSizeY.Text) - TotalHeight
-            dgvDensityMap.SetRowHeaderString(NR - 1, Format(DensityCellRowHeight(NR - 1), "0.####"))
-            If DensityCellRowHeight(NR - 1) < 0 Then DensityCellRowHeight(NR - 1) = 0  'Set the min value. The negative value is possible since there is only approximate result.
-        End If
+        Try
+            If RowID = dgvDensityMap.RowCount - 1 Then
+                For j As Integer = 1 To NR - 1
+                    DensityCellRowHeight(j) = CDbl(dgvDensityMap.GetRowHeaderString(j))
+                    TotalHeight += DensityCellRowHeight(j)
+                Next
+                DensityCellRowHeight(0) = CDbl(txtSizeY.Text) - TotalHeight
+                dgvDensityMap.SetRowHeaderString(0, Format(DensityCellRowHeight(0), "0.####"))
+                If DensityCellRowHeight(0) < 0 Then DensityCellRowHeight(0) = 0  'Set the min value. The negative value is possible since there is only approximate result.
+            Else
+                For j As Integer = 0 To NR - 2
+                    DensityCellRowHeight(j) = CDbl(dgvDensityMap.GetRowHeaderString(j))
+                    TotalHeight += DensityCellRowHeight(j)
+                Next
+                DensityCellRowHeight(NR - 1) = CDbl(txtSizeY.Text) - TotalHeight
+                dgvDensityMap.SetRowHeaderString(NR - 1, Format(DensityCellRowHeight(NR - 1), "0.####"))
+                If DensityCellRowHeight(NR - 1) < 0 Then DensityCellRowHeight(NR - 1) = 0  'Set the min value. The negative value is possible since there is only approximate result.
+            End If
+        Catch ex As Exception
+            Exit Sub
+        End Try
 
         dgvDensityMap.SetCellDrawnHeight(DensityCellRowHeight)
         dgvDensityMap.Refresh()
