@@ -320,6 +320,10 @@ Public Class TextureOptimizationTargetTests
             .txtScaleFactor.Text = "0.5"
             .btnScale.PerformClick()
             Assert.Equal(11.0, .dgvTarget(0, 0))
+            ' An empty scale or constant leaves the cell as it is.
+            .txtScaleFactor.Text = "" : .btnScale.PerformClick()
+            .rbConstantValue.Checked = True : .txtConstantValue.Text = "" : .btnFill.PerformClick()
+            Assert.Equal(11.0, .dgvTarget(0, 0))
             .btnClear.PerformClick()
             Assert.Equal(0.0, .dgvTarget(0, 0))
             Assert.Equal(12.0, .dgvTarget(1, 0))
@@ -330,6 +334,8 @@ Public Class TextureOptimizationTargetTests
             .btnFill.PerformClick()
             Assert.Equal(1.0, .dgvWeight(1, 1), 9)
             Assert.Equal(0.25, .dgvWeight(2, 2), 9)
+            .txtCenterValue.Text = "" : .btnFill.PerformClick()
+            Assert.Equal(1.0, .dgvWeight(1, 1), 9)
             ' Clear on the weight tab clears the selected weight cells.
             .dgvWeight.ClearSelection()
             .dgvWeight.Rows(2).Cells(2).Selected = True

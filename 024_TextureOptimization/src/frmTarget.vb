@@ -48,11 +48,15 @@ Public Class frmTarget
 
 
             Dim pt() As Point = dgv.GetSelectedCellIndex
-            For i As Integer = 0 To UBound(pt)
+            Try
+                For i As Integer = 0 To UBound(pt)
 
-                dgv.Expression(pt(i).X, pt(i).Y) = txtConstantValue.Text
+                    dgv.Expression(pt(i).X, pt(i).Y) = txtConstantValue.Text
 
-            Next
+                Next
+            Catch ex As Exception
+
+            End Try
         Else
 
             ' filling gaussian
@@ -60,8 +64,13 @@ Public Class frmTarget
             Dim colNum As Double = txtColNum.Text
             Dim rowNum As Double = txtRowNum.Text
 
-            Dim cornerValue As Double = txtCornerValue.Text
-            Dim centerValue As Double = txtCenterValue.Text
+            Dim cornerValue, centerValue As Double
+            Try
+                cornerValue = txtCornerValue.Text
+                centerValue = txtCenterValue.Text
+            Catch ex As Exception
+                Exit Sub
+            End Try
 
 
             Dim colMiddle As Double = colNum / 2
@@ -175,13 +184,17 @@ Public Class frmTarget
         End If
 
         Dim pt() As Point = dgv.GetSelectedCellIndex
-        For i As Integer = 0 To UBound(pt)
+        Try
+            For i As Integer = 0 To UBound(pt)
 
-            ' The scale text is converted to a number on every multiply. Non-numeric text raises
-            ' an exception partway through the selection.
-            dgv.Expression(pt(i).X, pt(i).Y) = dgv.Expression(pt(i).X, pt(i).Y) * txtScaleFactor.Text
+                ' The scale text is converted to a number on every multiply. Non-numeric text
+                ' throws at the first cell, before any is changed, and the Catch ends the scale.
+                dgv.Expression(pt(i).X, pt(i).Y) = dgv.Expression(pt(i).X, pt(i).Y) * txtScaleFactor.Text
 
-        Next
+            Next
+        Catch ex As Exception
+
+        End Try
 
 
     End Sub
