@@ -62,6 +62,15 @@ Public Class TextureOptimizationEditorTests
             Assert.Equal(2.0, TextureRig.F.frmTarget.dgvTarget.GetCellDrawnWidth()(0))
             TextureRig.EditHeader(TextureRig.F.frmTexture.dgvDensityMap, -1, 1, "4")
             Assert.Equal("2", .GetRowHeaderString(0))
+            ' An empty size box leaves the grid as it is, and the origin, Gaussian fill and header
+            ' edit that read it do nothing.
+            TextureRig.F.frmTexture.txtSizeX.Text = ""
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal("2", .GetColumnHeaderString(0))
+            TextureRig.F.frmTexture.rbOrigin0.Checked = True
+            TextureRig.F.frmTexture.rbGaussian.Checked = True
+            TextureRig.F.frmTexture.btnFill.PerformClick()
+            TextureRig.EditHeader(TextureRig.F.frmTexture.dgvDensityMap, 1, -1, "3")
         End With
     End Sub
 End Class
@@ -186,6 +195,10 @@ Public Class TextureOptimizationDensityTests
         Assert.False(TextureRig.F.frmTexture.dgvDensityMap.Visible)
         TextureRig.F.frmTexture.chk3D.Checked = False
         Assert.True(TextureRig.F.frmTexture.dgvDensityMap.Visible)
+        ' With no size the tick is undone and the grid stays.
+        TextureRig.F.frmTexture.txtSizeX.Text = ""
+        TextureRig.F.frmTexture.chk3D.Checked = True
+        Assert.True(TextureRig.F.frmTexture.dgvDensityMap.Visible)
     End Sub
 
     <Fact>
@@ -307,6 +320,10 @@ Public Class TextureOptimizationTargetTests
             .txtScaleFactor.Text = "0.5"
             .btnScale.PerformClick()
             Assert.Equal(11.0, .dgvTarget(0, 0))
+            ' An empty scale or constant leaves the cell as it is.
+            .txtScaleFactor.Text = "" : .btnScale.PerformClick()
+            .rbConstantValue.Checked = True : .txtConstantValue.Text = "" : .btnFill.PerformClick()
+            Assert.Equal(11.0, .dgvTarget(0, 0))
             .btnClear.PerformClick()
             Assert.Equal(0.0, .dgvTarget(0, 0))
             Assert.Equal(12.0, .dgvTarget(1, 0))
@@ -317,6 +334,13 @@ Public Class TextureOptimizationTargetTests
             .btnFill.PerformClick()
             Assert.Equal(1.0, .dgvWeight(1, 1), 9)
             Assert.Equal(0.25, .dgvWeight(2, 2), 9)
+            .txtCenterValue.Text = "" : .btnFill.PerformClick()
+            Assert.Equal(1.0, .dgvWeight(1, 1), 9)
+            ' Clear on the weight tab clears the selected weight cells.
+            .dgvWeight.ClearSelection()
+            .dgvWeight.Rows(2).Cells(2).Selected = True
+            .btnClear.PerformClick()
+            Assert.Equal(0.0, .dgvWeight(2, 2))
             .TabControl1.SelectedIndex = 2
             .ctrlUnused.SetArrayData(New Integer(,) {{1, 1, 1}, {1, 1, 1}, {1, 1, 1}})
             .btnReset.PerformClick()
