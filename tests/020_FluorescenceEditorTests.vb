@@ -244,6 +244,12 @@ Public Class FluorescenceEditorTests
         Assert.Equal(em, F.wbEm.GetCtrlPnt())
         Assert.Equal(s, F.wbS.GetCtrlPnt())
         FluoXy(FluoColor(F.wbS), F.ToolStripStatusLabel4.Text)
+        ' A file that holds any other type is refused, not read.
+        Using st As New FileStream(fn, FileMode.Create)
+            Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            bf.Serialize(st, New ArrayList From {"fluodata", New Version(1, 2)})
+        End Using
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() F.LoadFile(fn))
         File.Delete(fn)
     End Sub
 

@@ -389,6 +389,7 @@ Partial Public Class frmMain
         Dim stream As FileStream = New FileStream(fName, FileMode.OpenOrCreate)
         Dim objs As New ArrayList
         Dim formatter As New BinaryFormatter
+        formatter.Binder = New FluBinder
 
         objs = CType(formatter.Deserialize(stream), ArrayList)
 
@@ -415,6 +416,29 @@ Partial Public Class frmMain
             End Select
         Next
     End Sub
+
+    ''' <summary>
+    ''' Lets LoadFile read only the types a saved .flu holds: the list, the curve data with its
+    ''' points, pictures and reference points, and the culture that a VB Collection keeps with its
+    ''' items. A file holding any other type is refused with a SerializationException.
+    ''' </summary>
+    Private Class FluBinder
+        Inherits SerializationBinder
+
+        Private Shared ReadOnly Allowed() As Type = {GetType(ArrayList), GetType(clsData), GetType(clsSliceData), _
+            GetType(Microsoft.VisualBasic.Collection), GetType(ctlChartClicker.ctlChartClicker.clsDataPnt), GetType(Bitmap), GetType(PointF)}
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            For Each t As Type In Allowed
+                If t.FullName = typeName Then Return t
+            Next
+            If typeName.StartsWith("System.Globalization.") Then
+                Dim g As Type = GetType(Globalization.CultureInfo).Assembly.GetType(typeName)
+                If g IsNot Nothing Then Return g
+            End If
+            Throw New SerializationException("A .flu file does not hold " & typeName)
+        End Function
+    End Class
 
 #End Region
 
