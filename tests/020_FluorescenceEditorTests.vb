@@ -213,6 +213,17 @@ Public Class FluorescenceEditorTests
     End Sub
 
     <Fact>
+    Public Sub AbsorbedColorInfo_LeavesTheTargetRatio_WhenTheAbsorptionClipsTheSource()
+        ' A's first half clips a flat S to 0, so the first guess leaves 0.496 of S, not 0.2.
+        Dim wv() As Double = {0.4, 0.5, 0.6, 0.7}
+        Dim src As New clsColorInfo(wv, New Double() {1, 1, 1, 1})
+        Dim ab As New clsColorInfo(wv, New Double() {20, 20, 0.1, 0.1})
+        Dim m As MethodInfo = GetType(frmMain).GetMethod("GetAbsorbedColorInfo", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim r As clsColorInfo = m.Invoke(F, New Object() {src, ab, 0.2})
+        Assert.Equal(0.2, r.GetAllIntegrationValue() / src.GetAllIntegrationValue(), 2)
+    End Sub
+
+    <Fact>
     Public Sub EvaluateButton_ShowsTheMixColoursFromAllResidueToNone()
         FluoDye(F)
         F.btnEvaluation.PerformClick()

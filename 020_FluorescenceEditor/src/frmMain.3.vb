@@ -44,7 +44,7 @@ Partial Public Class frmMain
                 OriginCI - (q_2 * SubCI)
             tMixInt_2 = MixCI_2.GetAllIntegrationValue
 
-            tr = q_1 + (TargetRatio - tMixInt / tSrcInt) * (tMixInt_2 / tSrcInt - tMixInt / tSrcInt) / 0.005
+            tr = q_1 + (TargetRatio - tMixInt / tSrcInt) / ((tMixInt_2 / tSrcInt - tMixInt / tSrcInt) / 0.005)
             MixCI = OriginCI - (tr * SubCI)
             tMixInt_1 = MixCI.GetAllIntegrationValue
             If (tMixInt_1 = 0) Then
