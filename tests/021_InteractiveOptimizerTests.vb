@@ -203,6 +203,11 @@ Public Class InteractiveOptimizerTests
         Assert.Equal({"Flux", "Sum", "1.0", "Screen", "0,0,0.5,1", "3"}, Enumerable.Range(0, 6).Select(Function(c) CStr(Opt.dgvOperand.Item(c, 0).Value)).ToArray())
         Assert.Equal("out", Opt.txtPath.Text)
         Assert.Equal("(define a 1)" & vbLf, Opt.PreScheme)
+        ' A file cut short before its end marker loads what it holds, and the load ends.
+        File.WriteAllLines(f, File.ReadAllLines(f).Where(Function(l) l <> "===Optimization form data end==="))
+        Opt.txtPath.Text = ""
+        Assert.True(Threading.Tasks.Task.Run(Sub() Opt.LoadDataFromFile(f)).Wait(20000))
+        Assert.Equal("out", Opt.txtPath.Text)
     End Sub
 
     <Fact>

@@ -30,8 +30,9 @@ Partial Public Class frmOptimization
       mManualUpdate = False
       linestr = sr.ReadLine
       ReDim datastr(1)
-      ' The end marker is matched exactly and differs in case from the start marker.
-      Do Until linestr = "===Optimization form data end==="
+      ' The end marker is matched exactly and differs in case from the start marker. The end of
+      ' the file, where ReadLine gives Nothing, also ends the block.
+      Do Until linestr Is Nothing OrElse linestr = "===Optimization form data end==="
          If InStr(linestr, "Pre-processor-afterscheme=", CompareMethod.Binary) > 0 Then
             linestr = sr.ReadLine  'Scheme-start
             If linestr <> "<scheme-start>" Then
