@@ -109,6 +109,18 @@ Public Class SurfacePropertyGeneratorTests
             ' A flat visible spectrum is near white and renders colours well.
             Assert.InRange(CDbl(.lblCRI.Text.Split("="c).Last()), 80.0, 100.0)
             Assert.InRange(CInt(.pbColorBlock.BackColor.G), 200, 255)
+            ' A point picked in the helper while a cell is selected joins the spectrum, and the chart
+            ' never shows one rebuilt from the half-written grid.
+            Dim shown As New List(Of PointF())
+            Dim onPaint As PaintEventHandler = Sub(o, e) shown.Add(SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData())
+            AddHandler .ctrlSpectrum.Paint, onPaint
+            .dgvWVs.CurrentCell = .dgvWVs.Item(0, 1)
+            GetType(frmWavelengthList).GetMethod("ctrlSpectrumHelper_DataPickedUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(SSPG.Forms.frmWavelengthList, {New PointF(0.5, 0.3)})
+            RemoveHandler .ctrlSpectrum.Paint, onPaint
+            Dim picked() As PointF = {New PointF(0.45, 1), New PointF(0.5, 0.3), New PointF(0.55, 1), New PointF(0.65, 1)}
+            Assert.NotEmpty(shown)
+            Assert.All(shown, Sub(d) Assert.Equal(picked, d))
+            Assert.Equal(4, .dgvWVs.RowCount)
             ' Leaving Table asks before it drops the points; from Rect it switches at once.
             .mSpectralType = ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType.Rect
             .cboSpectrumType.SelectedIndex = 2

@@ -125,7 +125,9 @@ Public Class frmMain
             frmAngSelector.UpdateCBoxSelector()
             frmWavelengthList.ctrlSpectrum.ClearData()
             frmWavelengthList.ctrlSpectrum.AddData(New PointF(0.547, 1))
+            frmWavelengthList.mdgvEventEnabled = False
             frmWavelengthList.UpdatedgvWVs()
+            frmWavelengthList.mdgvEventEnabled = True
             frm3DViewer.D3DCandelaPreview.PolarCutProfileAngle = 0
             frmAngularEditor.UpdateFrm3DViewer()
         End If

@@ -364,7 +364,9 @@ Partial Public Class frmWavelengthList
             Exit Sub
         End If
         ctrlSpectrum.AddData(PickedValue)
+        mdgvEventEnabled = False
         UpdatedgvWVs()
+        mdgvEventEnabled = True
         UpdatePBcolor()
     End Sub
 
