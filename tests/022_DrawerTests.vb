@@ -57,6 +57,17 @@ Public Class IrradianceDrawerTests
     Assert.Equal(New Double() {1, 11, 21}, d._GetProfileArrayY(right))
     d._ShowMap(Ramp(4, 3))
     Assert.Equal(New Double() {3, 13, 23}, d._GetProfileArrayY(right))
+    ' With scale labels the scale follows the zoom: twice the zoom shows half of each length, and
+    ' three times with the mouse at the far corner shows the middle third.
+    d.ShowScaleLabelOrNot = True
+    d.ZoomIn()
+    Assert.Equal(New Double() {-10, 10, 100, 100}, {d._ScaleStartX, d._ScaleLengthX, d._ScaleStartY, d._ScaleLengthY})
+    Dim box As PictureBox = d.Controls.OfType(Of PictureBox)().Single()
+    GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New MouseEventArgs(MouseButtons.None, 0, box.Width, box.Height, 0)})
+    d.ZoomIn()
+    Assert.Equal(-10 + 20 / 3, d._ScaleStartX, 6)
+    Assert.Equal(20 / 3, d._ScaleLengthX, 6)
+    Assert.Equal(100 - 200 / 3, d._ScaleStartY, 6)
   End Sub
 
   <Fact>

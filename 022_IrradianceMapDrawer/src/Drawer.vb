@@ -449,17 +449,18 @@ Partial Public Class Drawer
         If mBitMapLocation.Y < -1 * (mBitMap.Height - PictureBox1.Height) Then mBitMapLocation.Y = -1 * (mBitMap.Height - PictureBox1.Height)
     End Sub
     Private Sub ResetScaleLength()
-        ' The current scale length is the unzoomed length times mZoomRatio. Example: 10 at a ratio
-        ' of 1.5 gives 15.
-        mScaleLengthX = mNonZoomScaleLengthX * mZoomRatio
-        mScaleLengthY = mNonZoomScaleLengthY * mZoomRatio
+        ' The picture box shows 1 / mZoomRatio of the zoomed bitmap, so the current scale length is
+        ' the unzoomed length divided by mZoomRatio. Example: 10 at a ratio of 2 gives 5.
+        mScaleLengthX = mNonZoomScaleLengthX / mZoomRatio
+        mScaleLengthY = mNonZoomScaleLengthY / mZoomRatio
     End Sub
     Private Sub ResetScaleStart()
-        ' The start moves by the share of the bitmap hidden left of, or above, the picture box.
-        ' Example: location X -100, bitmap width 400 and length 15 add 3.75 to StartX. Y subtracts
-        ' because its scale falls downward.
-        mScaleStartX = mNonZoommScaleStartX + (mBitMapLocation.X * -1) / mBitMap.Width * mScaleLengthX
-        mScaleStartY = mNonZoommScaleStartY - (mBitMapLocation.Y * -1) / mBitMap.Height * mScaleLengthY
+        ' The start moves by the share of the bitmap hidden left of, or above, the picture box,
+        ' taken of the unzoomed length the whole bitmap spans. Example: location X -100, bitmap
+        ' width 400 and unzoomed length 10 add 2.5 to StartX. Y subtracts because its scale falls
+        ' downward.
+        mScaleStartX = mNonZoommScaleStartX + (mBitMapLocation.X * -1) / mBitMap.Width * mNonZoomScaleLengthX
+        mScaleStartY = mNonZoommScaleStartY - (mBitMapLocation.Y * -1) / mBitMap.Height * mNonZoomScaleLengthY
     End Sub
     Private Sub ChangeLabelValue()
         Dim XLeng_Interval As Double, YLeng_Interval As Double
