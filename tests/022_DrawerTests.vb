@@ -81,6 +81,11 @@ Public Class IrradianceDrawerTests
       Dim lines() As String = IO.File.ReadAllLines(path)
       Assert.Equal(-9.75, Double.Parse(lines(7).Split(","c).First()), 3)
       Assert.Equal(9.75, Double.Parse(lines(10).Split(","c).Last()), 3)
+      ' A zoomed view saves the whole map with its whole scale.
+      src.ShowScaleLabelOrNot = True
+      src.ZoomIn()
+      src._SaveTxtFile(path)
+      Assert.Equal(lines, IO.File.ReadAllLines(path))
       Dim dst = NewDrawer(SizeType.Stretch)
       dst._ScaleStartX = 0
       dst._OpenTextFile(path)

@@ -582,11 +582,12 @@ Partial Public Class Drawer
         Dim StartPntX, StartPntY As Double '参数为每一点的坐标，和图片不一样
         ' Coordinates are cell centres: the step is the length divided by the cell count, and the
         ' first value is half a step in. Example: StartX 0, LengthX 10 and UboundX 4 give an XStep
-        ' of 2 and X values 1 .. 9. Y runs downward from StartY in the same way.
-        XStep = _ScaleLengthX / (UBound(mDataArray, 1) + 1)
-        YStep = _ScaleLengthY / (UBound(mDataArray, 2) + 1)
-        StartPntX = _ScaleStartX + XStep / 2
-        StartPntY = _ScaleStartY - YStep / 2
+        ' of 2 and X values 1 .. 9. Y runs downward from StartY in the same way. The whole map is
+        ' written, so the scale is the unzoomed one whatever the view shows.
+        XStep = mNonZoomScaleLengthX / (UBound(mDataArray, 1) + 1)
+        YStep = mNonZoomScaleLengthY / (UBound(mDataArray, 2) + 1)
+        StartPntX = mNonZoommScaleStartX + XStep / 2
+        StartPntY = mNonZoommScaleStartY - YStep / 2
         Dim sw As New StreamWriter(FilePath, False) '覆盖文件
         Dim I, J, m, n As Integer
         Dim K, G As Integer
@@ -596,10 +597,10 @@ Partial Public Class Drawer
             sw.WriteLine("Format =Un-separated")
             ' Header numbers are written with ToString and read back with Double.Parse; both use
             ' the current culture's number format.
-            sw.WriteLine("StartX =" & mScaleStartX.ToString)
-            sw.WriteLine("LengthX =" & mScaleLengthX.ToString)
-            sw.WriteLine("StartY =" & mScaleStartY.ToString)
-            sw.WriteLine("LengthY =" & mScaleLengthY.ToString)
+            sw.WriteLine("StartX =" & mNonZoommScaleStartX.ToString)
+            sw.WriteLine("LengthX =" & mNonZoomScaleLengthX.ToString)
+            sw.WriteLine("StartY =" & mNonZoommScaleStartY.ToString)
+            sw.WriteLine("LengthY =" & mNonZoomScaleLengthY.ToString)
             sw.WriteLine("UboundX =" & UBound(mDataArray, 1).ToString)
             sw.WriteLine("UboundY =" & UBound(mDataArray, 2).ToString)
             ' The first data line holds the X coordinate of every column; after it comes one line
@@ -626,10 +627,10 @@ Partial Public Class Drawer
             Next
         Else
             sw.WriteLine("Format =Separated")
-            sw.WriteLine("StartX =" & mScaleStartX.ToString)
-            sw.WriteLine("LengthX =" & mScaleLengthX.ToString)
-            sw.WriteLine("StartY =" & mScaleStartY.ToString)
-            sw.WriteLine("LengthY =" & mScaleLengthY.ToString)
+            sw.WriteLine("StartX =" & mNonZoommScaleStartX.ToString)
+            sw.WriteLine("LengthX =" & mNonZoomScaleLengthX.ToString)
+            sw.WriteLine("StartY =" & mNonZoommScaleStartY.ToString)
+            sw.WriteLine("LengthY =" & mNonZoomScaleLengthY.ToString)
             sw.WriteLine("UboundX =" & UBound(mDataArray, 1).ToString)
             sw.WriteLine("UboundY =" & UBound(mDataArray, 2).ToString)
             ' Number of 30-column blocks, rounded up. Example: UBound 69 gives 70 columns, so K =
