@@ -57,6 +57,17 @@ Public Class IrradianceDrawerTests
     Assert.Equal(New Double() {1, 11, 21}, d._GetProfileArrayY(right))
     d._ShowMap(Ramp(4, 3))
     Assert.Equal(New Double() {3, 13, 23}, d._GetProfileArrayY(right))
+    ' With scale labels the scale follows the zoom: twice the zoom shows half of each length, and
+    ' three times with the mouse at the far corner shows the middle third.
+    d.ShowScaleLabelOrNot = True
+    d.ZoomIn()
+    Assert.Equal(New Double() {-10, 10, 100, 100}, {d._ScaleStartX, d._ScaleLengthX, d._ScaleStartY, d._ScaleLengthY})
+    Dim box As PictureBox = d.Controls.OfType(Of PictureBox)().Single()
+    GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New MouseEventArgs(MouseButtons.None, 0, box.Width, box.Height, 0)})
+    d.ZoomIn()
+    Assert.Equal(-10 + 20 / 3, d._ScaleStartX, 6)
+    Assert.Equal(20 / 3, d._ScaleLengthX, 6)
+    Assert.Equal(100 - 200 / 3, d._ScaleStartY, 6)
   End Sub
 
   <Fact>
@@ -70,6 +81,11 @@ Public Class IrradianceDrawerTests
       Dim lines() As String = IO.File.ReadAllLines(path)
       Assert.Equal(-9.75, Double.Parse(lines(7).Split(","c).First()), 3)
       Assert.Equal(9.75, Double.Parse(lines(10).Split(","c).Last()), 3)
+      ' A zoomed view saves the whole map with its whole scale.
+      src.ShowScaleLabelOrNot = True
+      src.ZoomIn()
+      src._SaveTxtFile(path)
+      Assert.Equal(lines, IO.File.ReadAllLines(path))
       Dim dst = NewDrawer(SizeType.Stretch)
       dst._ScaleStartX = 0
       dst._OpenTextFile(path)
