@@ -151,6 +151,12 @@ Public Class SurfacePropertyGeneratorTests
         Subroutine.LoadFile(f)
         Assert.Equal(before, GlobalVariables.gData.Candela.AngularTable)
         Assert.Equal({New PointF(0.5, 0.25)}, SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData())
+        ' A file that holds any other type is refused, not read.
+        Using st As New IO.FileStream(f, IO.FileMode.Create)
+            Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            bf.Serialize(st, New Version(1, 2))
+        End Using
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() Subroutine.LoadFile(f))
 
         Dim txt As String = IO.Path.Combine(IO.Path.GetTempPath(), "sspg023.txt")
         SSPG.Forms.Dialog_SaveFile.WriteSourceFile(txt, "Cat", "Src", "", SSPG.Forms.frmWavelengthList.ctrlSpectrum.GetAllData())

@@ -24,6 +24,7 @@ Partial Module Subroutine
         Dim spectrum() As PointF
         Using fs As New FileStream(fName, FileMode.Open, FileAccess.Read)
             Dim bf As New BinaryFormatter
+            bf.Binder = New SpgBinder
             gData = CType(bf.Deserialize(fs), clsSphereData)
             spectrum = CType(bf.Deserialize(fs), PointF())
             frmWavelengthList.mSpectralType = CType(bf.Deserialize(fs), ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType)
@@ -64,4 +65,29 @@ Partial Module Subroutine
         End With
         frmAngularEditor.UpdateFrm3DViewer()
     End Sub
+
+    ''' <summary>
+    ''' Lets LoadFile read only the types a saved .spg holds: the slices with their points,
+    ''' pictures and candela table, the spectrum, the two types, and the culture that a VB
+    ''' Collection keeps with its items. A file holding any other type is refused with a
+    ''' SerializationException.
+    ''' </summary>
+    Private Class SpgBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+
+        Private Shared ReadOnly Allowed() As Type = {GetType(clsSphereData), GetType(clsSliceData), GetType(MathTool.clsCandelaDistribute), _
+            GetType(Collection), GetType(ctlChartClicker.ctlChartClicker.clsDataPnt), GetType(ctlChartClicker.ctlChartClicker.ChartMode), _
+            GetType(ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType), GetType(frmAngularEditor.AngularType), GetType(Bitmap), GetType(PointF)}
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            For Each t As Type In Allowed
+                If t.FullName = typeName Then Return t
+            Next
+            If typeName.StartsWith("System.Globalization.") Then
+                Dim g As Type = GetType(Globalization.CultureInfo).Assembly.GetType(typeName)
+                If g IsNot Nothing Then Return g
+            End If
+            Throw New System.Runtime.Serialization.SerializationException("A .spg file does not hold " & typeName)
+        End Function
+    End Class
 End Module
