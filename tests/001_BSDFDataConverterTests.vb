@@ -447,6 +447,18 @@ Public Class BSDFConverterExportTests
         Dim table = lines.SkipWhile(Function(l) l <> "Table_BSDF_Data").Skip(2).TakeWhile(Function(l) l <> "SAVE-DATA").ToList()
         ' Beta 0 holds the measured peak, 0.02 * 10 1/sr, scaled like the exported integral (0.5).
         Assert.Equal("300" & vbTab & "0.5" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0.1" & vbTab & "0", table(0))
+        ' As a BTDF, unscaled, the peak fills the BTDF column.
+        out = Export(App.Forms.frmMain.TableToolStripMenuItem1, Sub(f)
+                                                                     Dim d As Dialog_SaveFile_Table = f
+                                                                     d.CheckBox_BTDF.Checked = True
+                                                                     CType(d.Controls.Find("ComboBox_SolveFor", True)(0), ComboBox).SelectedIndex = 0
+                                                                     SolveForAbsorptance(d)
+                                                                     d.ToolStripButtonSave.PerformClick()
+                                                                     d.CheckBox_BRDF.Checked = True
+                                                                     d.Btn_Back.PerformClick()
+                                                                 End Sub)
+        table = IO.File.ReadAllLines(out).SkipWhile(Function(l) l <> "Table_BSDF_Data").Skip(2).ToList()
+        Assert.Equal("300" & vbTab & "0.5" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0.2", table(0))
     End Sub
 
     <Fact>

@@ -416,12 +416,12 @@ Partial Public Class Dialog_SaveFile_Table
                     If Math.Abs(CDbl(DGV_Table.Rows(l).Cells("Incident Angle").Value)) > 0.001 Then
                         tCandela = GlobalVariables.gData_Drawn
                         ' For SolveType 0 the BRDF gets the same wavelength scaling as the
-                        ' property rows, and the BTDF factor is 0. For SolveType 1 both are the
-                        ' normalized fractions, computed as in the property section.
+                        ' property rows, and the BTDF is the Export BTDF cell. For SolveType 1 both
+                        ' are the normalized fractions, computed as in the property section.
                         If SolveType = 0 Then
                             With DGV_Table
                                 tBRDF_RAW = CDbl(.Rows(l).Cells("Export BRDF").Value) * GlobalVariables.gWvList(k).Y
-                                tBTDF_RAW = 0
+                                tBTDF_RAW = .Rows(l).Cells("Export BTDF").Value
                             End With
                         ElseIf SolveType = 1 Then
                             With DGV_Table
@@ -484,7 +484,7 @@ Partial Public Class Dialog_SaveFile_Table
                     If SolveType = 0 Then
                         With DGV_Table
                             tBRDF_RAW = CDbl(.Rows(l).Cells("Export BRDF").Value) * GlobalVariables.gWvList(k).Y
-                            tBTDF_RAW = 0
+                            tBTDF_RAW = .Rows(l).Cells("Export BTDF").Value
                         End With
                     ElseIf SolveType = 1 Then
                         With DGV_Table
@@ -539,7 +539,7 @@ Partial Public Class Dialog_SaveFile_Table
                     If SolveType = 0 Then
                         With DGV_Table
                             tBRDF_RAW = CDbl(.Rows(l).Cells("Export BRDF").Value) * GlobalVariables.gWvList(k).Y
-                            tBTDF_RAW = 0
+                            tBTDF_RAW = .Rows(l).Cells("Export BTDF").Value
                         End With
                     ElseIf SolveType = 1 Then
                         With DGV_Table
