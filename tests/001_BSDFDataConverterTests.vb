@@ -175,6 +175,20 @@ Public Class BSDFConverterSignatureTests
     End Sub
 
     <Fact>
+    Public Sub SignatureIsSubtractedAtTheAngleRelativeToIncidence()
+        ' Measured 2 + 10 / (1 + a^2) and signature 0.5 + a / 100 over the angle a from the 30 deg specular direction.
+        Dim path = BSDFRig.Write("casi2.dat", Casi("", Function(a) 2 + 10 / (1 + a * a)))
+        For Each sig In {Casi("", Function(a) 0.5 + a / 100)}
+            BSDFRig.Run(Sub() App.Forms.frmMain.CloseToolStripMenuItem.PerformClick())
+            Dim sigPath = BSDFRig.Write("sig" & sig.Length & ".txt", sig)
+            BSDFRig.Run(Sub() subroutine.Insert_BSDFWizardFormatFile(path, 30, sigPath, True))
+            Dim pts = gData_Origin.SphereData(30, 0).Slice(0.0).CtrlPntCollection.Cast(Of PointF)()
+            Assert.Equal(11.5, pts.First(Function(p) p.X = 30).Y, 3)
+            Assert.Equal(2 + 10 / 901 - 0.2, pts.First(Function(p) p.X = 0).Y, 3)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CloseEmptiesEveryDataSet()
         BSDFConverterImportTests.LoadLtw({0, 0})
         BSDFRig.Run(Sub() App.Forms.frmMain.CloseToolStripMenuItem.PerformClick())

@@ -361,14 +361,12 @@ nexti:
                 End If
             Loop
             ' With no signature data the first interpolation throws, and the outer Catch leaves
-            ' the data unsubtracted.
+            ' the data unsubtracted. DegList already holds global angles, so the signature (angles
+            ' relative to incidence) is read at DegList(i) - AdjustDataToGlobalSysByIncDeg.
             For i As Integer = 0 To UBound(DegList)
-                BSDFList(i) = BSDFList(i) - GetLinearInterpolationValue(SignatureDeg, SignatureBSDF, DegList(i))
+                BSDFList(i) = BSDFList(i) - GetLinearInterpolationValue(SignatureDeg, SignatureBSDF, DegList(i) - AdjustDataToGlobalSysByIncDeg)
                 ' Negative differences are clamped to zero.
                 If BSDFList(i) < 0 Then BSDFList(i) = 0
-            Next
-            For i As Integer = 0 To UBound(DegList)
-                DegList(i) = DegList(i) + AdjustDataToGlobalSysByIncDeg
             Next
         Catch ex As Exception
 
