@@ -178,7 +178,11 @@ Public Class BSDFConverterSignatureTests
     Public Sub SignatureIsSubtractedAtTheAngleRelativeToIncidence()
         ' Measured 2 + 10 / (1 + a^2) and signature 0.5 + a / 100 over the angle a from the 30 deg specular direction.
         Dim path = BSDFRig.Write("casi2.dat", Casi("", Function(a) 2 + 10 / (1 + a * a)))
-        For Each sig In {Casi("", Function(a) 0.5 + a / 100)}
+        Dim three As New Text.StringBuilder("Angle Data Follows [angle (deg), polar angle, BSDF]:" & vbLf)
+        For a = -60 To 60 Step 5
+            three.Append(a & " " & (a + 30) & " " & (0.5 + a / 100).ToString(Globalization.CultureInfo.InvariantCulture) & vbLf)
+        Next
+        For Each sig In {Casi("", Function(a) 0.5 + a / 100), three.ToString()}
             BSDFRig.Run(Sub() App.Forms.frmMain.CloseToolStripMenuItem.PerformClick())
             Dim sigPath = BSDFRig.Write("sig" & sig.Length & ".txt", sig)
             BSDFRig.Run(Sub() subroutine.Insert_BSDFWizardFormatFile(path, 30, sigPath, True))

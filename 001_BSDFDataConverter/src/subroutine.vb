@@ -328,6 +328,7 @@ nexti:
             Dim SignatureDeg() As Double = Nothing
             Dim SignatureBSDF() As Double = Nothing
             Dim FlagBeginReading As Boolean = False
+            Dim BSDFColumn As Integer = 1
             Dim sr As New StreamReader(SignatureFilePath)
             Dim sarr() As String
             Dim TemDeg As Double
@@ -338,7 +339,7 @@ nexti:
                 If FlagBeginReading Then
                     Try
                         TemDeg = _CDbl(sarr(0))
-                        TemBSDF = _CDbl(sarr(1))
+                        TemBSDF = _CDbl(sarr(BSDFColumn))
                     Catch ex As Exception
                         Exit Do
                     End Try
@@ -349,10 +350,12 @@ nexti:
                     count += 1
                 Else
                     Try
-                        ' Joining the first three tokens matches both header variants. Only
-                        ' columns 0 and 1 are read afterwards, whichever variant came first.
+                        ' Joining the first three tokens matches both header variants. The angle
+                        ' is read from column 0, and the BSDF from column 2 in the variant with a
+                        ' polar angle column, else from column 1.
                         If sarr(0) & sarr(1) & sarr(2) = "AngleDataFollows" Then
                             FlagBeginReading = True
+                            If Array.IndexOf(sarr, "polar") >= 0 Then BSDFColumn = 2
                             Continue Do
                         End If
                     Catch ex As Exception
