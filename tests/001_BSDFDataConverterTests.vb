@@ -68,7 +68,11 @@ Public Class BSDFConverterImportTests
                 s.Append(z & "," & a & "," & SlopedABg(z, If(a Mod 180 = 0, 2, 1)).ToString("0.########", Inv) & vbLf)
             Next
         Next
-        BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, BSDFRig.Write("sm.csv", s.ToString().TrimEnd()), 1, "20", "0")
+        Dim sm = BSDFRig.Write("sm.csv", s.ToString().TrimEnd())
+        ' The format check leaves the file free to be written again.
+        Assert.True(subroutine.CHKType_SM(sm))
+        BSDFRig.Write("sm.csv", s.ToString().TrimEnd())
+        BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, sm, 1, "20", "0")
         Assert.Empty(BSDFRig.Messages)
         Assert.NotNull(gData_Origin.SphereData(20, 0))
         Assert.True(gData_Drawn.SphereData(20, 0).Value_A > 0)

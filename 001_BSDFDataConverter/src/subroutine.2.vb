@@ -473,9 +473,11 @@ Partial Module subroutine
         While sr.EndOfStream <> True
             Dim CPStr As String = sr.ReadLine
             If CPStr = "Coordinate System: Specular" Then
+                sr.Close()
                 Return True
             End If
         End While
+        sr.Close()
         Return False
     End Function
     ''' <summary>

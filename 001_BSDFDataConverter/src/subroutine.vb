@@ -363,6 +363,7 @@ nexti:
                     End Try
                 End If
             Loop
+            sr.Close()
             ' With no signature data the first interpolation throws, and the outer Catch leaves
             ' the data unsubtracted. DegList already holds global angles, so the signature (angles
             ' relative to incidence) is read at DegList(i) - AdjustDataToGlobalSysByIncDeg.
@@ -449,6 +450,7 @@ nexti:
                 End If
 nexti:
             Loop
+            sr.Close()
             ' The shift is applied after reading, to every entry including the initial one.
             For i As Integer = 0 To UBound(SignatureDeg)
                 SignatureDeg(i) = SignatureDeg(i) + AdjustDataToGlobalSysByIncDeg
