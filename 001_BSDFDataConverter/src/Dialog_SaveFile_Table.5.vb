@@ -215,8 +215,8 @@ Partial Public Class Dialog_SaveFile_Table
                         End If
                         ' Regular rows always take absorptance as whatever remains of 1, whatever
                         ' SolveFor says. Only the extra normal-incidence line above follows
-                        ' SolveFor. A negative remainder ends the export at that row, and lines
-                        ' already written stay in the file.
+                        ' SolveFor. A negative remainder ends the export at that row, and the
+                        ' partial file is deleted.
                         With DGV_Table
                             tBRDF_Row0 = CDbl(.Rows(j).Cells("Export BRDF").Value) * GlobalVariables.gWvList(i).Y
                             tBTDF_Row0 = .Rows(j).Cells("Export BTDF").Value
