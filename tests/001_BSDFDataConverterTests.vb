@@ -68,7 +68,11 @@ Public Class BSDFConverterImportTests
                 s.Append(z & "," & a & "," & SlopedABg(z, If(a Mod 180 = 0, 2, 1)).ToString("0.########", Inv) & vbLf)
             Next
         Next
-        BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, BSDFRig.Write("sm.csv", s.ToString().TrimEnd()), 1, "20", "0")
+        Dim sm = BSDFRig.Write("sm.csv", s.ToString().TrimEnd())
+        ' The format check leaves the file free to be written again.
+        Assert.True(subroutine.CHKType_SM(sm))
+        BSDFRig.Write("sm.csv", s.ToString().TrimEnd())
+        BSDFRig.Open(App.Forms.frmMain.LoadToolStripMenuItem, sm, 1, "20", "0")
         Assert.Empty(BSDFRig.Messages)
         Assert.NotNull(gData_Origin.SphereData(20, 0))
         Assert.True(gData_Drawn.SphereData(20, 0).Value_A > 0)
@@ -172,6 +176,24 @@ Public Class BSDFConverterSignatureTests
         Assert.NotNull(App.Forms.frmBetaChart.BSDFChart.GetCurveData("data-sig"))
         BSDFRig.Run(Sub() App.Forms.frmMain.OriginToolStripMenuItem1.PerformClick())
         Assert.False(App.Forms.frmMain.SubtractToolStripMenuItem1.Checked)
+    End Sub
+
+    <Fact>
+    Public Sub SignatureIsSubtractedAtTheAngleRelativeToIncidence()
+        ' Measured 2 + 10 / (1 + a^2) and signature 0.5 + a / 100 over the angle a from the 30 deg specular direction.
+        Dim path = BSDFRig.Write("casi2.dat", Casi("", Function(a) 2 + 10 / (1 + a * a)))
+        Dim three As New Text.StringBuilder("Angle Data Follows [angle (deg), polar angle, BSDF]:" & vbLf)
+        For a = -60 To 60 Step 5
+            three.Append(a & " " & (a + 30) & " " & (0.5 + a / 100).ToString(Globalization.CultureInfo.InvariantCulture) & vbLf)
+        Next
+        For Each sig In {Casi("", Function(a) 0.5 + a / 100), three.ToString()}
+            BSDFRig.Run(Sub() App.Forms.frmMain.CloseToolStripMenuItem.PerformClick())
+            Dim sigPath = BSDFRig.Write("sig" & sig.Length & ".txt", sig)
+            BSDFRig.Run(Sub() subroutine.Insert_BSDFWizardFormatFile(path, 30, sigPath, True))
+            Dim pts = gData_Origin.SphereData(30, 0).Slice(0.0).CtrlPntCollection.Cast(Of PointF)()
+            Assert.Equal(11.5, pts.First(Function(p) p.X = 30).Y, 3)
+            Assert.Equal(2 + 10 / 901 - 0.2, pts.First(Function(p) p.X = 0).Y, 3)
+        Next
     End Sub
 
     <Fact>
@@ -447,6 +469,18 @@ Public Class BSDFConverterExportTests
         Dim table = lines.SkipWhile(Function(l) l <> "Table_BSDF_Data").Skip(2).TakeWhile(Function(l) l <> "SAVE-DATA").ToList()
         ' Beta 0 holds the measured peak, 0.02 * 10 1/sr, scaled like the exported integral (0.5).
         Assert.Equal("300" & vbTab & "0.5" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0.1" & vbTab & "0", table(0))
+        ' As a BTDF, unscaled, the peak fills the BTDF column.
+        out = Export(App.Forms.frmMain.TableToolStripMenuItem1, Sub(f)
+                                                                     Dim d As Dialog_SaveFile_Table = f
+                                                                     d.CheckBox_BTDF.Checked = True
+                                                                     CType(d.Controls.Find("ComboBox_SolveFor", True)(0), ComboBox).SelectedIndex = 0
+                                                                     SolveForAbsorptance(d)
+                                                                     d.ToolStripButtonSave.PerformClick()
+                                                                     d.CheckBox_BRDF.Checked = True
+                                                                     d.Btn_Back.PerformClick()
+                                                                 End Sub)
+        table = IO.File.ReadAllLines(out).SkipWhile(Function(l) l <> "Table_BSDF_Data").Skip(2).ToList()
+        Assert.Equal("300" & vbTab & "0.5" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0.2", table(0))
     End Sub
 
     <Fact>

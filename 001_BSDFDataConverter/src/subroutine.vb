@@ -328,6 +328,7 @@ nexti:
             Dim SignatureDeg() As Double = Nothing
             Dim SignatureBSDF() As Double = Nothing
             Dim FlagBeginReading As Boolean = False
+            Dim BSDFColumn As Integer = 1
             Dim sr As New StreamReader(SignatureFilePath)
             Dim sarr() As String
             Dim TemDeg As Double
@@ -338,7 +339,7 @@ nexti:
                 If FlagBeginReading Then
                     Try
                         TemDeg = _CDbl(sarr(0))
-                        TemBSDF = _CDbl(sarr(1))
+                        TemBSDF = _CDbl(sarr(BSDFColumn))
                     Catch ex As Exception
                         Exit Do
                     End Try
@@ -349,10 +350,12 @@ nexti:
                     count += 1
                 Else
                     Try
-                        ' Joining the first three tokens matches both header variants. Only
-                        ' columns 0 and 1 are read afterwards, whichever variant came first.
+                        ' Joining the first three tokens matches both header variants. The angle
+                        ' is read from column 0, and the BSDF from column 2 in the variant with a
+                        ' polar angle column, else from column 1.
                         If sarr(0) & sarr(1) & sarr(2) = "AngleDataFollows" Then
                             FlagBeginReading = True
+                            If Array.IndexOf(sarr, "polar") >= 0 Then BSDFColumn = 2
                             Continue Do
                         End If
                     Catch ex As Exception
@@ -360,15 +363,14 @@ nexti:
                     End Try
                 End If
             Loop
+            sr.Close()
             ' With no signature data the first interpolation throws, and the outer Catch leaves
-            ' the data unsubtracted.
+            ' the data unsubtracted. DegList already holds global angles, so the signature (angles
+            ' relative to incidence) is read at DegList(i) - AdjustDataToGlobalSysByIncDeg.
             For i As Integer = 0 To UBound(DegList)
-                BSDFList(i) = BSDFList(i) - GetLinearInterpolationValue(SignatureDeg, SignatureBSDF, DegList(i))
+                BSDFList(i) = BSDFList(i) - GetLinearInterpolationValue(SignatureDeg, SignatureBSDF, DegList(i) - AdjustDataToGlobalSysByIncDeg)
                 ' Negative differences are clamped to zero.
                 If BSDFList(i) < 0 Then BSDFList(i) = 0
-            Next
-            For i As Integer = 0 To UBound(DegList)
-                DegList(i) = DegList(i) + AdjustDataToGlobalSysByIncDeg
             Next
         Catch ex As Exception
 
@@ -448,6 +450,7 @@ nexti:
                 End If
 nexti:
             Loop
+            sr.Close()
             ' The shift is applied after reading, to every entry including the initial one.
             For i As Integer = 0 To UBound(SignatureDeg)
                 SignatureDeg(i) = SignatureDeg(i) + AdjustDataToGlobalSysByIncDeg
