@@ -569,81 +569,37 @@ Partial Public Class frmTexture
     End Function
 
     ''' <summary>
-    ''' As in the size boxes, non-numeric size text is absorbed by the Catch; bounds assigned
-    ''' before the bad value are kept.
+    ''' Each sets the bounds for its origin through UpdateCSLeftUpperCornerValue, whose Catch
+    ''' absorbs non-numeric size text as in the size boxes; bounds assigned before the bad value
+    ''' are kept.
     ''' </summary>
     Private Sub rbOrigin1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbOrigin1.CheckedChanged
         If rbOrigin1.Checked Then
-            Try
-                With Ctrl2DCS1
-                    .XLeft = 0
-                    .YUp = 0
-                    .XRight = CDbl(txtSizeX.Text)
-                    .YDown = -1 * CDbl(txtSizeY.Text)
-                End With
-            Catch ex As Exception
-
-            End Try
+            UpdateCSLeftUpperCornerValue()
         End If
     End Sub
 
     Private Sub rbOrigin2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbOrigin2.CheckedChanged
         If rbOrigin2.Checked Then
-            Try
-                With Ctrl2DCS1
-                    .XLeft = -1 * CDbl(txtSizeX.Text)
-                    .YUp = 0
-                    .XRight = 0
-                    .YDown = -1 * CDbl(txtSizeY.Text)
-                End With
-            Catch ex As Exception
-
-            End Try
+            UpdateCSLeftUpperCornerValue()
         End If
     End Sub
 
     Private Sub rbOrigin3_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbOrigin3.CheckedChanged
         If rbOrigin3.Checked Then
-            Try
-                With Ctrl2DCS1
-                    .XLeft = 0
-                    .YUp = CDbl(txtSizeY.Text)
-                    .XRight = CDbl(txtSizeX.Text)
-                    .YDown = 0
-                End With
-            Catch ex As Exception
-
-            End Try
+            UpdateCSLeftUpperCornerValue()
         End If
     End Sub
 
     Private Sub rbOrigin4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbOrigin4.CheckedChanged
         If rbOrigin4.Checked Then
-            Try
-                With Ctrl2DCS1
-                    .XLeft = -1 * CDbl(txtSizeX.Text)
-                    .YUp = CDbl(txtSizeY.Text)
-                    .XRight = 0
-                    .YDown = 0
-                End With
-            Catch ex As Exception
-
-            End Try
+            UpdateCSLeftUpperCornerValue()
         End If
     End Sub
 
     Private Sub rbOrigin0_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbOrigin0.CheckedChanged
         If rbOrigin0.Checked Then
-            Try
-                With Ctrl2DCS1
-                    .XLeft = -0.5 * CDbl(txtSizeX.Text)
-                    .YUp = 0.5 * CDbl(txtSizeY.Text)
-                    .XRight = 0.5 * CDbl(txtSizeX.Text)
-                    .YDown = -0.5 * CDbl(txtSizeY.Text)
-                End With
-            Catch ex As Exception
-
-            End Try
+            UpdateCSLeftUpperCornerValue()
         End If
     End Sub
 
