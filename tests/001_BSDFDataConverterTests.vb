@@ -441,6 +441,18 @@ Public Class BSDFConverterExportTests
     End Sub
 
     <Fact>
+    Public Sub WavelengthListSortsWithATextCell()
+        BSDFRig.Run(Sub() App.Forms.frmMain.WavelengthEditorToolStripMenuItem.PerformClick())
+        Dim g = App.Forms.frmWvLEditor.dgvWVs
+        ' What a header click raises for each pair of cells it sorts (Mono's grid raises none of its own).
+        Dim e As New DataGridViewSortCompareEventArgs(g.Columns("Weight"), "x", 0.5, 0, 1)
+        GetType(DataGridView).GetMethod("OnSortCompare", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {e})
+        ' A typed text sorts below every number, so after them in the largest-first order.
+        Assert.True(e.Handled)
+        Assert.Equal(1, e.SortResult)
+    End Sub
+
+    <Fact>
     Public Sub TableIsSavedWithScaledAndSetCells()
         BSDFConverterImportTests.LoadLtw({0, 0, 0.02})
         Dim cell As Double

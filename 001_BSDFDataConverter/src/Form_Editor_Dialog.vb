@@ -53,11 +53,11 @@ Public Class frmWvLEditor
     End Sub
     ''' <summary>
     ''' Values compare as numbers, not text. A larger value returns 1 against a smaller one, so an
-    ''' ascending sort lists the largest first. A non-numeric cell throws here.
+    ''' ascending sort lists the largest first. A non-numeric cell compares below every number.
     ''' </summary>
     Private Sub dgvWVs_SortCompare(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewSortCompareEventArgs) Handles dgvWVs.SortCompare
-        Dim v1 As Double = CDbl(e.CellValue1)
-        Dim v2 As Double = CDbl(e.CellValue2)
+        Dim v1 As Double = If(IsNumeric(e.CellValue1), CDbl(e.CellValue1), Double.NegativeInfinity)
+        Dim v2 As Double = If(IsNumeric(e.CellValue2), CDbl(e.CellValue2), Double.NegativeInfinity)
         If v1 = v2 Then
             e.SortResult = 0
         ElseIf v2 > v1 Then
