@@ -83,6 +83,16 @@ Public Class BMPButtonsTests
   End Sub
 
   <Fact>
+  Public Sub ResizedToNothingAndBackDrawsTheLayersAgain()
+    Dim c = NewButtons()
+    c.Size = New Size(0, 100)
+    c.Size = New Size(100, 0)
+    c.SetLayerStatus("a", True)
+    c.Size = New Size(100, 100)
+    Assert.Equal(Color.Red.ToArgb(), PixelAt(c, 20, 20))
+  End Sub
+
+  <Fact>
   Public Sub NameLookupsBeforeAnyLayerFindNothing()
     Dim c As New ctrlBitmapButtons
     c.SetLayerStatus("input", True)

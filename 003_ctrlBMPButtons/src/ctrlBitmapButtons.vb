@@ -237,7 +237,9 @@ Public Class ctrlBitmapButtons
     Private Sub CreateBG()
         ' Loops through all layers and creates the background
 
-        If mLayer Is Nothing Then Exit Sub
+        ' A control of no width or height (docked in a minimized form) keeps its background until
+        ' a resize gives it a size again.
+        If mLayer Is Nothing OrElse Width = 0 OrElse Height = 0 Then Exit Sub
 
         ' The background is sized to the control and rebuilt whole on every state or hover change.
         If mBG IsNot Nothing Then mBG.Dispose()
