@@ -121,6 +121,18 @@ Public Class SurfacePropertyGeneratorTests
             Assert.NotEmpty(shown)
             Assert.All(shown, Sub(d) Assert.Equal(picked, d))
             Assert.Equal(4, .dgvWVs.RowCount)
+            ' A wavelength or weight cell that is no number leaves the spectrum whole, and the cell
+            ' shows the spectrum's value again.
+            .dgvWVs.CurrentCell = .dgvWVs.Item(0, 2)
+            .dgvWVs.Item(0, 2).Value = "abc"
+            Assert.Equal(picked, .ctrlSpectrum.GetAllData())
+            Assert.Equal(0.55, CDbl(.dgvWVs.Item(0, 2).Value), 6)
+            .dgvWVs.CurrentCell = .dgvWVs.Item(1, 1)
+            .dgvWVs.Item(1, 1).Value = "x"
+            .dgvWVs.CurrentCell = .dgvWVs.Item(0, 0)
+            .dgvWVs.Item(0, 0).Value = 0.4
+            Assert.Equal({New PointF(0.4, 1), New PointF(0.5, 0.3), New PointF(0.55, 1), New PointF(0.65, 1)}, .ctrlSpectrum.GetAllData())
+            Assert.Equal(0.3, CDbl(.dgvWVs.Item(1, 1).Value), 6)
             ' Leaving Table asks before it drops the points; from Rect it switches at once.
             .mSpectralType = ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType.Rect
             .cboSpectrumType.SelectedIndex = 2

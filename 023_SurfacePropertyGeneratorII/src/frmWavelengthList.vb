@@ -76,12 +76,16 @@ Partial Public Class frmWavelengthList
         Dim SelectedData As PointF
         ' The edited cell is taken from the current selection, not from e. A wavelength edit
         ' rebuilds the whole spectrum from every grid row, so no point remains at the old
-        ' wavelength.
+        ' wavelength. A cell that is no number is refused: the spectrum stays as it was and the
+        ' grid is rewritten from it.
         If dgvWVs.SelectedCells.Item(0).ColumnIndex = 0 Then
             '改了WV
             Index = dgvWVs.SelectedCells.Item(0).RowIndex
             Try
                 With ctrlSpectrum
+                    For i As Integer = 0 To dgvWVs.RowCount - 1
+                        SelectedData = New PointF(CDbl(Me.dgvWVs.Item(0, i).Value), CDbl(Me.dgvWVs.Item(1, i).Value))
+                    Next
                     .ClearData()
                     For i As Integer = 0 To dgvWVs.RowCount - 1
                         SelectedData = New PointF(CDbl(Me.dgvWVs.Item(0, i).Value), CDbl(Me.dgvWVs.Item(1, i).Value))
@@ -92,6 +96,9 @@ Partial Public Class frmWavelengthList
                 Me.txtWV.Text = CStr(Me.dgvWVs.Item(0, Index).Value)
                 Me.txtWeight.Text = CStr(Me.dgvWVs.Item(1, Index).Value)
             Catch ex As Exception
+                mdgvEventEnabled = False
+                UpdatedgvWVs()
+                mdgvEventEnabled = True
             End Try
 
         Else
@@ -106,7 +113,9 @@ Partial Public Class frmWavelengthList
                 Me.txtWV.Text = CStr(Me.dgvWVs.Item(0, Index).Value)
                 Me.txtWeight.Text = CStr(Me.dgvWVs.Item(1, Index).Value)
             Catch ex As Exception
-
+                mdgvEventEnabled = False
+                UpdatedgvWVs()
+                mdgvEventEnabled = True
             End Try
 
         End If
