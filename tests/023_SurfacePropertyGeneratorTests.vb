@@ -142,7 +142,15 @@ Public Class SurfacePropertyGeneratorTests
             .btnAdd.PerformClick()
             Assert.Equal(0.62, .ctrlSpectrum.GetAllData()(12).X, 4)
             Assert.Equal(0.5 ^ (0.8 ^ 2), .ctrlSpectrum.GetAllData()(12).Y, 3)
+            ' Set with a centre or a bound that is no number keeps the curve it has.
+            Dim gauss() As PointF = .ctrlSpectrum.GetAllData()
+            .txtWV.Text = "abc"
+            .btnAdd.PerformClick()
+            Assert.Equal(gauss, .ctrlSpectrum.GetAllData())
             .cboSpectrumType.SelectedIndex = 1
+            Assert.Equal(4, .ctrlSpectrum.GetAllData().Length)
+            .txtWeight.Text = "x"
+            .btnAdd.PerformClick()
             Assert.Equal(4, .ctrlSpectrum.GetAllData().Length)
             .cboSpectrumType.SelectedIndex = 0
         End With

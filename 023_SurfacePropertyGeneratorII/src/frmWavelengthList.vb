@@ -482,14 +482,20 @@ Partial Public Class frmWavelengthList
     End Sub
 
     Private Sub SetGaussianSpectrum()
-        Me.ctrlSpectrum.ClearData()
-        UpdatedgvWVs()
         '頂點數
         Dim KNum As Integer = 21
-        '中心波长
-        Dim WVc As Double = Double.Parse(Me.txtWV.Text)
-        '半宽
-        Dim Half As Double = Double.Parse(Me.txtWeight.Text)
+        Dim WVc, Half As Double
+        ' Both boxes are read before the curve is cleared, so text that is no number keeps it.
+        Try
+            '中心波长
+            WVc = Double.Parse(Me.txtWV.Text)
+            '半宽
+            Half = Double.Parse(Me.txtWeight.Text)
+        Catch ex As Exception
+            Exit Sub
+        End Try
+        Me.ctrlSpectrum.ClearData()
+        UpdatedgvWVs()
         Dim MinWV As Double = WVc - Half * 2
         Dim MaxWV As Double = WVc + Half * 2
         ' If the lower bound would go negative, the range is clamped to 0..2*WVc so the peak stays
@@ -537,11 +543,11 @@ Partial Public Class frmWavelengthList
     End Sub
 
     Private Sub SetRectSpectrum()
-        Me.ctrlSpectrum.ClearData()
-        UpdatedgvWVs()
-        Dim WVc As Double = Double.Parse(Me.txtWV.Text)
-        Dim Half As Double = Double.Parse(Me.txtWeight.Text)
         Try
+            Dim WVc As Double = Double.Parse(Me.txtWV.Text)
+            Dim Half As Double = Double.Parse(Me.txtWeight.Text)
+            Me.ctrlSpectrum.ClearData()
+            UpdatedgvWVs()
             ' Each edge pairs two points 0.00001 apart to give a near-vertical step. Inputs 0.45
             ' and 0.7 give (0.44999,0), (0.45,1), (0.7,1) and (0.70001,0). The second value is the
             ' upper wavelength, not a width.
