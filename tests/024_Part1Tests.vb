@@ -75,6 +75,32 @@ Public Class TextureOptimizationEditorTests
     End Sub
 End Class
 
+Public Class TextureOptimizationMDManagerTests
+    <Fact>
+    Public Sub StartWaitsUntilEveryWorkerHasReportedIn()
+        Dim mgr As New clsMDManager(2)
+        Dim done As Boolean
+        AddHandler mgr.AllThreadDone, Sub() done = True
+        mgr.AddFinishedThread()
+        mgr.AddFinishedThread()
+        mgr.Start()
+        Assert.True(done)
+        ' One worker finished and one aborted: the wait ends as well, and not as all done.
+        done = False
+        mgr.Reset()
+        mgr.AddFinishedThread()
+        mgr.AddAbortedThread()
+        Dim waiter As New Threading.Thread(AddressOf mgr.Start)
+        waiter.IsBackground = True
+        waiter.Start()
+        Dim ended As Boolean = waiter.Join(5000)
+        mgr.Abort()
+        waiter.Join(5000)
+        Assert.True(ended)
+        Assert.False(done)
+    End Sub
+End Class
+
 Public Class TextureOptimizationDensityTests
     Private Shared Sub SelectCells(ByVal g As DataGridView, ByVal ParamArray cells() As Point)
         g.ClearSelection()

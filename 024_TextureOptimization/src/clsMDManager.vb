@@ -1,8 +1,8 @@
 Imports TextureGeneratorLib
 
 ''' <summary>
-''' Counts worker completions and blocks in Start until the workers are all finished, all aborted,
-''' or the global abort flag is set.
+''' Counts worker completions and blocks in Start until every worker has finished or aborted, or
+''' the global abort flag is set.
 ''' </summary>
 Public Class clsMDManager
     Public Event AllThreadDone()
@@ -52,15 +52,14 @@ Public Class clsMDManager
         Do
             'Waiting for all sub threads finished their tasks
             StopPolling = Declarations.Aborted OrElse mAborted
-            If mFinishedThreads = mTotalThreads OrElse _
-               mAbortedThreads = mTotalThreads OrElse StopPolling = True Then
+            If mFinishedThreads + mAbortedThreads = mTotalThreads OrElse StopPolling = True Then
                 Exit Do
             End If
         Loop
 
 
         ' A manager abort takes precedence over the counts. If the wait ended only through the
-        ' global flag, no event is raised.
+        ' global flag, or with some workers finished and others aborted, no event is raised.
         If mAborted = True Then
             RaiseEvent MgrAborted()
         Else
