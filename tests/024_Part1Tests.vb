@@ -71,6 +71,21 @@ Public Class TextureOptimizationEditorTests
             TextureRig.F.frmTexture.rbGaussian.Checked = True
             TextureRig.F.frmTexture.btnFill.PerformClick()
             TextureRig.EditHeader(TextureRig.F.frmTexture.dgvDensityMap, 1, -1, "3")
+            ' A cell count of zero is refused as well, and so is a new count with a row count or
+            ' size that is no number: the grids keep their cells.
+            TextureRig.F.frmTexture.txtSizeX.Text = "10"
+            TextureRig.F.frmTexture.txtCellY.Text = "0"
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal(2, .RowCount)
+            TextureRig.F.frmTexture.txtCellY.Text = "2" : TextureRig.F.frmTexture.txtCellX.Text = "0"
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal(3, .ColumnCount)
+            TextureRig.F.frmTexture.txtCellX.Text = "4" : TextureRig.F.frmTexture.txtCellY.Text = "abc"
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            TextureRig.F.frmTexture.txtCellY.Text = "2" : TextureRig.F.frmTexture.txtSizeX.Text = ""
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal(3, .ColumnCount)
+            Assert.Equal(3, TextureRig.F.frmTarget.dgvTarget.ColumnCount)
         End With
     End Sub
 End Class

@@ -11,16 +11,11 @@ Partial Public Class frmTexture
             ' Non-numeric input leaves the grid unchanged without any message.
             Exit Sub
         End Try
-        ' The column count is applied before the row text is parsed, so an invalid Y leaves the
-        ' new column count in place.
-        dgvDensityMap.ColumnCount = newCellnumX
         Try
             newCellnumY = txtCellY.Text
         Catch ex As Exception
             Exit Sub
         End Try
-        dgvDensityMap.RowCount = newCellnumY
-        dgvDensityMap.CellWidth = 60
         Dim sizex, sizey As Double
         Try
             sizex = txtSizeX.Text
@@ -28,6 +23,12 @@ Partial Public Class frmTexture
         Catch ex As Exception
             Exit Sub
         End Try
+        ' The counts are applied only once every box has been read, and a count below one is
+        ' refused as non-numeric text is, so refused input leaves the grid as it is.
+        If newCellnumX < 1 OrElse newCellnumY < 1 Then Exit Sub
+        dgvDensityMap.ColumnCount = newCellnumX
+        dgvDensityMap.RowCount = newCellnumY
+        dgvDensityMap.CellWidth = 60
 
         Dim lenx, leny, tmplen As Double
         Dim i, j As Int32
