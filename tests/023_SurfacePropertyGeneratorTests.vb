@@ -109,6 +109,13 @@ Public Class SurfacePropertyGeneratorTests
             ' A flat visible spectrum is near white and renders colours well.
             Assert.InRange(CDbl(.lblCRI.Text.Split("="c).Last()), 80.0, 100.0)
             Assert.InRange(CInt(.pbColorBlock.BackColor.G), 200, 255)
+            ' A reference CCT left empty counts as zero, the spectrum's own CCT.
+            Dim cri As String = .lblCRI.Text
+            GetType(frmWavelengthList).GetMethod("lblCRI_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(SSPG.Forms.frmWavelengthList, {.lblCRI, EventArgs.Empty})
+            .txtRefCCT.Text = ""
+            GetType(frmWavelengthList).GetMethod("txtRefCCT_KeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(SSPG.Forms.frmWavelengthList, {.txtRefCCT, New KeyEventArgs(Keys.Enter)})
+            Assert.Equal("0", .txtRefCCT.Text)
+            Assert.Equal(cri, .lblCRI.Text)
             ' A point picked in the helper while a cell is selected joins the spectrum, and the chart
             ' never shows one rebuilt from the half-written grid.
             Dim shown As New List(Of PointF())

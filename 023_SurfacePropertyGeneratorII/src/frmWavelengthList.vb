@@ -183,6 +183,8 @@ Partial Public Class frmWavelengthList
         Next
         Wavelengths(AllData.Length + 1) = ctrlSpectrum.MaxWavelength
         Intensities(AllData.Length + 1) = AllData(AllData.Length - 1).Y
+        ' A reference CCT that is no number is set to zero, which takes the spectrum's own CCT.
+        If Not IsNumeric(txtRefCCT.Text) Then txtRefCCT.Text = "0"
         Dim ColorInfo As ctrlColorCalculator.clsColorInfo
         If Me.cboPhotometricUnit.SelectedIndex = 0 Then
             'Radiometric
