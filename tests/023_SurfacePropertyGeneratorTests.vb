@@ -109,6 +109,13 @@ Public Class SurfacePropertyGeneratorTests
             ' A flat visible spectrum is near white and renders colours well.
             Assert.InRange(CDbl(.lblCRI.Text.Split("="c).Last()), 80.0, 100.0)
             Assert.InRange(CInt(.pbColorBlock.BackColor.G), 200, 255)
+            ' A reference CCT left empty counts as zero, the spectrum's own CCT.
+            Dim cri As String = .lblCRI.Text
+            GetType(frmWavelengthList).GetMethod("lblCRI_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(SSPG.Forms.frmWavelengthList, {.lblCRI, EventArgs.Empty})
+            .txtRefCCT.Text = ""
+            GetType(frmWavelengthList).GetMethod("txtRefCCT_KeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(SSPG.Forms.frmWavelengthList, {.txtRefCCT, New KeyEventArgs(Keys.Enter)})
+            Assert.Equal("0", .txtRefCCT.Text)
+            Assert.Equal(cri, .lblCRI.Text)
             ' A point picked in the helper while a cell is selected joins the spectrum, and the chart
             ' never shows one rebuilt from the half-written grid.
             Dim shown As New List(Of PointF())
@@ -121,6 +128,18 @@ Public Class SurfacePropertyGeneratorTests
             Assert.NotEmpty(shown)
             Assert.All(shown, Sub(d) Assert.Equal(picked, d))
             Assert.Equal(4, .dgvWVs.RowCount)
+            ' A wavelength or weight cell that is no number leaves the spectrum whole, and the cell
+            ' shows the spectrum's value again.
+            .dgvWVs.CurrentCell = .dgvWVs.Item(0, 2)
+            .dgvWVs.Item(0, 2).Value = "abc"
+            Assert.Equal(picked, .ctrlSpectrum.GetAllData())
+            Assert.Equal(0.55, CDbl(.dgvWVs.Item(0, 2).Value), 6)
+            .dgvWVs.CurrentCell = .dgvWVs.Item(1, 1)
+            .dgvWVs.Item(1, 1).Value = "x"
+            .dgvWVs.CurrentCell = .dgvWVs.Item(0, 0)
+            .dgvWVs.Item(0, 0).Value = 0.4
+            Assert.Equal({New PointF(0.4, 1), New PointF(0.5, 0.3), New PointF(0.55, 1), New PointF(0.65, 1)}, .ctrlSpectrum.GetAllData())
+            Assert.Equal(0.3, CDbl(.dgvWVs.Item(1, 1).Value), 6)
             ' Leaving Table asks before it drops the points; from Rect it switches at once.
             .mSpectralType = ctrlSpectrumDisplay.ctrlSpectrumDisplay.SpectrumType.Rect
             .cboSpectrumType.SelectedIndex = 2
@@ -130,7 +149,15 @@ Public Class SurfacePropertyGeneratorTests
             .btnAdd.PerformClick()
             Assert.Equal(0.62, .ctrlSpectrum.GetAllData()(12).X, 4)
             Assert.Equal(0.5 ^ (0.8 ^ 2), .ctrlSpectrum.GetAllData()(12).Y, 3)
+            ' Set with a centre or a bound that is no number keeps the curve it has.
+            Dim gauss() As PointF = .ctrlSpectrum.GetAllData()
+            .txtWV.Text = "abc"
+            .btnAdd.PerformClick()
+            Assert.Equal(gauss, .ctrlSpectrum.GetAllData())
             .cboSpectrumType.SelectedIndex = 1
+            Assert.Equal(4, .ctrlSpectrum.GetAllData().Length)
+            .txtWeight.Text = "x"
+            .btnAdd.PerformClick()
             Assert.Equal(4, .ctrlSpectrum.GetAllData().Length)
             .cboSpectrumType.SelectedIndex = 0
         End With

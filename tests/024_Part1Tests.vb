@@ -71,7 +71,48 @@ Public Class TextureOptimizationEditorTests
             TextureRig.F.frmTexture.rbGaussian.Checked = True
             TextureRig.F.frmTexture.btnFill.PerformClick()
             TextureRig.EditHeader(TextureRig.F.frmTexture.dgvDensityMap, 1, -1, "3")
+            ' A cell count of zero is refused as well, and so is a new count with a row count or
+            ' size that is no number: the grids keep their cells.
+            TextureRig.F.frmTexture.txtSizeX.Text = "10"
+            TextureRig.F.frmTexture.txtCellY.Text = "0"
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal(2, .RowCount)
+            TextureRig.F.frmTexture.txtCellY.Text = "2" : TextureRig.F.frmTexture.txtCellX.Text = "0"
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal(3, .ColumnCount)
+            TextureRig.F.frmTexture.txtCellX.Text = "4" : TextureRig.F.frmTexture.txtCellY.Text = "abc"
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            TextureRig.F.frmTexture.txtCellY.Text = "2" : TextureRig.F.frmTexture.txtSizeX.Text = ""
+            TextureRig.F.frmTexture.btnApply.PerformClick()
+            Assert.Equal(3, .ColumnCount)
+            Assert.Equal(3, TextureRig.F.frmTarget.dgvTarget.ColumnCount)
         End With
+    End Sub
+End Class
+
+Public Class TextureOptimizationMDManagerTests
+    <Fact>
+    Public Sub StartWaitsUntilEveryWorkerHasReportedIn()
+        Dim mgr As New clsMDManager(2)
+        Dim done As Boolean
+        AddHandler mgr.AllThreadDone, Sub() done = True
+        mgr.AddFinishedThread()
+        mgr.AddFinishedThread()
+        mgr.Start()
+        Assert.True(done)
+        ' One worker finished and one aborted: the wait ends as well, and not as all done.
+        done = False
+        mgr.Reset()
+        mgr.AddFinishedThread()
+        mgr.AddAbortedThread()
+        Dim waiter As New Threading.Thread(AddressOf mgr.Start)
+        waiter.IsBackground = True
+        waiter.Start()
+        Dim ended As Boolean = waiter.Join(5000)
+        mgr.Abort()
+        waiter.Join(5000)
+        Assert.True(ended)
+        Assert.False(done)
     End Sub
 End Class
 

@@ -76,12 +76,16 @@ Partial Public Class frmWavelengthList
         Dim SelectedData As PointF
         ' The edited cell is taken from the current selection, not from e. A wavelength edit
         ' rebuilds the whole spectrum from every grid row, so no point remains at the old
-        ' wavelength.
+        ' wavelength. A cell that is no number is refused: the spectrum stays as it was and the
+        ' grid is rewritten from it.
         If dgvWVs.SelectedCells.Item(0).ColumnIndex = 0 Then
             '改了WV
             Index = dgvWVs.SelectedCells.Item(0).RowIndex
             Try
                 With ctrlSpectrum
+                    For i As Integer = 0 To dgvWVs.RowCount - 1
+                        SelectedData = New PointF(CDbl(Me.dgvWVs.Item(0, i).Value), CDbl(Me.dgvWVs.Item(1, i).Value))
+                    Next
                     .ClearData()
                     For i As Integer = 0 To dgvWVs.RowCount - 1
                         SelectedData = New PointF(CDbl(Me.dgvWVs.Item(0, i).Value), CDbl(Me.dgvWVs.Item(1, i).Value))
@@ -92,6 +96,9 @@ Partial Public Class frmWavelengthList
                 Me.txtWV.Text = CStr(Me.dgvWVs.Item(0, Index).Value)
                 Me.txtWeight.Text = CStr(Me.dgvWVs.Item(1, Index).Value)
             Catch ex As Exception
+                mdgvEventEnabled = False
+                UpdatedgvWVs()
+                mdgvEventEnabled = True
             End Try
 
         Else
@@ -106,7 +113,9 @@ Partial Public Class frmWavelengthList
                 Me.txtWV.Text = CStr(Me.dgvWVs.Item(0, Index).Value)
                 Me.txtWeight.Text = CStr(Me.dgvWVs.Item(1, Index).Value)
             Catch ex As Exception
-
+                mdgvEventEnabled = False
+                UpdatedgvWVs()
+                mdgvEventEnabled = True
             End Try
 
         End If
@@ -174,6 +183,8 @@ Partial Public Class frmWavelengthList
         Next
         Wavelengths(AllData.Length + 1) = ctrlSpectrum.MaxWavelength
         Intensities(AllData.Length + 1) = AllData(AllData.Length - 1).Y
+        ' A reference CCT that is no number is set to zero, which takes the spectrum's own CCT.
+        If Not IsNumeric(txtRefCCT.Text) Then txtRefCCT.Text = "0"
         Dim ColorInfo As ctrlColorCalculator.clsColorInfo
         If Me.cboPhotometricUnit.SelectedIndex = 0 Then
             'Radiometric
@@ -473,14 +484,20 @@ Partial Public Class frmWavelengthList
     End Sub
 
     Private Sub SetGaussianSpectrum()
-        Me.ctrlSpectrum.ClearData()
-        UpdatedgvWVs()
         '頂點數
         Dim KNum As Integer = 21
-        '中心波长
-        Dim WVc As Double = Double.Parse(Me.txtWV.Text)
-        '半宽
-        Dim Half As Double = Double.Parse(Me.txtWeight.Text)
+        Dim WVc, Half As Double
+        ' Both boxes are read before the curve is cleared, so text that is no number keeps it.
+        Try
+            '中心波长
+            WVc = Double.Parse(Me.txtWV.Text)
+            '半宽
+            Half = Double.Parse(Me.txtWeight.Text)
+        Catch ex As Exception
+            Exit Sub
+        End Try
+        Me.ctrlSpectrum.ClearData()
+        UpdatedgvWVs()
         Dim MinWV As Double = WVc - Half * 2
         Dim MaxWV As Double = WVc + Half * 2
         ' If the lower bound would go negative, the range is clamped to 0..2*WVc so the peak stays
@@ -528,11 +545,11 @@ Partial Public Class frmWavelengthList
     End Sub
 
     Private Sub SetRectSpectrum()
-        Me.ctrlSpectrum.ClearData()
-        UpdatedgvWVs()
-        Dim WVc As Double = Double.Parse(Me.txtWV.Text)
-        Dim Half As Double = Double.Parse(Me.txtWeight.Text)
         Try
+            Dim WVc As Double = Double.Parse(Me.txtWV.Text)
+            Dim Half As Double = Double.Parse(Me.txtWeight.Text)
+            Me.ctrlSpectrum.ClearData()
+            UpdatedgvWVs()
             ' Each edge pairs two points 0.00001 apart to give a near-vertical step. Inputs 0.45
             ' and 0.7 give (0.44999,0), (0.45,1), (0.7,1) and (0.70001,0). The second value is the
             ' upper wavelength, not a width.
