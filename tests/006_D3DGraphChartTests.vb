@@ -205,6 +205,9 @@ Public Class D3DGraphChartTests
     <Fact>
     Public Sub PopupMenuSwitchesLightWireframeAndViews()
         Using c = NewChart()
+            ' A cleared menu starts over, so the items added after it are the ones clicked.
+            c.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.XYView)
+            c.ClearPopupMenu()
             c.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Light, "Light", False)
             c.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.Wired, "Wired/Solid", False)
             c.AddNewPopupMenuItem(D3DGraphicChart.cOperation.PopupMenuItems.XYView)

@@ -456,10 +456,12 @@ Public Class D3DGraphicChart
         End Sub
 
         ''' <summary>
-        ''' Replaces only the strip; mMenuItemNum and mMenuItemData are kept.
+        ''' Replaces the strip and starts mMenuItemNum over, so the next item added is again item 0
+        ''' in both the strip and mMenuItemData.
         ''' </summary>
         Public Sub ResetPopupMenu()
             mPopupMenu = New ContextMenuStrip
+            mMenuItemNum = 0
         End Sub
 
         Public ReadOnly Property PopupMenu() As ContextMenuStrip
