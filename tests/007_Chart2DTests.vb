@@ -165,6 +165,9 @@ Public Class Chart2DTests
     Assert.Equal(2, copy.MarkWidth)
     Assert.True(copy.Spline_Check)
     Assert.Equal(4, copy.DataPntNum)
+    ' A curve emptied by RemoveData copies as an empty curve.
+    crv.RemoveData()
+    Assert.Equal(0, crv.Clone().DataPntNum)
   End Sub
 
   <Fact>

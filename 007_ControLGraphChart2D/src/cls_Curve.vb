@@ -235,12 +235,13 @@ Public Class cls_Curve
     End Sub
 
     ''' <summary>
-    ''' The data goes through the array constructor, so the clone shares no array with this curve.
+    ''' The data goes through the array constructor, so the clone shares no array with this curve;
+    ''' a curve whose arrays RemoveData erased is cloned through the empty constructor instead.
     ''' The style values set afterwards also replace the Deleted and CurveShow values that
     ''' constructor leaves.
     ''' </summary>
     Public Function Clone() As cls_Curve
-        Dim newCls_Curve As New cls_Curve(mData_X, mData_Y)
+        Dim newCls_Curve As cls_Curve = If(mData_X Is Nothing, New cls_Curve(), New cls_Curve(mData_X, mData_Y))
         newCls_Curve.CurveName = CurveName
         newCls_Curve.CurveShow = CurveShow
         newCls_Curve.Deleted = Deleted
