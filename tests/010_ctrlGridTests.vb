@@ -148,5 +148,20 @@ Public Class CtrlDrawingContourTests
     Assert.False(aborted)
     Assert.Equal(Color.FromArgb(255, 0, 0, 255), c.ContourBitmap.GetPixel(1, 0))
     Assert.Equal(Color.FromArgb(255, 0, 255, 0), c.ContourBitmap.GetPixel(8, 1))
+    ' The line drawing fails the same way, here for want of levels, and can then be run again.
+    Dim lines As New ctrlGrid.clsDrawingContour
+    AddHandler lines.JobAborted, Sub() aborted = True
+    lines.XAxis = New Double() {10, 20}
+    lines.YAxis = New Double() {5, 6}
+    lines.ZValue = New Double(,) {{0, 0}, {1, 1}}
+    lines.ContourBitmap = New Bitmap(10, 2)
+    lines.DrawContourLine()
+    Assert.True(aborted)
+    Assert.False(lines.Locked)
+    aborted = False
+    lines.ContourInterval = New Double() {0, 0.5, 1}
+    lines.DrawContourLine()
+    Assert.False(aborted)
+    Assert.Equal(255, lines.ContourBitmap.GetPixel(4, 0).A)
   End Sub
 End Class

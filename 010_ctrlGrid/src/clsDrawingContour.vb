@@ -145,107 +145,117 @@ Public Class clsDrawingContour
         If mLocked Then Exit Sub
         mAborted = False
         mLocked = True
-        ' Interpolates every pixel before drawing. AbortJob is not checked during this pass.
-        Dim ZV(mBitMap.Width - 1, mBitMap.Height - 1) As Double
-        For j = 0 To UBound(ZV, 1)
-            For i = 0 To UBound(ZV, 2)
-                ZV(j, i) = PixelValue(AxisPos(mXAxis, j, mBitMap.Width), AxisPos(mYAxis, i, mBitMap.Height), mXAxis, mYAxis)
+        Dim bmd As BitmapData = Nothing
+        Try
+            ' Interpolates every pixel before drawing. AbortJob is not checked during this pass.
+            Dim ZV(mBitMap.Width - 1, mBitMap.Height - 1) As Double
+            For j = 0 To UBound(ZV, 1)
+                For i = 0 To UBound(ZV, 2)
+                    ZV(j, i) = PixelValue(AxisPos(mXAxis, j, mBitMap.Width), AxisPos(mYAxis, i, mBitMap.Height), mXAxis, mYAxis)
+                Next
             Next
-        Next
 
-        Dim bmp_rect As New Rectangle(0, 0, mBitMap.Width, mBitMap.Height)
+            Dim bmp_rect As New Rectangle(0, 0, mBitMap.Width, mBitMap.Height)
 
-        Dim bmd As BitmapData = mBitMap.LockBits(bmp_rect, _
-        ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb)
+            bmd = mBitMap.LockBits(bmp_rect, _
+            ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb)
 
-        ' Get the address of the first line.
-        Dim ptr As IntPtr = bmd.Scan0
+            ' Get the address of the first line.
+            Dim ptr As IntPtr = bmd.Scan0
 
-        ' Declare an array to hold the bytes of the bitmap.
-        Dim numBytes As Integer = mBitMap.Height * bmd.Stride
-        Dim byteArray(numBytes - 1) As Byte
+            ' Declare an array to hold the bytes of the bitmap.
+            Dim numBytes As Integer = mBitMap.Height * bmd.Stride
+            Dim byteArray(numBytes - 1) As Byte
 
-        ' Copy the bitmap to byte array
-        Marshal.Copy(ptr, byteArray, 0, numBytes)
+            ' Copy the bitmap to byte array
+            Marshal.Copy(ptr, byteArray, 0, numBytes)
 
-        Dim p As Integer
-        Dim a, b As Integer
-        Dim Col1, Col2, col3 As Color
-        ' Stops one short of the last column and row, because each pixel is compared with its
-        ' neighbours at w+1 and h+1.
-        For w = 0 To UBound(ZV, 1) - 1
-            For h = 0 To UBound(ZV, 2) - 1
-                If mAborted Then
-                    Exit For
-                End If
-                a = LevelID(ZV(w, h))
-                ' Pixels below the first level or at and above the top level are skipped; other
-                ' pixels go on to the neighbour checks.
-                If a < 0 OrElse a >= UBound(mContourInterval) Then
-                    Continue For
-                End If
-                b = LevelID(ZV(w + 1, h))
-                ' The boundary pixel is painted on the lower-level side, in that pixel's own
-                ' colour. Vertical and diagonal neighbours are checked only when the horizontal
-                ' neighbour shares the level.
-                If b <> a Then
-                    'draw line
-                    If a < b Then
-                        Col1 = PixelColor(ZV(w, h))
-                        p = w * 4 + h * bmd.Stride
+            Dim p As Integer
+            Dim a, b As Integer
+            Dim Col1, Col2, col3 As Color
+            ' Stops one short of the last column and row, because each pixel is compared with its
+            ' neighbours at w+1 and h+1.
+            For w = 0 To UBound(ZV, 1) - 1
+                For h = 0 To UBound(ZV, 2) - 1
+                    If mAborted Then
+                        Exit For
+                    End If
+                    a = LevelID(ZV(w, h))
+                    ' Pixels below the first level or at and above the top level are skipped; other
+                    ' pixels go on to the neighbour checks.
+                    If a < 0 OrElse a >= UBound(mContourInterval) Then
+                        Continue For
+                    End If
+                    b = LevelID(ZV(w + 1, h))
+                    ' The boundary pixel is painted on the lower-level side, in that pixel's own
+                    ' colour. Vertical and diagonal neighbours are checked only when the horizontal
+                    ' neighbour shares the level.
+                    If b <> a Then
+                        'draw line
+                        If a < b Then
+                            Col1 = PixelColor(ZV(w, h))
+                            p = w * 4 + h * bmd.Stride
+                        Else
+
+                            Col1 = PixelColor(ZV(w + 1, h))
+                            p = (w + 1) * 4 + h * bmd.Stride
+                        End If
+                        byteArray(p) = Col1.B
+                        byteArray(p + 1) = Col1.G
+                        byteArray(p + 2) = Col1.R
+                        byteArray(p + 3) = 255
                     Else
+                        b = LevelID(ZV(w, h + 1))
+                        If b <> a Then
+                            'draw line
+                            If a < b Then
+                                Col2 = PixelColor(ZV(w, h))
+                                p = w * 4 + h * bmd.Stride
+                            Else
 
-                        Col1 = PixelColor(ZV(w + 1, h))
-                        p = (w + 1) * 4 + h * bmd.Stride
-                    End If
-                    byteArray(p) = Col1.B
-                    byteArray(p + 1) = Col1.G
-                    byteArray(p + 2) = Col1.R
-                    byteArray(p + 3) = 255
-                Else
-                    b = LevelID(ZV(w, h + 1))
-                    If b <> a Then
-                        'draw line
-                        If a < b Then
-                            Col2 = PixelColor(ZV(w, h))
-                            p = w * 4 + h * bmd.Stride
-                        Else
-
-                            Col2 = PixelColor(ZV(w, h + 1))
-                            p = w * 4 + (h + 1) * bmd.Stride
+                                Col2 = PixelColor(ZV(w, h + 1))
+                                p = w * 4 + (h + 1) * bmd.Stride
+                            End If
+                            byteArray(p) = Col2.B
+                            byteArray(p + 1) = Col2.G
+                            byteArray(p + 2) = Col2.R
+                            byteArray(p + 3) = 255
                         End If
-                        byteArray(p) = Col2.B
-                        byteArray(p + 1) = Col2.G
-                        byteArray(p + 2) = Col2.R
-                        byteArray(p + 3) = 255
-                    End If
-                    b = LevelID(ZV(w + 1, h + 1))
-                    If b <> a Then
-                        'draw line
-                        If a < b Then
-                            col3 = PixelColor(ZV(w, h))
-                            p = w * 4 + h * bmd.Stride
-                        Else
+                        b = LevelID(ZV(w + 1, h + 1))
+                        If b <> a Then
+                            'draw line
+                            If a < b Then
+                                col3 = PixelColor(ZV(w, h))
+                                p = w * 4 + h * bmd.Stride
+                            Else
 
-                            col3 = PixelColor(ZV(w + 1, h + 1))
-                            p = (w + 1) * 4 + (h + 1) * bmd.Stride
+                                col3 = PixelColor(ZV(w + 1, h + 1))
+                                p = (w + 1) * 4 + (h + 1) * bmd.Stride
+                            End If
+                            byteArray(p) = col3.B
+                            byteArray(p + 1) = col3.G
+                            byteArray(p + 2) = col3.R
+                            byteArray(p + 3) = 255
                         End If
-                        byteArray(p) = col3.B
-                        byteArray(p + 1) = col3.G
-                        byteArray(p + 2) = col3.R
-                        byteArray(p + 3) = 255
                     End If
-                End If
+                Next
+                RaiseEvent SingleLineDone()
             Next
-            RaiseEvent SingleLineDone()
-        Next
 
-        ' Copy the RGB values back to the bitmap
-        Marshal.Copy(byteArray, 0, ptr, numBytes)
+            ' Copy the RGB values back to the bitmap
+            Marshal.Copy(byteArray, 0, ptr, numBytes)
 
-        ' Unlock the bits.
-        mBitMap.UnlockBits(bmd)
-        mLocked = False
+            ' Unlock the bits.
+            mBitMap.UnlockBits(bmd)
+            bmd = Nothing
+            mLocked = False
+        Catch ex As Exception
+            ' Any exception is reported through JobAborted, and the bitmap is released, as in
+            ' DrawContour.
+            mAborted = True
+            If bmd IsNot Nothing Then mBitMap.UnlockBits(bmd)
+            mLocked = False
+        End Try
         If mAborted Then
             RaiseEvent JobAborted()
         Else
