@@ -178,6 +178,11 @@ Public Class TextureGeneratorTests
     Assert.Equal(3.0, m.GetCurrentDot().X)
     m.CurrentDotID = 5
     Assert.Equal(12.0, m.GetCurrentDot().X)
+    ' Ring 2 gets no dot, so ring 3's dots follow straight after ring 1's.
+    For Each r In {31, 32}
+      m.AppendDot(New clsDot(clsShapeInfo.ShapeTypes.Sphere, r, 0, 0.5, 0.1))
+    Next
+    Assert.Equal(31.0, m.GetDot(8).X)
   End Sub
 
   <Fact>

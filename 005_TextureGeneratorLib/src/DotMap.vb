@@ -410,6 +410,7 @@ End Class
         Dim DotNum As Long
         DotNum = 0
         For k As Integer = 0 To mDotCollectors.Length - 1
+            If mDotCollectors(k) Is Nothing Then Continue For
             DotNum += mDotCollectors(k).DotsNum
             ' Maps a map-wide ID to a ring and a position inside it. With rings of 3 and 4 dots,
             ' DotID 5 gives ring 1, position 2.
