@@ -37,6 +37,9 @@ Public Class AngularCompassTests
     c.DeleteAngle(45)
     Assert.Equal(1, c.SelectedID)
     Assert.Equal("180", c.GetSelectAngle())
+    ' An added angle that sorts before the selected one leaves the selection on its angle.
+    c.AddAngle(90)
+    Assert.Equal("180", c.GetSelectAngle())
   End Sub
 
   <Fact>
@@ -61,6 +64,9 @@ Public Class AngularCompassTests
     Dim offLine = New MouseEventArgs(MouseButtons.Left, 1, 150, 150, 0)
     Fire(c, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 110, 160, 0))
     c.DeleteAngle(180)
+    Fire(c, "OnMouseClick", offLine)
+    Assert.Equal("90", c.GetSelectAngle())
+    c.AddAngle(45)
     Fire(c, "OnMouseClick", offLine)
     Assert.Equal("90", c.GetSelectAngle())
     c.ClearAngles()

@@ -75,6 +75,10 @@ Public Class InteractiveAngularSelector
             End If
         Next
 
+        ' The selected and hovered lines keep their angle: each moves up one place when the new
+        ' angle sorts before it.
+        If mSelectedID >= 0 AndAlso mSelectedID < mAngle.Length AndAlso ang < mAngle(mSelectedID) Then mSelectedID += 1
+        If mMouseOnID >= 0 AndAlso mMouseOnID < mAngle.Length AndAlso ang < mAngle(mMouseOnID) Then mMouseOnID += 1
         ReDim Preserve mAngle(mAngle.Length)
         mAngle(UBound(mAngle)) = ang
         ' The array stays ascending, and IDs are positions in this sorted order.
