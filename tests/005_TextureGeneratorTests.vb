@@ -183,6 +183,9 @@ Public Class TextureGeneratorTests
       m.AppendDot(New clsDot(clsShapeInfo.ShapeTypes.Sphere, r, 0, 0.5, 0.1))
     Next
     Assert.Equal(31.0, m.GetDot(8).X)
+    Assert.Equal(9, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 32, 0, 0.5, 0.1)))
+    Assert.Equal(-1, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 22, 0, 0.5, 0.1)))
+    Assert.Equal(-1, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 45, 0, 0.5, 0.1)))
   End Sub
 
   <Fact>

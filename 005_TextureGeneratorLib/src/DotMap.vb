@@ -479,7 +479,7 @@ PassThis:
         ' Only the target's own ring is searched, so a matching dot stored in another ring is not
         ' found. The result is the map-wide ID, or -1 when nothing matches.
         Dim rindex As Integer = GetRID(TargetDot)
-        If Not mDotCollectors(rindex).DotsNum > 0 Then
+        If rindex > UBound(mDotCollectors) OrElse mDotCollectors(rindex) Is Nothing OrElse Not mDotCollectors(rindex).DotsNum > 0 Then
             Return -1
         End If
         Dim cID As Integer = mDotCollectors(rindex).GetDotID(TargetDot)
@@ -487,7 +487,7 @@ PassThis:
             Dim RID As Integer = 0
             If rindex > 0 Then
                 For jndex As Integer = 0 To rindex - 1
-                    RID += mDotCollectors(jndex).DotsNum
+                    If Not mDotCollectors(jndex) Is Nothing Then RID += mDotCollectors(jndex).DotsNum
                 Next jndex
             End If
             Return RID + cID
