@@ -186,6 +186,10 @@ Public Class TextureGeneratorTests
     Assert.Equal(9, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 32, 0, 0.5, 0.1)))
     Assert.Equal(-1, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 22, 0, 0.5, 0.1)))
     Assert.Equal(-1, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 45, 0, 0.5, 0.1)))
+    ' Neighbours are found across the empty ring, from a range reaching below ring 0 and past the last ring.
+    Assert.Equal({31.0, 32.0}, m.GetNeighboringDots(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 30, 0, 0.5, 0.1), 2.5).Select(Function(d) d.X))
+    Assert.Equal({1.0, 2.0, 3.0, 11.0, 12.0, 13.0, 14.0}, m.GetNeighboringDots(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 2, 0, 0.5, 0.1), 15).Select(Function(d) d.X))
+    Assert.Equal({31.0, 32.0}, m.GetNeighboringDots(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 36, 0, 0.5, 0.1), 5).Select(Function(d) d.X))
   End Sub
 
   <Fact>

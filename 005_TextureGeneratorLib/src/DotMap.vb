@@ -581,8 +581,8 @@ PassThis:
 
         Dim tempNum As Integer = 0
         Dim TestDot As clsDot
-        For c As Integer = StartR To EndR
-            If mDotCollectors(c).DotsNum > 0 Then
+        For c As Integer = Math.Max(StartR, 0) To Math.Min(EndR, UBound(mDotCollectors))
+            If Not mDotCollectors(c) Is Nothing AndAlso mDotCollectors(c).DotsNum > 0 Then
                 For d As Integer = 1 To mDotCollectors(c).DotsNum
                     TestDot = mDotCollectors(c).GetDot(d)
                     cDistance = Math.Sqrt((CenterDot.X - TestDot.X) ^ 2 + (CenterDot.Y - TestDot.Y) ^ 2)
