@@ -178,6 +178,18 @@ Public Class TextureGeneratorTests
     Assert.Equal(3.0, m.GetCurrentDot().X)
     m.CurrentDotID = 5
     Assert.Equal(12.0, m.GetCurrentDot().X)
+    ' Ring 2 gets no dot, so ring 3's dots follow straight after ring 1's.
+    For Each r In {31, 32}
+      m.AppendDot(New clsDot(clsShapeInfo.ShapeTypes.Sphere, r, 0, 0.5, 0.1))
+    Next
+    Assert.Equal(31.0, m.GetDot(8).X)
+    Assert.Equal(9, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 32, 0, 0.5, 0.1)))
+    Assert.Equal(-1, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 22, 0, 0.5, 0.1)))
+    Assert.Equal(-1, m.GetDotID(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 45, 0, 0.5, 0.1)))
+    ' Neighbours are found across the empty ring, from a range reaching below ring 0 and past the last ring.
+    Assert.Equal({31.0, 32.0}, m.GetNeighboringDots(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 30, 0, 0.5, 0.1), 2.5).Select(Function(d) d.X))
+    Assert.Equal({1.0, 2.0, 3.0, 11.0, 12.0, 13.0, 14.0}, m.GetNeighboringDots(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 2, 0, 0.5, 0.1), 15).Select(Function(d) d.X))
+    Assert.Equal({31.0, 32.0}, m.GetNeighboringDots(New clsDot(clsShapeInfo.ShapeTypes.Sphere, 36, 0, 0.5, 0.1), 5).Select(Function(d) d.X))
   End Sub
 
   <Fact>

@@ -410,6 +410,7 @@ End Class
         Dim DotNum As Long
         DotNum = 0
         For k As Integer = 0 To mDotCollectors.Length - 1
+            If mDotCollectors(k) Is Nothing Then Continue For
             DotNum += mDotCollectors(k).DotsNum
             ' Maps a map-wide ID to a ring and a position inside it. With rings of 3 and 4 dots,
             ' DotID 5 gives ring 1, position 2.
@@ -478,7 +479,7 @@ PassThis:
         ' Only the target's own ring is searched, so a matching dot stored in another ring is not
         ' found. The result is the map-wide ID, or -1 when nothing matches.
         Dim rindex As Integer = GetRID(TargetDot)
-        If Not mDotCollectors(rindex).DotsNum > 0 Then
+        If rindex > UBound(mDotCollectors) OrElse mDotCollectors(rindex) Is Nothing OrElse Not mDotCollectors(rindex).DotsNum > 0 Then
             Return -1
         End If
         Dim cID As Integer = mDotCollectors(rindex).GetDotID(TargetDot)
@@ -486,7 +487,7 @@ PassThis:
             Dim RID As Integer = 0
             If rindex > 0 Then
                 For jndex As Integer = 0 To rindex - 1
-                    RID += mDotCollectors(jndex).DotsNum
+                    If Not mDotCollectors(jndex) Is Nothing Then RID += mDotCollectors(jndex).DotsNum
                 Next jndex
             End If
             Return RID + cID
@@ -580,8 +581,8 @@ PassThis:
 
         Dim tempNum As Integer = 0
         Dim TestDot As clsDot
-        For c As Integer = StartR To EndR
-            If mDotCollectors(c).DotsNum > 0 Then
+        For c As Integer = Math.Max(StartR, 0) To Math.Min(EndR, UBound(mDotCollectors))
+            If Not mDotCollectors(c) Is Nothing AndAlso mDotCollectors(c).DotsNum > 0 Then
                 For d As Integer = 1 To mDotCollectors(c).DotsNum
                     TestDot = mDotCollectors(c).GetDot(d)
                     cDistance = Math.Sqrt((CenterDot.X - TestDot.X) ^ 2 + (CenterDot.Y - TestDot.Y) ^ 2)
