@@ -7,6 +7,9 @@ Public Class ParserTests
     p.Evaluate("a=2")
     Assert.Equal(2.0 ^ 3 + Math.Sqrt(16) * Math.Sin(0) - 1, CDbl(p.Evaluate("a^3+sqrt(16)*sin(0)-1")), 9)
     Assert.Equal(512.0, CDbl(p.Evaluate("a^3^2")), 9)
+    Assert.Equal(-Math.Sin(2.0), CDbl(p.Evaluate("-sin(a)")), 9)
+    Assert.Equal(1.0 - 2 * 3, CDbl(p.Evaluate("1+-max(a,3)*2")), 9)
+    Assert.Equal(Math.PI, CDbl(p.Evaluate("+pi()")), 9)
     Assert.Equal(New String() {"a"}, p.GetVariableNames())
   End Sub
 

@@ -314,9 +314,13 @@ Public Class clsParser
       End If
     End If
 
-    ' Unary signs and one-argument functions apply only to the next bracket or atom, so "-2^2"
-    ' gives 4 and "sin x^2" is (sin x)^2.
-    result = evalExp6()
+    ' Unary signs and one-argument functions apply only to the next bracket, atom or function
+    ' call, so "-2^2" gives 4, "sin x^2" is (sin x)^2 and "-sin(x)" is -(sin(x)).
+    If mtokentype = TokenTypes.ReservedFunction Then
+      result = evalExp5()
+    Else
+      result = evalExp6()
+    End If
 
     If (op = "-") Then
       result = -result
