@@ -238,6 +238,17 @@ Public Class CtrlDrawerTests
     End Sub
 
     <Fact>
+    Public Sub Conic_SetByItsConstantAndCurvature_RunsThroughBothEnds()
+        D.SegmentChangeType(TopSegment(), "Conic")
+        Dim c As cConic = CType(TopSegment(), cConic)
+        ' Constant -2 with curvature 0 is the cone y = |x| from (-7.5, 7.5) to (7.5, 7.5).
+        c.SetCCandCV(-2, 0)
+        For Each q As PointF In c.EvaluateCurve(11)
+            Assert.Equal(CDbl(Math.Abs(q.X)), CDbl(q.Y), 3)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SavedDesign_ReopensEqual()
         D.SegmentChangeType(TopSegment(), "Sphere")
         D.SetValue(TopSegment(), cVariableItem.VariableItem.SphereRadius, 12)

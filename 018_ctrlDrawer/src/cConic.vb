@@ -521,7 +521,8 @@ Partial Public Class cConic
 
 
         Dim c1 As Double = 1 + mCC
-        Dim rCC As Double = 1 / mCV
+        ' Taken from the fit, not as 1 / mCV, since mCV is 0 when the fitted linear term is.
+        Dim rCC As Double = -_Y2 / (2 * a)
 
 
         Dim py1 As Double = (2 * rCC + System.Math.Sqrt(4 * rCC ^ 2 - 4 * c1 * (c + MVectorPoint(1).X ^ 2))) / (2 * c1)
