@@ -246,6 +246,11 @@ Public Class CtrlDrawerTests
         For Each q As PointF In c.EvaluateCurve(11)
             Assert.Equal(CDbl(Math.Abs(q.X)), CDbl(q.Y), 3)
         Next
+        ' Constant -1 is a parabola: with curvature 0.05 it is y = (x^2 + 243.75) / 40.
+        c.SetCCandCV(-1, 0.05)
+        For Each q As PointF In c.EvaluateCurve(11)
+            Assert.Equal((q.X ^ 2 + 243.75) / 40, CDbl(q.Y), 3)
+        Next
     End Sub
 
     <Fact>

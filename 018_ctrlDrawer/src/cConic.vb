@@ -542,8 +542,11 @@ Partial Public Class cConic
             qz1 = localX(j)
             qz2 = 4 * rCC ^ 2 - 4 * c1 * (c + qz1 ^ 2)
 
-            ' Where the discriminant is negative, X lies outside the conic and Y(j) stays 0.
-            If qz2 >= 0 Then
+            ' With c1 = 0 (a parabola) the equation is linear in y, as in SetCCandCV. Where the
+            ' discriminant is negative, X lies outside the conic and Y(j) stays 0.
+            If c1 = 0 Then
+                Y(j) = (qz1 ^ 2 + c) / (2 * rCC)
+            ElseIf qz2 >= 0 Then
                 Y(j) = (2 * rCC + sign1 * System.Math.Sqrt(qz2)) / (2 * c1)
             End If
         Next
