@@ -254,6 +254,18 @@ Public Class CtrlDrawerTests
     End Sub
 
     <Fact>
+    Public Sub SphericalTopFace_DoesNotOverlapTheSidesItMeets()
+        ' The lens drawn ten times larger, 150 wide, with a top face of radius 310: the face
+        ' meets each side only at their shared point, wherever rounding puts the crossing.
+        For Each p As cSegmentPoint In D.SegmentPoint
+            p.Position = New PointF(p.Position.X * 10, p.Position.Y * 10)
+        Next
+        D.SegmentChangeType(TopSegment(), "Sphere")
+        D.SetValue(TopSegment(), cVariableItem.VariableItem.SphereRadius, 310)
+        Assert.False(D.IsModelOverlapping())
+    End Sub
+
+    <Fact>
     Public Sub SavedDesign_ReopensEqual()
         D.SegmentChangeType(TopSegment(), "Sphere")
         D.SetValue(TopSegment(), cVariableItem.VariableItem.SphereRadius, 12)

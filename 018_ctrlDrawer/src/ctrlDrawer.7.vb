@@ -739,7 +739,7 @@ OUTT:
                     If seg1.EndSegPnt.ID = seg2.StartSegPnt.ID Then
                         If dist(seg1.EndSegPnt.Position, pnt) > 0.001 Then Return True
                     ElseIf seg1.StartSegPnt.ID = seg2.EndSegPnt.ID Then
-                        If dist(seg2.EndSegPnt.Position, pnt) > 0.00001 Then Return True
+                        If dist(seg2.EndSegPnt.Position, pnt) > 0.001 Then Return True
                     Else
                         'no shared seg point
                         Return True
