@@ -238,6 +238,34 @@ Public Class CtrlDrawerTests
     End Sub
 
     <Fact>
+    Public Sub Conic_SetByItsConstantAndCurvature_RunsThroughBothEnds()
+        D.SegmentChangeType(TopSegment(), "Conic")
+        Dim c As cConic = CType(TopSegment(), cConic)
+        ' Constant -2 with curvature 0 is the cone y = |x| from (-7.5, 7.5) to (7.5, 7.5).
+        c.SetCCandCV(-2, 0)
+        For Each q As PointF In c.EvaluateCurve(11)
+            Assert.Equal(CDbl(Math.Abs(q.X)), CDbl(q.Y), 3)
+        Next
+        ' Constant -1 is a parabola: with curvature 0.05 it is y = (x^2 + 243.75) / 40.
+        c.SetCCandCV(-1, 0.05)
+        For Each q As PointF In c.EvaluateCurve(11)
+            Assert.Equal((q.X ^ 2 + 243.75) / 40, CDbl(q.Y), 3)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SphericalTopFace_DoesNotOverlapTheSidesItMeets()
+        ' The lens drawn ten times larger, 150 wide, with a top face of radius 310: the face
+        ' meets each side only at their shared point, wherever rounding puts the crossing.
+        For Each p As cSegmentPoint In D.SegmentPoint
+            p.Position = New PointF(p.Position.X * 10, p.Position.Y * 10)
+        Next
+        D.SegmentChangeType(TopSegment(), "Sphere")
+        D.SetValue(TopSegment(), cVariableItem.VariableItem.SphereRadius, 310)
+        Assert.False(D.IsModelOverlapping())
+    End Sub
+
+    <Fact>
     Public Sub SavedDesign_ReopensEqual()
         D.SegmentChangeType(TopSegment(), "Sphere")
         D.SetValue(TopSegment(), cVariableItem.VariableItem.SphereRadius, 12)

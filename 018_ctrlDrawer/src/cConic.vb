@@ -521,7 +521,8 @@ Partial Public Class cConic
 
 
         Dim c1 As Double = 1 + mCC
-        Dim rCC As Double = 1 / mCV
+        ' Taken from the fit, not as 1 / mCV, since mCV is 0 when the fitted linear term is.
+        Dim rCC As Double = -_Y2 / (2 * a)
 
 
         Dim py1 As Double = (2 * rCC + System.Math.Sqrt(4 * rCC ^ 2 - 4 * c1 * (c + MVectorPoint(1).X ^ 2))) / (2 * c1)
@@ -541,8 +542,11 @@ Partial Public Class cConic
             qz1 = localX(j)
             qz2 = 4 * rCC ^ 2 - 4 * c1 * (c + qz1 ^ 2)
 
-            ' Where the discriminant is negative, X lies outside the conic and Y(j) stays 0.
-            If qz2 >= 0 Then
+            ' With c1 = 0 (a parabola) the equation is linear in y, as in SetCCandCV. Where the
+            ' discriminant is negative, X lies outside the conic and Y(j) stays 0.
+            If c1 = 0 Then
+                Y(j) = (qz1 ^ 2 + c) / (2 * rCC)
+            ElseIf qz2 >= 0 Then
                 Y(j) = (2 * rCC + sign1 * System.Math.Sqrt(qz2)) / (2 * c1)
             End If
         Next
