@@ -281,6 +281,10 @@ Public Class FluorescenceEditorTests
         Assert.True(F.ApplySourceFile(fn))
         Assert.Equal({New PointF(0.4, 0.5), New PointF(0.5, 0.0625), New PointF(0.6, 1)}, F.wbS.GetCtrlPnt())
         Assert.StartsWith("Src: xy=", F.ToolStripStatusLabel4.Text)
+        ' Wavelengths in nm with a fraction a Single cannot hold exactly still find their own column.
+        File.WriteAllLines(fn, rows.Select(Function(l) l.Replace(vbTab & "0.4" & vbTab, vbTab & "400.3" & vbTab).Replace(vbTab & "0.5" & vbTab, vbTab & "500.3" & vbTab).Replace(vbTab & "0.6" & vbTab, vbTab & "600.3" & vbTab)))
+        Assert.True(F.ApplySourceFile(fn))
+        Assert.Equal({New PointF(400.3, 0.5), New PointF(500.3, 0.0625), New PointF(600.3, 1)}, F.wbS.GetCtrlPnt())
         File.WriteAllLines(fn, rows.Select(Function(l) l.Replace("Spectral Type 3", "Spectral Type 2")))
         Assert.False(F.ApplySourceFile(fn))
         File.Delete(fn)

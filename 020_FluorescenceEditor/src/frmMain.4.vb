@@ -172,9 +172,9 @@ Partial Public Class frmMain
         If (_CSng(strArray2(1)) <> OldWL) Then
           If LineStr2 IsNot Nothing Then
             For k = 0 To wavelength.Length - 1
-              ' Wavelengths are compared within 1e-5 because OldWL is a Single and the stored
-              ' wavelength is a Double.
-              If (Math.Abs(OldWL - wavelength(k)) < 0.00001) Then
+              ' OldWL is a Single, so the stored Double wavelength is rounded to a Single before
+              ' the 1e-5 comparison.
+              If (Math.Abs(OldWL - CSng(wavelength(k))) < 0.00001) Then
                 WLColoumn = k
                 Exit For
               End If
@@ -211,7 +211,7 @@ Partial Public Class frmMain
 
         If i = UBound(StrIn) Then
           For k = 0 To wavelength.Length - 1
-            If (Math.Abs(OldWL - wavelength(k)) < 0.00001) Then
+            If (Math.Abs(OldWL - CSng(wavelength(k))) < 0.00001) Then
               WLColoumn = k
               Exit For
             End If
