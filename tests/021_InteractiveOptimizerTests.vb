@@ -287,6 +287,12 @@ Public Class InteractiveOptimizerTests
         ClickRow(log)
         Assert.NotNull(MyProject.Forms.frmOptimizationLog.zpbPreview.Image)
         Assert.Equal("opt_irr_Screen_1.bmp", MyProject.Forms.frmOptimizationLog.txtFileName.Text)
+        ' A two-part entity name is saved with "+" for its "/", a character Windows file names allow.
+        Edit(Opt.dgvOperand, 3, 0, "Screen/Screen")
+        Opt.txtPrefix.Text = "two"
+        Opt.btnStart.PerformClick()
+        Assert.True(File.Exists(Path.Combine(save, "two_irr_Screen+Screen_1.txt")))
+        Assert.True(File.Exists(Path.Combine(save, "two_irr_Screen+Screen_1.bmp")))
     End Sub
 
     <Fact>

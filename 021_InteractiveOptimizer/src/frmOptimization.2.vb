@@ -16,7 +16,7 @@ Partial Public Class frmOptimization
 
         ' The working folder is checked on every Load. Everything after the mLoaded guard runs
         ' only once, so menus and handlers are not added twice.
-        ' Paths are kept with "\" only, as on Windows: a "/" in a map file name is turned into "|".
+        ' Paths are kept with "\" only, as on Windows: a "/" in a map file name is turned into "+".
         mDefaultWorkingPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Replace("/", "\")
         mDefaultWorkingPath = mDefaultWorkingPath + "\Contoso Optics\Interactive Optimizer"
         If My.Computer.FileSystem.DirectoryExists(mDefaultWorkingPath) = False Then

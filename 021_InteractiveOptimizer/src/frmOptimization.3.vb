@@ -172,9 +172,9 @@ Partial Public Class frmOptimization
         If mIrrmaplist IsNot Nothing Then
             For idx2 As Integer = 0 To UBound(mIrrmaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!irr_" & mIrrmaplist(idx2)
-                ' The same "/" to "|" mapping is applied wherever a map file name is built, for
+                ' The same "/" to "+" mapping is applied wherever a map file name is built, for
                 ' deleting, reading and copying, so all of them must stay consistent.
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
                 Next
             Next
@@ -185,7 +185,7 @@ Partial Public Class frmOptimization
 
             For idx2 As Integer = 0 To UBound(mCandelalist)
                 Dim fname As String = mDefaultWorkingPath & "\!candela_" & mCandelalist(idx2)
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
                 Next
             Next
@@ -195,7 +195,7 @@ Partial Public Class frmOptimization
         If mCIExymaplist IsNot Nothing Then
             For idx2 As Integer = 0 To UBound(mCIExymaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!ciexy_" & mCIExymaplist(idx2)
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
                 Next
             Next
@@ -205,7 +205,7 @@ Partial Public Class frmOptimization
         If mCIEuvmaplist IsNot Nothing Then
             For idx2 As Integer = 0 To UBound(mCIEuvmaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!cieuv_" & mCIEuvmaplist(idx2)
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 For Each f As String In {fname & ".txt", fname & ".bmp"} : If My.Computer.FileSystem.FileExists(f) Then My.Computer.FileSystem.DeleteFile(f)
                 Next
             Next
@@ -312,10 +312,10 @@ Partial Public Class frmOptimization
         If mCandelalist IsNot Nothing Then
             For idx As Integer = 0 To UBound(mCandelalist)
                 Dim fname As String = mDefaultWorkingPath & "\!candela_" & mCandelalist(idx) & ".txt"
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
 
                 Dim fname_copy As String = mSavePath & "\" & mPrefix & "_Candela_" & mCandelalist(idx) & "_" & OperatingPtID.ToString
-                fname_copy = fname_copy.Replace("/", "|")
+                fname_copy = fname_copy.Replace("/", "+")
 
                 ' The same delete-then-copy rule applies to the .bmp copy below.
                 If My.Computer.FileSystem.FileExists(fname_copy & ".txt") Then My.Computer.FileSystem.DeleteFile(fname_copy & ".txt")
@@ -334,9 +334,9 @@ Partial Public Class frmOptimization
         If mIrrmaplist IsNot Nothing Then
             For idx As Integer = 0 To UBound(mIrrmaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!irr_" & mIrrmaplist(idx) & ".txt"
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 Dim fname_copy As String = mSavePath & "\" & mPrefix & "_irr_" & mIrrmaplist(idx) & "_" & OperatingPtID.ToString
-                fname_copy = fname_copy.Replace("/", "|")
+                fname_copy = fname_copy.Replace("/", "+")
 
                 If My.Computer.FileSystem.FileExists(fname_copy & ".txt") Then My.Computer.FileSystem.DeleteFile(fname_copy & ".txt")
                 My.Computer.FileSystem.CopyFile(fname, fname_copy & ".txt")
@@ -353,9 +353,9 @@ Partial Public Class frmOptimization
 
             For idx As Integer = 0 To UBound(mCIExymaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!ciexy_" & mCIExymaplist(idx) & ".txt"
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 Dim fname_copy As String = mSavePath & "\" & mPrefix & "_ciexy_" & mCIExymaplist(idx) & "_" & OperatingPtID.ToString
-                fname_copy = fname_copy.Replace("/", "|")
+                fname_copy = fname_copy.Replace("/", "+")
 
                 If My.Computer.FileSystem.FileExists(fname_copy & ".txt") Then My.Computer.FileSystem.DeleteFile(fname_copy & ".txt")
                 My.Computer.FileSystem.CopyFile(fname, fname_copy & ".txt")
@@ -372,9 +372,9 @@ Partial Public Class frmOptimization
         If mCIEuvmaplist IsNot Nothing Then
             For idx As Integer = 0 To UBound(mCIEuvmaplist)
                 Dim fname As String = mDefaultWorkingPath & "\!cieuv_" & mCIEuvmaplist(idx) & ".txt"
-                fname = fname.Replace("/", "|")
+                fname = fname.Replace("/", "+")
                 Dim fname_copy As String = mSavePath & "\" & mPrefix & "_cieuv_" & mCIEuvmaplist(idx) & "_" & OperatingPtID.ToString
-                fname_copy = fname_copy.Replace("/", "|")
+                fname_copy = fname_copy.Replace("/", "+")
 
                 If My.Computer.FileSystem.FileExists(fname_copy & ".txt") Then My.Computer.FileSystem.DeleteFile(fname_copy & ".txt")
                 My.Computer.FileSystem.CopyFile(fname, fname_copy & ".txt")
@@ -415,7 +415,7 @@ Partial Public Class frmOptimization
         Next
 
         If FileName = "" Then tmpStr = (mDefaultWorkingPath & "\!candela_" & mCandelalist(candelaID) & ".txt") Else tmpStr = FileName
-        tmpStr = tmpStr.Replace("/", "|")
+        tmpStr = tmpStr.Replace("/", "+")
         Dim Candelamap As clsCandelaOptimization.clsCandelaOptimization = New clsCandelaOptimization.clsCandelaOptimization
         ' The same 19 and 6 are passed to Set_ThetaPhiTable_Target below, so keep the two calls in
         ' step.
@@ -493,7 +493,7 @@ Partial Public Class frmOptimization
         Next
 
         If FileName = "" Then tmpStr = (mDefaultWorkingPath & "\!irr_" & mIrrmaplist(irrmapID) & ".txt") Else tmpStr = FileName
-        tmpStr = tmpStr.Replace("/", "|")
+        tmpStr = tmpStr.Replace("/", "+")
 
         Dim irrmap As mapcalculate.clsMapcalculate = New mapcalculate.clsMapcalculate(tmpStr)
 

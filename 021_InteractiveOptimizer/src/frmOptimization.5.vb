@@ -51,8 +51,8 @@ Partial Public Class frmOptimization
                     strf = mDefaultWorkingPath & "\!irr_" & "SingleRun"
                 End If
                 ' "/" cannot appear in a Windows file name, so a two-part entity name is saved
-                ' with "|" in its place, as in "!irr_a|b.bmp".
-                strf = strf.Replace("/", "|")
+                ' with "+" in its place, as in "!irr_a+b.bmp".
+                strf = strf.Replace("/", "+")
                 ' Backslashes are doubled because the path becomes a Scheme string literal, where
                 ' "\" is an escape character.
                 strf = strf.Replace("\", "\\")
@@ -95,7 +95,7 @@ Partial Public Class frmOptimization
                 Else
                     strf = mDefaultWorkingPath & "\!ciexy_" & "SingleRun"
                 End If
-                strf = strf.Replace("/", "|")
+                strf = strf.Replace("/", "+")
                 strf = strf.Replace("\", "\\")
                 str = "       (analysis:irradiance-save ~" & strf & ".bmp~)"
                 str = str.Replace("~", ControlChars.Quote)
@@ -132,7 +132,7 @@ Partial Public Class frmOptimization
                 Else
                     strf = mDefaultWorkingPath & "\!cieuv_" & "SingleRun"
                 End If
-                strf = strf.Replace("/", "|")
+                strf = strf.Replace("/", "+")
                 strf = strf.Replace("\", "\\")
                 str = "       (analysis:irradiance-save ~" & strf & ".bmp~)"
                 str = str.Replace("~", ControlChars.Quote)
@@ -184,7 +184,7 @@ Partial Public Class frmOptimization
                 Else
                     strf = mDefaultWorkingPath & "\!candela_" & "SingleRun"
                 End If
-                strf = strf.Replace("/", "|")
+                strf = strf.Replace("/", "+")
                 strf = strf.Replace("\", "\\")
                 str = "       (analysis:candela-save-bmp ~polar-distribution~ ~" & strf & ".bmp~)"
                 str = str.Replace("~", ControlChars.Quote)

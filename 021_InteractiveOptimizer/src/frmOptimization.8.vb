@@ -152,7 +152,7 @@ Partial Public Class frmOptimization
     ''' </summary>
     Private Function ReadOperandMap(ByVal RowID As Integer, ByVal FileName As String, ByVal prefix As String) As mapcalculate.clsMapcalculate
         If FileName = "" Then
-            FileName = mDefaultWorkingPath & "\" & prefix & CStr(dgvOperand.Item(3, RowID).Value).Replace("/", "|") & ".txt"
+            FileName = mDefaultWorkingPath & "\" & prefix & CStr(dgvOperand.Item(3, RowID).Value).Replace("/", "+") & ".txt"
         End If
         Dim map As New mapcalculate.clsMapcalculate(FileName)
         Dim region As String = CStr(dgvOperand.Item(4, RowID).Value)
