@@ -296,6 +296,16 @@ Public Class InteractiveOptimizerTests
     End Sub
 
     <Fact>
+    Public Sub OperandType_ChosenInColumn0_FillsItsSummaryChoices()
+        Opt.Show()
+        AddOperand("Intensity", "Screen", "")
+        Dim cbo As DataGridViewComboBoxCell = CType(Opt.dgvOperand.Item(1, 0), DataGridViewComboBoxCell)
+        Assert.Equal({"Average", "Max", "Min"}, cbo.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal("Average", CStr(cbo.Value))
+        Assert.False(Opt.dgvOperand.Item(4, 0).ReadOnly)
+    End Sub
+
+    <Fact>
     Public Sub Tool_ModeButtons_SwitchTheEditor_AndRaysModeKeepsRaysShown()
         Dim tool As frmTool = MyProject.Forms.frmTool
         tool.rbEditRays.Checked = True

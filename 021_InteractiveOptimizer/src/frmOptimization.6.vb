@@ -210,7 +210,7 @@ Partial Public Class frmOptimization
                   combo.Items.AddRange(New Object() {"Average", "Max", "Min"})
                   combo.Value = combo.Items(0).ToString
                   combo.DataGridView.Item(4, combo.RowIndex).ReadOnly = False
-               Case "Radiance"
+               Case "Intensity"
                   combo.Items.AddRange(New Object() {"Average", "Max", "Min"})
                   combo.Value = combo.Items(0).ToString
                   combo.DataGridView.Item(4, combo.RowIndex).ReadOnly = False
