@@ -287,6 +287,22 @@ Public Class InteractiveOptimizerTests
         ClickRow(log)
         Assert.NotNull(MyProject.Forms.frmOptimizationLog.zpbPreview.Image)
         Assert.Equal("opt_irr_Screen_1.bmp", MyProject.Forms.frmOptimizationLog.txtFileName.Text)
+        ' A two-part entity name is saved with "+" for its "/", a character Windows file names allow.
+        Edit(Opt.dgvOperand, 3, 0, "Screen/Screen")
+        Opt.txtPrefix.Text = "two"
+        Opt.btnStart.PerformClick()
+        Assert.True(File.Exists(Path.Combine(save, "two_irr_Screen+Screen_1.txt")))
+        Assert.True(File.Exists(Path.Combine(save, "two_irr_Screen+Screen_1.bmp")))
+    End Sub
+
+    <Fact>
+    Public Sub OperandType_ChosenInColumn0_FillsItsSummaryChoices()
+        Opt.Show()
+        AddOperand("Intensity", "Screen", "")
+        Dim cbo As DataGridViewComboBoxCell = CType(Opt.dgvOperand.Item(1, 0), DataGridViewComboBoxCell)
+        Assert.Equal({"Average", "Max", "Min"}, cbo.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal("Average", CStr(cbo.Value))
+        Assert.False(Opt.dgvOperand.Item(4, 0).ReadOnly)
     End Sub
 
     <Fact>
