@@ -129,6 +129,13 @@ Public Class ColorCalculatorTests
     Assert.True(colours(0).B > colours(0).G)
     Assert.True(colours(4).G > colours(4).B)
     Assert.Single(c.GetColors(New PointF(0.3, 0.3), New PointF(0.3, 0.3), 5))
+    c.CIEType = ctrlColorCalculator.ctrlColorCalculator.CIETypes.CIEupvp
+    Dim upvpEnd = c.GetPICPosFromCIExy(New PointF(0.2, 0.5))
+    Fire(c, "OnMouseDown", c.GetPICPosFromCIExy(New PointF(0.2, 0.2)))
+    Fire(c, "OnMouseMove", upvpEnd)
+    Dim xyEnd = clsColorInfo.GetCIExyByCIEupvp(c.GetCIExyFromPICPos(upvpEnd)), red, green, blue As Integer
+    clsColorInfo.GetRGBbyCIExy(xyEnd.X, xyEnd.Y, red, green, blue)
+    Assert.Equal(Color.FromArgb(red, green, blue), c.GetRainbow(5)(4))
 
     c.AnimatedColor = {Spectrum(Gauss(620, 10)), Spectrum(Gauss(530, 10))}
     c.ShowAnimatedColor = True

@@ -391,7 +391,9 @@ Public Class ctrlColorCalculator
         Try
 
             ' Any exception is reported as Nothing, so callers must check for Nothing before using
-            ' the array.
+            ' the array. The line's ends are stored in the diagram's type, so u'v' ends are
+            ' converted to xy first.
+            If mCIEType = CIETypes.CIEupvp Then Return GetColors(clsColorInfo.GetCIExyByCIEupvp(Me.mRainbowSPos), clsColorInfo.GetCIExyByCIEupvp(Me.mRainbowEPos), Num)
             Return GetColors(Me.mRainbowSPos, Me.mRainbowEPos, Num)
         Catch ex As Exception
             Return Nothing
