@@ -137,10 +137,21 @@ Public Class ColorCalculatorTests
     clsColorInfo.GetRGBbyCIExy(xyEnd.X, xyEnd.Y, red, green, blue)
     Assert.Equal(Color.FromArgb(red, green, blue), c.GetRainbow(5)(4))
 
-    c.AnimatedColor = {Spectrum(Gauss(620, 10)), Spectrum(Gauss(530, 10))}
+    Dim redLight = Spectrum(Gauss(620, 10))
+    c.AnimatedColor = {redLight, Spectrum(Gauss(530, 10))}
+    c.Font = New Font(c.Font.FontFamily, 30)
+    Dim plain As New Bitmap(c.Width, c.Height), labelled As New Bitmap(c.Width, c.Height)
+    c.DrawToBitmap(plain, New Rectangle(0, 0, c.Width, c.Height))
     c.ShowAnimatedColor = True
-    PixelAt(c, New Point(0, 0))
+    c.DrawToBitmap(labelled, New Rectangle(0, 0, c.Width, c.Height))
     c.ShowAnimatedColor = False
+    ' The red mark lies in the right half, so its label must end left of the mark.
+    Dim mark = c.GetPICPosFromCIExy(clsColorInfo.GetCIEupvpByCIExy(redLight.CIExy))
+    For x = mark.X + c.MarkRadius + 2 To c.Width - 1
+      For y = mark.Y - 20 To mark.Y + 20
+        Assert.Equal(plain.GetPixel(x, y), labelled.GetPixel(x, y))
+      Next
+    Next
   End Sub
 
   <Fact>

@@ -677,11 +677,11 @@ Public Class ctrlColorCalculator
         If RefLoc.X < (Me.Width / 2) Then
             PicPos.X = RefLoc.X + mMarkRadius * 1.5
             PicPos.Y = RefLoc.Y - TextSize.Height / 2
-            g.DrawString(TagString, Me.Font, System.Drawing.Brushes.Black, PicPos.X, PicPos.Y)
+            g.DrawString(TagString, Me.mFont, System.Drawing.Brushes.Black, PicPos.X, PicPos.Y)
         Else
             PicPos.X = RefLoc.X - mMarkRadius * 1.5 - TextSize.Width
             PicPos.Y = RefLoc.Y - TextSize.Height / 2
-            g.DrawString(TagString, Me.Font, System.Drawing.Brushes.Black, PicPos.X, PicPos.Y)
+            g.DrawString(TagString, Me.mFont, System.Drawing.Brushes.Black, PicPos.X, PicPos.Y)
         End If
     End Sub
 
