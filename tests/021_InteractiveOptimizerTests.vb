@@ -529,6 +529,11 @@ Public Class InteractiveOptimizerTests
             Edit(Opt.dgvObject, 2, 1, "LensN")
             Assert.Equal({"Glass", "BK7", "LensN"}, {o.MaterialCatalog, o.MaterialProperty, o.Name})
         Next
+        Dim obj As ctrlDrawer.cObjectInfo = CType(Main.CtrlDrawer1.ObjectInfo(1), ctrlDrawer.cObjectInfo)
+        Edit(Opt.dgvObject, 5, 1, "Extrusion")
+        Edit(Opt.dgvObject, 6, 1, "2.5")
+        Edit(Opt.dgvObject, 6, 1, "long")
+        Assert.Equal(2.5, obj.ExtendLength)
     End Sub
 
     <Fact>

@@ -449,7 +449,11 @@ Partial Public Class frmOptimization
                         Dim linkedobjid As Integer = Integer.Parse(Mid(tempstr, 7))
                         objInfo.LinkedObjectID = linkedobjid
                      Case ObjectTypes.Extrusion
-                        objInfo.ExtendLength = CDbl(dgvObject.Item(6, e.RowIndex).Value)
+                        Try
+                           objInfo.ExtendLength = CDbl(dgvObject.Item(6, e.RowIndex).Value)
+                        Catch ex As Exception
+                           ' Text that is not a number keeps the old length.
+                        End Try
                      Case ObjectTypes.Revolve
                         Dim tempstr As String = dgvObject.Item(6, e.RowIndex).Value.ToString
                         Dim linkedsegmentid As Integer = -1
