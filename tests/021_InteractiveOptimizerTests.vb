@@ -534,6 +534,15 @@ Public Class InteractiveOptimizerTests
         Edit(Opt.dgvObject, 6, 1, "2.5")
         Edit(Opt.dgvObject, 6, 1, "long")
         Assert.Equal(2.5, obj.ExtendLength)
+        ' A double-click on the scheme column's header opens no editor over the current cell.
+        Dim sch As frmSchemeEditor = MyProject.Forms.frmSchemeEditor
+        AddHandler sch.Shown, Sub(s, a)
+                                  sch.RichTextBox1.Text = "(RunSim)"
+                                  sch.btnApply.PerformClick()
+                              End Sub
+        Opt.dgvObject.CurrentCell = Opt.dgvObject.Item(2, 1)
+        Invoke(Opt, "dgvObject_CellMouseDoubleClick", Opt.dgvObject, New DataGridViewCellMouseEventArgs(7, -1, 5, 5, New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)))
+        Assert.Equal("LensN", obj.Name)
     End Sub
 
     <Fact>

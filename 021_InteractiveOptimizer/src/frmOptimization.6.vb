@@ -268,7 +268,8 @@ Partial Public Class frmOptimization
 
    Private Sub dgvObject_CellMouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) _
            Handles dgvObject.CellMouseDoubleClick
-      If e.ColumnIndex = 7 Then
+      ' A double-click on the header (row -1) edits no scheme cell.
+      If e.ColumnIndex = 7 AndAlso e.RowIndex >= 0 Then
          ' A cell with no value is passed to the editor as an empty string.
          If dgvObject.CurrentCell.Value Is Nothing Then
             frmSchemeEditor.FinalScheme = ""
