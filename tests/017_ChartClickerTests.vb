@@ -38,6 +38,7 @@ Public Class ChartClickerTests
     Dim c As New ctlChartClicker.ctlChartClicker With {.AutoAddBoundaryPnt = True, .SplineColor = Color.Magenta}
     Dim pb = Shown(c, ctlChartClicker.ctlChartClicker.ChartMode.Rect, f)
     Try
+      Assert.Null(c.GetBoundaryX())
       Dim added As New List(Of Integer)
       AddHandler c.DataAdded, Sub(s, id) added.Add(id)
       Fire(pb, "OnMouseDown", 250, 140)

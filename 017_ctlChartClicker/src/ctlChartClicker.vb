@@ -1465,12 +1465,15 @@ Partial Public Class ctlChartClicker
     End Sub
 
     Public Function GetBoundaryX() As Double()
+        If mBoundaryX Is Nothing Then Return Nothing
         Return mBoundaryX.Clone
     End Function
     Public Function GetBoundaryYMax() As Double()
+        If mBoundaryYMax Is Nothing Then Return Nothing
         Return mBoundaryYMax.Clone
     End Function
     Public Function GetBoundaryYMin() As Double()
+        If mBoundaryYMin Is Nothing Then Return Nothing
         Return mBoundaryYMin.Clone
     End Function
 
