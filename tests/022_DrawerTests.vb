@@ -111,6 +111,13 @@ Public Class IrradianceDrawerTests
         Assert.Equal(New Size(3, 2), b.Size)
       End Using
       Drawer._SaveBitmap(path, Ramp(1, 1), MapColorType.GrayScale_Black)
+      ' A negative cell below a positive maximum is drawn black.
+      For Each mode As MapColorType In {MapColorType.GrayScale_Black, MapColorType.Rainbow_Black}
+        Drawer._SaveBitmap(path, New Double(,) {{-1, 2}}, mode)
+        Using b As New Bitmap(path)
+          Assert.Contains(Color.Black.ToArgb(), {b.GetPixel(0, 0).ToArgb(), b.GetPixel(0, 1).ToArgb()})
+        End Using
+      Next
     Finally
       IO.File.Delete(path)
     End Try

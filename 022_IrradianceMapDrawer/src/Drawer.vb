@@ -1131,6 +1131,8 @@ Partial Public Class Drawer
             For I = 0 To UBound(mDataArray, 1)
                 For J = 0 To UBound(mDataArray, 2)
                     NoramlizedValue = mDataArray(I, J) / MaxValue
+                    ' A negative cell is black.
+                    If NoramlizedValue < 0 Then NoramlizedValue = 0
                     TmpColor = System.Drawing.Color.FromArgb(Fix(255 * NoramlizedValue), Fix(255 * NoramlizedValue), Fix(255 * NoramlizedValue))
                     ColorArray(I, J) = TmpColor
                 Next
@@ -1156,6 +1158,8 @@ Partial Public Class Drawer
             For I = 0 To UBound(DataArray, 1)
                 For J = 0 To UBound(DataArray, 2)
                     NoramlizedValue = DataArray(I, J) / MaxValue
+                    ' A negative cell is black.
+                    If NoramlizedValue < 0 Then NoramlizedValue = 0
                     TmpColor = System.Drawing.Color.FromArgb(Fix(255 * NoramlizedValue), Fix(255 * NoramlizedValue), Fix(255 * NoramlizedValue))
                     ColorArray(I, J) = TmpColor
                 Next
@@ -1317,10 +1321,12 @@ Partial Public Class Drawer
     ''' <summary>
     ''' Five bands of 255 levels over 0 to 1275: black through a red tint to blue, blue to cyan,
     ''' cyan to green, green to yellow, and yellow to red. Example: 637 gives (0, 255, 128), and
-    ''' 1275 gives red.
+    ''' 1275 gives red. Below 1, as for a negative cell, is black.
     ''' </summary>
     Private Shared Function _CalculateColorRainbow(ByVal Level As Integer) As System.Drawing.Color
-        If Level <= 255 Then
+        If Level < 1 Then
+            Return System.Drawing.Color.FromArgb(0, 0, 0)
+        ElseIf Level <= 255 Then
             Return System.Drawing.Color.FromArgb(Fix(255 - Level) * (Level / 255), 0, Fix(255 * (Level / 255)))
         ElseIf Level >= 256 And Level <= 510 Then
             Return System.Drawing.Color.FromArgb(0, Level - 256, 255)
