@@ -40,6 +40,13 @@ Public Class MapCalculateTests
     m.Resolution = 4
     m.StartCal({New struVector(-10, 10, 0), New struVector(0, 10, 0), New struVector(0, -10, 0), New struVector(-10, -10, 0)})
     Assert.Equal(200.0, m.Area, 6) : Assert.Equal(825 * 0.000004, m.TotalFlux, 9)
+    ' A file that ends before its projected plane or before its data cells line is refused.
+    For Each keep As Integer In {2, 8}
+      Dim cut = WriteMap("Irradiance Map Data", "", Function(i, j) "1")
+      IO.File.WriteAllLines(cut, IO.File.ReadAllLines(cut).Take(keep))
+      Assert.ThrowsAny(Of Exception)(Function() New clsMapcalculate(cut))
+      IO.File.Delete(cut)
+    Next
   End Sub
 
   <Fact>

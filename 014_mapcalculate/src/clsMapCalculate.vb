@@ -898,9 +898,10 @@ Imports System.Windows.Forms
         ''Search variables
         ReadyToDataSection = False
         ' Skips ahead to the line containing "projected plane". The four corner lines follow it
-        ' directly.
+        ' directly. A file that ends first is refused.
         Do Until ReadyToDataSection
             s = tmpDataSource.ReadLine
+            If s Is Nothing Then Throw New Exception("Unrecognized file format")
             If InStr(LCase(s), "projected plane") = 0 Then Continue Do
             ReadyToDataSection = True
         Loop
@@ -943,6 +944,7 @@ Imports System.Windows.Forms
         ReadyToDataSection = False
         Do Until ReadyToDataSection
             s = tmpDataSource.ReadLine
+            If s Is Nothing Then Throw New Exception("Unrecognized file format")
             ' The ElseIf order matters. A line with both "total" and "rays" is read as the ray
             ' count, even if it also contains "total flux". Any line with "min" and "max" is read
             ' as the range before the later tests are tried.
