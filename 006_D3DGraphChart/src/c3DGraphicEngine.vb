@@ -988,12 +988,12 @@ Partial Public Class c3DGraphicEngine
         With _3DText(New3DTextID)
             .Name = Name3DText
 
-            ' font2D is a shared field replaced on every call, and it is always Regular.
-            ' fontFamily must be set before any 3D text is added.
+            ' font2D is a shared field replaced on every call, in the style asked for. The text
+            ' is flat (no extrusion). fontFamily must be set before any 3D text is added.
             If Not font2D Is Nothing Then font2D.Dispose()
-            font2D = New System.Drawing.Font(fontFamily, CSng(FontSize), Drawing.FontStyle.Regular)
+            font2D = New System.Drawing.Font(fontFamily, CSng(FontSize), TextStyle)
             'Get Mesh from font
-            .TextMesh = Mesh.TextFromFont(D3DDev, font2D, TextString, CSng(FontSize), CSng(TextStyle))
+            .TextMesh = Mesh.TextFromFont(D3DDev, font2D, TextString, CSng(FontSize), 0)
             .MeshMaterial = TextMaterial
             'Transform it using the same matrix
             .TransformMatrix = Matrix.RotationAxis(RotationAxis, CSng(RotAng)) * Matrix.Translation(Location)
@@ -1014,9 +1014,9 @@ Partial Public Class c3DGraphicEngine
             .Name = Name3DText
 
             If Not font2D Is Nothing Then font2D.Dispose()
-            font2D = New System.Drawing.Font(fontFamily, CSng(FontSize), Drawing.FontStyle.Regular)
+            font2D = New System.Drawing.Font(fontFamily, CSng(FontSize), TextStyle)
             'Get Mesh from font
-            .TextMesh = Mesh.TextFromFont(D3DDev, font2D, TextString, CSng(FontSize), CSng(TextStyle))
+            .TextMesh = Mesh.TextFromFont(D3DDev, font2D, TextString, CSng(FontSize), 0)
             .MeshMaterial = TextMaterial
             'Transform it using the same matrix
             .TransformMatrix = TransformMatrix
